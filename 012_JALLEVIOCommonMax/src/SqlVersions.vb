@@ -1,0 +1,10 @@
+''' <summary>
+''' Each value equals the major version number. SqlUnknown is -1.
+''' </summary>
+Public Enum SqlVersions
+    SqlUnknown = -1
+    Sql7 = 7
+    Sql2000 = 8
+    Sql2005 = 9
+    Sql2008 = 10
+End Enum

@@ -1,0 +1,17 @@
+namespace JALLEVIO.BRARALIX.Common {
+	public enum PayPeriodTypes {
+		/// <summary>
+		/// Numbering differs from ManualPayPeriodTypes; do not cast one into the other.
+		/// </summary>
+		Normal = 0,
+		MoreTime = 1,
+		UT = 2,
+		OT = 3,
+		Absence = 4,
+		SHIFT = 5,
+		Bonus = 6,
+		ShiftRole = 7,
+		Manual = 8,
+		Extra = 9
+	}
+}
