@@ -86,7 +86,7 @@ Public Class frmMain
         tsInactive.Visible = True
         '
         'Setting the Version String
-        tstlblVersionString.Text = Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString()
+        tstlblVersionString.Text = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString()
         '
         tsbtnActiveNew.Enabled = (Not DataControl.DepartmentAccess = DepartmentAccess.User)
         tsiNew.Enabled = (Not DataControl.DepartmentAccess = DepartmentAccess.User)
@@ -402,8 +402,8 @@ Public Class frmMain
     Private Sub ApplyGridSettings()
         Dim [Set] As New BraralixGridSettings
         [Set].Fill("AVDELING", DataControl.Connection_BRARALIX)
-        tdbgActive.ApplyTdbGridSettings([Set])
-        tdbgInactive.ApplyTdbGridSettings([Set])
+        ApplyTdbGridSettings(tdbgActive, [Set])
+        ApplyTdbGridSettings(tdbgInactive, [Set])
         fEditDepartment.InitFields([Set])
     End Sub
     ''' <summary>
@@ -702,11 +702,11 @@ Public Class frmMain
         Dim Message As String = ""
         Dim Title As String
         If Not DataControl.CheckExistingWorkers(AVD_NR) Then
-            Message &= My.Resources.Dynamic_controls.dlgInactivateWorkersFound
+            Message &= My.Resources.Dialogs.dlgInactivateWorkersFoundText
         End If
         If Not DataControl.CheckExistingSubDeps(AVD_NR) Then
             If Message.Length > 0 Then Message &= vbCrLf
-            Message &= My.Resources.Dynamic_controls.dlgInvactivateDepsFound
+            Message &= My.Resources.Dialogs.dlgInactivateDepartmentsFoundText
         End If
         If Message.Length > 0 Then Message &= vbCrLf
         Message &= My.Resources.Dialogs.dlgInactivateText

@@ -48,7 +48,7 @@ Public Class Sql
 	''' <summary>
 	''' Connection must be closed on entry, since Open on an open connection throws and yields
 	''' SqlUnknown. The number before the first dot of ServerVersion is mapped only when it equals
-	''' one of the four listed values.
+	''' one of the five listed values.
 	''' </summary>
 	Public Shared Function GetSqlVersion(ByVal Connection As SqlConnection) As SqlVersions
 		Dim iSqlYear As Integer
@@ -67,7 +67,7 @@ Public Class Sql
 
 		Dim SqlVersionList As System.Array = System.Enum.GetValues(GetType(SqlVersions))
 		Select Case iSqlYear
-			Case SqlVersions.Sql7, SqlVersions.Sql2000, SqlVersions.Sql2005, SqlVersions.Sql2012
+			Case SqlVersions.Sql7, SqlVersions.Sql2000, SqlVersions.Sql2005, SqlVersions.Sql2008, SqlVersions.Sql2012
 				Return CType(iSqlYear, SqlVersions)
 			Case Else
 				Return SqlVersions.SqlUnknown

@@ -7,4 +7,5 @@ Public Enum SqlVersions
     Sql2000 = 8
     Sql2005 = 9
     Sql2008 = 10
+    Sql2012 = 11
 End Enum

@@ -7,11 +7,14 @@ Public Enum IconType
   [Error] = 0
   [Success] = 1
   [Warning] = 2
+  Information = Success
 End Enum
 
 Public Enum Buttons
   Close = 0
   YesNo = 1
+  OKButton = Close
+  YesNoButtons = YesNo
 End Enum
 
 #End Region

@@ -731,7 +731,7 @@ namespace JALLEVIO.BRARALIX.Common
             int pos = 0;
             // The role mark prefix is matched case-insensitively against the configured marks, and
             // the fixed offsets below are shifted by its length.
-            if(startsWithShiftRoleMark(timeString, Configuration.ShiftRoleTimeStringMarks, out shiftRoleMark))
+            if(timeString != null && startsWithShiftRoleMark(timeString, Configuration.ShiftRoleTimeStringMarks, out shiftRoleMark))
             {
                 pos = shiftRoleMark.Length;
             }

@@ -23,7 +23,7 @@ namespace JALLEVIO.BRARALIX.Common
     private static bool doVersionCheck;
     private static bool allowEmplDelete;
 
-    private static IDictionary<string, string> shiftRoleTimeStringMarks;
+    private static IDictionary<string, string> shiftRoleTimeStringMarks = new Dictionary<string, string>();
     
     private static AppOptions appOptions;
     

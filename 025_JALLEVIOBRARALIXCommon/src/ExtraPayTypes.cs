@@ -6,6 +6,7 @@ namespace JALLEVIO.BRARALIX.Common {
 		VacationPay = 0,
 		SocialSecurity = 1,
 		InsurancePay = 2,
-		Other = 3
+		Other = 3,
+		None = -1
 	}
 }

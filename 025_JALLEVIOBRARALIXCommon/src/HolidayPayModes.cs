@@ -4,6 +4,7 @@ namespace JALLEVIO.BRARALIX.Common {
 		/// All is 0 and is the default mode.
 		/// </summary>
 		All = 0,
-		NormalOnly = 1
+		NormalOnly = 1,
+		ExtraSum = 2
 	}
 }

@@ -10,6 +10,7 @@ namespace JALLEVIO.BRARALIX.Common {
 		Break = 3,
 		Arrival = 4,
 		Departure = 5,
-		FlexTime = 6
+		FlexTime = 6,
+		Obsolete = 7
 	}
 }

@@ -9,6 +9,7 @@ namespace JALLEVIO.BRARALIX.Common {
 		Absence = 3,
 		SHIFT = 4,
 		TB = 5,
-		Other = 6
+		Other = 6,
+		None = -1
 	}
 }

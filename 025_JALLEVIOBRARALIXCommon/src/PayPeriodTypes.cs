@@ -12,6 +12,9 @@ namespace JALLEVIO.BRARALIX.Common {
 		Bonus = 6,
 		ShiftRole = 7,
 		Manual = 8,
-		Extra = 9
+		Extra = 9,
+		None = -1,
+		ProjectsHour = 10,
+		SemesterKvarFinnsSparad = 11
 	}
 }

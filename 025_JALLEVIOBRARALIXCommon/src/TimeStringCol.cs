@@ -497,7 +497,7 @@ namespace JALLEVIO.BRARALIX.Common {
 				// An entry that encloses the whole break span is preferred, and a later one
 				// overrides an earlier fallback. Otherwise the first entry longer than the breaks
 				// is used, and failing that the first entry. An empty collection gets no breaks.
-				if (ts.StartTime <= breaks.MinStartTime && ts.EndTime >= breaks.MaxEndTime && ts.Length > breaks.length) {
+				if (ts.StartTime <= breaks.MinStartTime && ts.EndTime >= breaks.MaxEndTime && ts.Length > breaks.Length) {
 					insertInTo = ts;
 					break;
 				}

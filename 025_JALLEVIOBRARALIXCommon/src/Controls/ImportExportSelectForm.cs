@@ -153,6 +153,7 @@ namespace JALLEVIO.BRARALIX.Common.Controls {
         /// </summary>
         private void addListItem(ListViewGroup group, object itemObject, string value, bool enabled) {
             ListViewItem listItem = lstNodes.Items.Add(value);
+            listItem.Group = group;
             listItem.Checked = enabled;
             if (!enabled) {
                 /// 未启用状态，设置变灰色
@@ -160,7 +161,6 @@ namespace JALLEVIO.BRARALIX.Common.Controls {
                 listItem.ForeColor = Color.DimGray;
                 listItem.BackColor = Color.WhiteSmoke;
             }
-            listItem.Group = group;
             listItem.Tag = itemObject;
         }
 

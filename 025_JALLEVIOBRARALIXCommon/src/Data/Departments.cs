@@ -174,7 +174,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
                     accessibleDepsFilter.Append(" OR ");
                 }
 
-                accessibleDepsFilter.AppendFormat("{0} = {1}", DEP_ID_FIELD, Consts.MY_VIEW_ID);
+                accessibleDepsFilter.AppendFormat("{0} = {1}", DEP_ID_FIELD, Definitions.MY_VIEW_DEP_ID);
             }
 
             return accessibleDepsFilter.ToString();
@@ -213,7 +213,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
         /// </summary>
         public static bool IsAccessible( int departmentID, DataTable accessibleDeps )
         {
-            if ( departmentID == Common.Data.Consts.MY_VIEW_ID )
+            if ( departmentID == Definitions.MY_VIEW_DEP_ID )
             {
                 // my view is always accessible
                 return true;
@@ -392,7 +392,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
                 "({0}) AND {1} IS NULL {2}",
                 GetDepTypeFilter(depTypes),
                 END_DATE_FIELD,
-                excludeMyView ? string.Format("AND {0} <> {1}", DEP_ID_FIELD, Consts.MY_VIEW_ID) : string.Empty);
+                excludeMyView ? string.Format("AND {0} <> {1}", DEP_ID_FIELD, Definitions.MY_VIEW_DEP_ID) : string.Empty);
 
             return Select(filter).Length;
         }

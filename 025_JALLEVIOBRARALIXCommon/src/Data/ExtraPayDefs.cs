@@ -4,7 +4,7 @@ using System.Globalization;
 using System.Text;
 using System.Windows.Forms;
 using System.Xml;
-using JALLEVIO.BRARALIX.Common.Configuration;
+using static JALLEVIO.BRARALIX.Common.Configuration;
 
 namespace JALLEVIO.BRARALIX.Common.Data
 {

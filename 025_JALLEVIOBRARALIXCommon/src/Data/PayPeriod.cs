@@ -4,7 +4,6 @@ using System.Text;
 using System.Data;
 using System.Windows.Forms;
 
-using JALLEVIO.BRARALIX.LabourLicence;
 
 namespace JALLEVIO.BRARALIX.Common.Data
 {
