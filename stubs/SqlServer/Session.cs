@@ -91,7 +91,7 @@ sealed class Session(TcpClient tcp, X509Certificate2 cert)
             }.ConnectionString);
             db.Open();
             t.EnvChange(1, Tokens.BVarChar(database), Tokens.BVarChar("master"));
-            t.EnvChange(7, Tokens.BVarByte(TdsType.DefaultCollation), [0]);
+            t.EnvChange(7, Tokens.BVarByte(TdsType.Collation), [0]);
             t.Sized(0xAD, [1, 0x74, 0, 0, 4], Tokens.BVarChar("Microsoft SQL Server"), [10, 0, 0x06, 0x40]);
             t.EnvChange(4, Tokens.BVarChar(Packets.Size.ToString()), Tokens.BVarChar(Packets.Size.ToString()));
             t.DoneToken(Tokens.Done, 0, 0, 0);

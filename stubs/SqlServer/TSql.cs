@@ -6,11 +6,12 @@ namespace SqlServerStandIn;
 
 static class TSql
 {
-    const string Literal = @"N?'(?:[^']|'')*'", Operand = Literal + @"|[\w.@`]+";
+    // An operand of + is a literal, a name or a variable (not a function's name); a chain with a literal is text.
+    const string Literal = @"N?'(?:[^']|'')*'", Operand = "(?:" + Literal + @"|(?>[\w.@`]+)(?!\s*\())", Plus = @"\s*\+\s*";
     const string Version = "'Microsoft SQL Server 2008 (SP4) - 10.0.6000.29 (X64) (stand-in on MariaDB)'";
 
     static readonly Regex Forms = new(
-        $@"(?<concat>(?:{Operand})(?:\s*\+\s*(?:{Operand}))+)|{Literal}|\[(?<name>[^\]]*)\]" +
+        $@"(?<concat>(?:{Operand}{Plus})+{Literal}(?:{Plus}{Operand})*|{Literal}(?:{Plus}{Operand})+)|{Literal}|\[(?<name>[^\]]*)\]" +
         @"|\bTOP\s*\(?\s*(?<top>\d+)\s*\)?|\bGETDATE\s*\(\s*\)|\bISNULL\s*\(|@@VERSION\b",
         RegexOptions.IgnoreCase | RegexOptions.CultureInvariant);
 
@@ -20,8 +21,8 @@ static class TSql
         sql = Forms.Replace(sql, m =>
         {
             var v = m.Value;
-            if (m.Groups["concat"].Success) // a + 'text' + b: string concatenation
-                return v.Contains('\'') ? $"CONCAT({string.Join(", ", Regex.Matches(v, Operand).Select(o => Rewrite(o.Value)))})" : v;
+            if (m.Groups["concat"].Success) // a + 'text' + b
+                return $"CONCAT({string.Join(", ", Regex.Matches(v, Operand).Select(o => Rewrite(o.Value)))})";
             if (m.Groups["name"].Success) return $"`{m.Groups["name"].Value}`";
             if (m.Groups["top"].Success) { top = m.Groups["top"].Value; return ""; }
             return char.ToUpperInvariant(v[0]) switch

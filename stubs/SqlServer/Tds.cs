@@ -16,8 +16,7 @@ sealed class TdsType
     public byte Prec, Scale;
 
     static readonly DateTime Epoch = new(1900, 1, 1);
-    static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 }; // SQL_Latin1_General_CP1_CI_AS
-    public static readonly byte[] DefaultCollation = Collation;
+    public static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 }; // SQL_Latin1_General_CP1_CI_AS
     static readonly Encoding Ansi = CodePagesEncodingProvider.Instance.GetEncoding(1252);
 
     bool IsUnicode => T is 0xE7 or 0xEF or 0x63;
