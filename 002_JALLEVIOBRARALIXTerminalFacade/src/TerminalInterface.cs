@@ -289,7 +289,7 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
 		internal Plan GenerateDepFinalPlan(int departmentID, DateTime startDate, DateTime endDate, out Plan agreedPlan)
 		{
 			// Handle agreement's missing start and/or end dates			
-			agreementSystem.GetDepAgreedTimes(departmentID, ref startDate, ref endDate);
+			agreementSystem.GetDepAgreedTimes(departmentID, ref startDate, ref endDate, false);
 
             // work plans are inclusive of the end date
             endDate = endDate.AddDays(1);
@@ -301,7 +301,7 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
 			Hashtable holidayCells = new Hashtable();
 			periodHolidays.UpdateHolidayCells(ref holidayCells, startDate, endDate);
 
-			Absences absences = absenceSystem.GetDepartmentAbsences(departmentID, startDate, endDate, true);
+			Absences absences = absenceSystem.GetDepartmentAbsences(departmentID, startDate, endDate, true, false);
 
 			Rules.ApplyHolidayRules(ref plannedPlan, startDate, endDate, holidayCells);
 			// The agreed plan is copied after holiday rules are applied but before manual changes
@@ -1047,9 +1047,9 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
 
         public CostBudget GetCostBudget(int depID, DateTime startDate, DateTime endDate, string convertToCurrency)
         {
-            Budget budget = budgetSystem.GetBudgetUnderDepSum(depID, true, startDate, endDate);
-            BudgetRealSale budgetRealSale = budgetSystem.GetBudgetRealSaleUnderDepSum(depID, true, startDate, endDate);
             Countries countr = getCountries();
+            Budget budget = budgetSystem.GetBudgetUnderDepSum(depID, true, startDate, endDate, countr);
+            BudgetRealSale budgetRealSale = budgetSystem.GetBudgetRealSaleUnderDepSum(depID, true, startDate, endDate, countr);
 
             CostBudget costBudget = new CostBudget(startDate, endDate, budget, budgetRealSale, countr, convertToCurrency);
 
@@ -1058,9 +1058,9 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
 
         public CostTypedBudget GetCostTypedBudget(int depID, DateTime startDate, DateTime endDate, string convertToCurrency)
         {
-            Budget budget = budgetSystem.GetBudgetUnderDepSum(depID, true, startDate, endDate);
-            BudgetRealSale budgetRealSale = budgetSystem.GetBudgetRealSaleUnderDepSum(depID, true, startDate, endDate);
             Countries countr = getCountries();
+            Budget budget = budgetSystem.GetBudgetUnderDepSum(depID, true, startDate, endDate, countr);
+            BudgetRealSale budgetRealSale = budgetSystem.GetBudgetRealSaleUnderDepSum(depID, true, startDate, endDate, countr);
 
             CostTypedBudget costTypedBudget = new CostTypedBudget(startDate, endDate, budget, budgetRealSale, countr, convertToCurrency);
 
@@ -1071,17 +1071,17 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
         {
             Budget budget = new Budget();
             BudgetRealSale budgetRealSale = new BudgetRealSale();
+            Countries countr = getCountries();
             // Real sales are read from their own source. All other types are read as budget rows
             // filtered by type, and the unused object is passed on empty.
-            if (budgetTypeID == (int)PredefinedBudgetTypes.Real_Sales)
+            if (budgetTypeID == (int)PredefinedBudgetTypes.RealSale)
             {
-                budgetRealSale = budgetSystem.GetBudgetRealSaleUnderDepSum(depID, true, startDate, endDate);
+                budgetRealSale = budgetSystem.GetBudgetRealSaleUnderDepSum(depID, true, startDate, endDate, countr);
             }
             else
             {
-                budget = budgetSystem.GetBudgetUnderDepSum(depID, true, startDate, endDate, budgetTypeID);
+                budget = budgetSystem.GetBudgetUnderDepSum(depID, true, startDate, endDate, countr, budgetTypeID);
             }
-            Countries countr = getCountries();
 
             CostTypedBudget costTypedBudget = new CostTypedBudget(startDate, endDate, budget, budgetRealSale, countr, convertToCurrency);
 
@@ -1109,7 +1109,7 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
             // while Real sales is always added.
             CostBudgetTypes budgetTypes = new CostBudgetTypes();
 
-            DataRow row = origBudgetTypes.Rows.Find((int)PredefinedBudgetTypes.Budget);
+            DataRow row = origBudgetTypes.Rows.Find((int)PredefinedBudgetTypes.Turnover);
             if (row != null)
             {
                 budgetTypes.AddNewRow(row);
@@ -1117,11 +1117,11 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
 
             // The Real sales caption is taken from resources, once for "US" and once for the
             // requested country, rather than from the budget type table.
-            string realSalesCaption = Resources.GetCountryString(PredefinedBudgetTypes.Real_Sales.ToString(), "US");
-            string translatedRealSalesCaption = Resources.GetCountryString(PredefinedBudgetTypes.Real_Sales.ToString(), translateToCountryCode);
-            budgetTypes.AddNewRow((int)PredefinedBudgetTypes.Real_Sales, realSalesCaption, translatedRealSalesCaption);
+            string realSalesCaption = Resources.GetCountryString(PredefinedBudgetTypes.RealSale.ToString(), "US");
+            string translatedRealSalesCaption = Resources.GetCountryString(PredefinedBudgetTypes.RealSale.ToString(), translateToCountryCode);
+            budgetTypes.AddNewRow((int)PredefinedBudgetTypes.RealSale, realSalesCaption, translatedRealSalesCaption);
 
-            row = origBudgetTypes.Rows.Find((int)PredefinedBudgetTypes.Delay_Time);
+            row = origBudgetTypes.Rows.Find((int)PredefinedBudgetTypes.WorkCost);
             if (row != null)
             {
                 budgetTypes.AddNewRow(row);

@@ -292,7 +292,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			// Operator precedence makes this (period type set AND count rule set) OR
 			// max-days-per-absence set.
-			return AbsenceReasons.GetReasonPeriodType(absenceReasonRow) != AbsencePeriodType.None &&
+			return AbsenceReasons.GetReasonPeriodType(absenceReasonRow) != AbsencePeriodType.Unknown &&
 					 absenceReasonRow["DAY_COUNT_RULE"] != System.DBNull.Value ||
 					 absenceReasonRow["MAX_DAYS_PER_ABSENCE"] != System.DBNull.Value;
 		}
@@ -398,7 +398,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				IDictionary<DayCountDefParamTypes, object> dcdParamsReq = getDayCountParamsReq(employee, children, childAge, childIllAge, curEndDate);
 
 				int periodDays = getDayCountAccordingToRule(dayCountRule, dcdParamsReq);
-				int illChildCount = (int)dcdParamsReq[DayCountDefParamTypes.IllChildCount];
+				int illChildCount = (int)dcdParamsReq[DayCountDefParamTypes.CHILD_ILL];
 
 				if (childIllExtraDays > -1 && illChildCount > 0)
 					periodDays = periodDays + (childIllExtraDays * illChildCount);
@@ -465,7 +465,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					// See counting first period...
 					if (curStartDate <= employee.StartDate && firstPeriodThreshold > 0)
 					{
-						DateTime newEmployeeDate = periodType == AbsencePeriodType.Yearly ? curEndDate.AddMonths(-firstPeriodThreshold) : curEndDate.AddDays(-firstPeriodThreshold);
+						DateTime newEmployeeDate = periodType == AbsencePeriodType.Year ? curEndDate.AddMonths(-firstPeriodThreshold) : curEndDate.AddDays(-firstPeriodThreshold);
 
 						if (employee.StartDate > newEmployeeDate)
 						{
@@ -551,12 +551,12 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			AbsencePeriodType periodType = AbsenceReasons.GetReasonPeriodType(absenceReasonRow);
 			AbsencePeriodStartType periodStartType = AbsenceReasons.GetReasonPeriodStartType(absenceReasonRow);
 
-			if (periodStartType == AbsencePeriodStartType.EmployeeStart)
+			if (periodStartType == AbsencePeriodStartType.Relative)
 			{
 				startMonth = employee.StartDate.Month;
 				startDay = employee.StartDate.Day;
 			}
-			else if (periodStartType == AbsencePeriodStartType.ReasonStart)
+			else if (periodStartType == AbsencePeriodStartType.Employment)
 			{
 				// For a reason-start period the period begins the day after the absence start, so
 				// the end date computed from it falls on the absence start day itself.
@@ -581,10 +581,10 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			int illChildCount;
 			int childCount = children.CountChildren(periodEndDate, childAge, childIllAge, out illChildCount);
 
-			dcdParamsReq.Add(DayCountDefParamTypes.EmployeeAge, employeeAge);
-			dcdParamsReq.Add(DayCountDefParamTypes.EmployeeEmployeeAge, employeeEmployeeAge);
-			dcdParamsReq.Add(DayCountDefParamTypes.ChildCount, childCount);
-			dcdParamsReq.Add(DayCountDefParamTypes.IllChildCount, illChildCount);
+			dcdParamsReq.Add(DayCountDefParamTypes.AGE, employeeAge);
+			dcdParamsReq.Add(DayCountDefParamTypes.EXP, employeeEmployeeAge);
+			dcdParamsReq.Add(DayCountDefParamTypes.CHILD, childCount);
+			dcdParamsReq.Add(DayCountDefParamTypes.CHILD_ILL, illChildCount);
 
 			return dcdParamsReq;
 		}
@@ -625,7 +625,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 		private System.DateTime getNextPeriodDate(System.DateTime date, AbsencePeriodType periodType, bool endDate)
 		{
-			if (periodType == AbsencePeriodType.Monthly)
+			if (periodType == AbsencePeriodType.Month)
 			{
 				if (!endDate)
 					return date.AddMonths(1);
@@ -644,7 +644,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			System.DateTime result;
 
-			if (periodType == AbsencePeriodType.Monthly)
+			if (periodType == AbsencePeriodType.Month)
 			{
 				// For monthly periods the start day must exist in the date's month, or the
 				// DateTime constructor throws.
@@ -677,7 +677,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			System.DateTime result;
 
-			if (periodType == AbsencePeriodType.Monthly)
+			if (periodType == AbsencePeriodType.Month)
 			{
 				result = new System.DateTime(date.Year, date.Month, startDay);
 
@@ -726,11 +726,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				int reasonID = (int)alarmDefRow["REASON_ID"];
 				byte periods = (byte)alarmDefRow["PERIODS"];
 				AbsenceAlarmPeriodType periodType = (AbsenceAlarmPeriodType)DataHelper.ToEnum(alarmDefRow["PERIOD_TYPE"],
-																					typeof(AbsenceAlarmPeriodType), AbsenceAlarmPeriodType.NotSet);
+																					typeof(AbsenceAlarmPeriodType), AbsenceAlarmPeriodType.Unknown);
 				AbsenceAlarmDirection direction = (AbsenceAlarmDirection)DataHelper.ToEnum(alarmDefRow["DIRECTION"],
-																					typeof(AbsenceAlarmDirection), AbsenceAlarmDirection.NotSet);
+																					typeof(AbsenceAlarmDirection), AbsenceAlarmDirection.Unknown);
 				AbsenceAlarmFromPoint fromPoint = (AbsenceAlarmFromPoint)DataHelper.ToEnum(alarmDefRow["FROM_POINT"],
-																					typeof(AbsenceAlarmFromPoint), AbsenceAlarmDirection.NotSet);
+																					typeof(AbsenceAlarmFromPoint), AbsenceAlarmFromPoint.Unknown);
 
 				Absences absences = null;
 
@@ -1033,7 +1033,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 			// Find other absences after start and ever ending, where checked reason is OR in validation..
 
-			if (maxOtherEvents >= 0 && periodLength > 0 && periodType != AbsenceValidationPeriodType.NotSet &&
+			if (maxOtherEvents >= 0 && periodLength > 0 && periodType != AbsenceValidationPeriodType.Unknown &&
 				 validFrequencyKeys.Length > 0)
 			{
 				System.DateTime rawEarliestFind = System.DateTime.MaxValue;

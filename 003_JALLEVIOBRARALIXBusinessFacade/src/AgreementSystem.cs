@@ -5,7 +5,7 @@ using System.Data;
 using System.Text;
 
 using JALLEVIO.BRARALIX.Common;
-using JALLEVIO.BRARALIX.Common.Configuration;
+using static JALLEVIO.BRARALIX.Common.Configuration;
 using JALLEVIO.BRARALIX.Common.Data;
 using JALLEVIO.BRARALIX.DataAccess;
 
@@ -808,23 +808,23 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
             {
                 // When searching by employee only, any existing row for the employee is enough and
                 // no department row is added.
-                workPlan.DefaultView.Sort = Plan.COL_EMPLOYEE_ID;
+                workPlan.DefaultView.Sort = Plan.EMPLOYEE_ID_FIELD;
                 planRows = workPlan.DefaultView.FindRows(employee.EmployeeID);
             }
             else
             {
-                workPlan.DefaultView.Sort = Plan.COL_DEP_ID + ", " + Plan.COL_EMPLOYEE_ID;
+                workPlan.DefaultView.Sort = Plan.DEP_ID_FIELD + ", " + Plan.EMPLOYEE_ID_FIELD;
                 planRows = workPlan.DefaultView.FindRows(new object[] { departmentID, employee.EmployeeID });
             }
 
             if (planRows.Length == 0)
             {
                 DataRow newPlanRow = workPlan.NewRow();
-                newPlanRow[Plan.COL_DEP_ID] = departmentID;
+                newPlanRow[Plan.DEP_ID_FIELD] = departmentID;
                 Plan.FillWithEmployeeData(ref newPlanRow, employee);
                 // Rows created here are marked as coming from an agreement, which tells them apart
                 // from stored plan rows.
-                newPlanRow[Plan.COL_FROM_AGREEMENT] = true;
+                newPlanRow[Plan.FROM_AGREEMENT_FIELD] = true;
                 workPlan.Rows.Add(newPlanRow);
                 return newPlanRow;
             }
@@ -922,11 +922,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                             if (weekCount > 1)
                             {
                                 string weekNrName = Resources.GetStringFormat("WeekNr", weekNr);
-                                weekValidationErrors.Add(weekNr, String.Format("   {0}:\n{1}", weekNrName, CommonFunctions.BuildMessage(thisWeekErrors, "      *")));
+                                weekValidationErrors.Add(weekNr, String.Format("   {0}:\n{1}", weekNrName, CommonFunctions.BuildMessage(thisWeekErrors, "      *", null)));
                             }
                             else
                             {
-                                weekValidationErrors.Add(weekNr, CommonFunctions.BuildMessage(thisWeekErrors, "   *"));
+                                weekValidationErrors.Add(weekNr, CommonFunctions.BuildMessage(thisWeekErrors, "   *", null));
                             }
                         }
 
@@ -949,7 +949,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
                         if (commonErrors.Count > 0)
                         {
-                            errorToDisplay.AppendLine(CommonFunctions.BuildMessage(commonErrors, "   *"));
+                            errorToDisplay.AppendLine(CommonFunctions.BuildMessage(commonErrors, "   *", null));
                         }
 
                         allErrorMessages.Add(errorToDisplay.ToString());
@@ -987,7 +987,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
             bool isError = false;            
             DataRow row;
 
-            if (rules.FindRow(ruleEditionID, ValidRuleTypes.WeekMax, out row))
+            if (rules.FindRow(ruleEditionID, ValidRuleTypes.WEEK_MAX, out row))
             {
                 double normalHours;
                 double overtimeHours;
@@ -1010,7 +1010,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
             bool isError = false;
 
             DataRow row;
-            if (rules.FindRow(ruleEditionID, ValidRuleTypes.WeekMax, out row))
+            if (rules.FindRow(ruleEditionID, ValidRuleTypes.WEEK_MAX, out row))
             {
                 double normalHours;
                 double overtimeHours;
@@ -1039,7 +1039,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
             bool isError = false;            
             DataRow row;
 
-            if (rules.FindRow(ruleEditionID, ValidRuleTypes.WeekRestMin, out row))
+            if (rules.FindRow(ruleEditionID, ValidRuleTypes.WEEK_REST_MIN, out row))
             {
                 double requiredValue = ValidRuleDefs.GetParameterValue(row);
                 // The week's longest rest gap must reach the required minimum. One long gap is
@@ -1088,7 +1088,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                 if (actualValue != -1)
                 {
                     DataRow row;
-                    if (rules.FindRow(ruleEditionID, ValidRuleTypes.BreakMin, out row))
+                    if (rules.FindRow(ruleEditionID, ValidRuleTypes.BREAK_MIN, out row))
                     {
                         double requiredValue = ValidRuleDefs.GetParameterValue(row);
                         if (actualValue < requiredValue)
@@ -1098,7 +1098,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                         }
                     }
 
-                    if (rules.FindRow(ruleEditionID, ValidRuleTypes.BreakMax, out row))
+                    if (rules.FindRow(ruleEditionID, ValidRuleTypes.BREAK_MAX, out row))
                     {
                         double max = ValidRuleDefs.GetParameterValue(row);
                         if (actualValue > max)
@@ -1122,7 +1122,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                 string dayOfWeekName = CommonFunctions.GetWeekDayName(dayOfWeek, true);
 
                 DataRow row;
-                if (rules.FindRow(ruleEditionID, ValidRuleTypes.DayRestWeekMin, out row))
+                if (rules.FindRow(ruleEditionID, ValidRuleTypes.DAY_REST_MIN, out row))
                 {
                     double requiredValue = ValidRuleDefs.GetParameterValue(row);
 
@@ -1165,8 +1165,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
             {
                 foreach (DataRow row in planRows)
                 {
-                    string countryCode = (string)row[Plan.COL_COUNTRY_CODE];
-                    int departmentID = (int)row[Plan.COL_DEP_ID];
+                    string countryCode = (string)row[Plan.COUNTRY_CODE_FIELD];
+                    int departmentID = (int)row[Plan.DEP_ID_FIELD];
 
                     for (DateTime planDate = plan.StartDate; planDate <= plan.EndDate; planDate = planDate.AddDays(1))
                     {

@@ -49,7 +49,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// temporary to saved TYPE_IDs.
 			Hashtable inserted_rows, updated_rows, deleted_rows;
 			DataHelper.GetChangedRowTables(
-				budgetTypes, Schema.BudgetTypes.TYPE_ID,
+				budgetTypes, BudgetTypes.TYPE_ID_FIELD,
 				out inserted_rows, out updated_rows, out deleted_rows);
 
 
@@ -57,7 +57,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			typeData.UpdateBudgetTypes(budgetTypes, transaction);
 			
 			// reflect changes to translation table
-			translations.UpdateValueIDs(TranslationTypes.BUDGET_TYPE, inserted_rows, Schema.BudgetTypes.TYPE_ID);
+			translations.UpdateValueIDs(TranslationTypes.BUDGET, inserted_rows, BudgetTypes.TYPE_ID_FIELD);
 		
 			// This log entry is written before the caller commits, so it stays even if the caller
 			// later rolls back.
@@ -131,7 +131,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			budgetUnderDepSum.FillSortFieldByCommonCurrency(commonCurrency);
 			// Sort results
 			dataView.Sort = string.Format("{0},{1},{2},{3}", 
-				Schema.Budget.DEP_ID, Schema.Budget.DATE, "TYPE_ID", Schema.Budget.SORT_FIELD);
+				Budget.DEP_ID_FIELD, Budget.DATE_FIELD, "TYPE_ID", Budget.SORT_FIELD);
 
 			// The -1 and DateTime.MinValue starting values make the first row always start a new
 			// group.
@@ -144,10 +144,10 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			foreach (DataRowView rowView in dataView)
 			{
 				DataRow currentRow = rowView.Row;
-				int currentDepID = (int)currentRow[Schema.Budget.DEP_ID];
-				DateTime currentDate = (DateTime)currentRow[Schema.Budget.DATE];
+				int currentDepID = (int)currentRow[Budget.DEP_ID_FIELD];
+				DateTime currentDate = (DateTime)currentRow[Budget.DATE_FIELD];
 				int currentTypeID = (int)currentRow["TYPE_ID"];
-				string currentCurrency = DataHelper.ToString(currentRow[Schema.Countries.CURRENCY_NAME]);
+				string currentCurrency = DataHelper.ToString(currentRow[Countries.CURRENCY_NAME_FIELD]);
 				
 				// A new group starts whenever department, date or type changes; its first row
 				// takes every later value in a different currency.
@@ -161,14 +161,14 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				}
 				else if (lastCurrency != currentCurrency)
 				{
-					decimal currentValue = (decimal)currentRow[Schema.Budget.VALUE];
+					decimal currentValue = (decimal)currentRow[Budget.VALUE_FIELD];
 					string countryCode = CommonFunctions.GetCountryCodeFromCurrency(currentCurrency, countries);
 					
 					// convert value to last currency
 					double convertedValue = CommonFunctions.ConvertMoney(countryCode, (double)currentValue, lastCurrency, countries);
 					// Value passes through double for the conversion, so the sum can lose decimal
 					// precision.
-					lastRow[Schema.Budget.VALUE] = (decimal)lastRow[Schema.Budget.VALUE] + (decimal)convertedValue;	// Join rows
+					lastRow[Budget.VALUE_FIELD] = (decimal)lastRow[Budget.VALUE_FIELD] + (decimal)convertedValue;	// Join rows
 					// Delete only marks the row; the view skips deleted rows, and since the data
 					// is not saved from here the mark only hides the row.
 					currentRow.Delete();	// hide row (will be handled by presentation layer)
@@ -189,7 +189,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// Fill sort field with not common rows with a low number
 			budgetRealSaleUnderDepSum.FillSortFieldByCommonCurrency(commonCurrency);
 			// Sort results
-			dataView.Sort = string.Format("{0},{1},{2}", Schema.Budget.DEP_ID, Schema.Budget.DATE, Schema.Budget.SORT_FIELD);
+			dataView.Sort = string.Format("{0},{1},{2}", Budget.DEP_ID_FIELD, Budget.DATE_FIELD, Budget.SORT_FIELD);
 
 			DataRow lastRow = null;
 			int lastDepID = -1;
@@ -199,9 +199,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			foreach (DataRowView rowView in dataView)
 			{
 				DataRow currentRow = rowView.Row;
-				int currentDepID = (int)currentRow[Schema.Budget.DEP_ID];
-				DateTime currentDate = (DateTime)currentRow[Schema.Budget.DATE];
-				string currentCurrency = DataHelper.ToString(currentRow[Schema.Countries.CURRENCY_NAME]);
+				int currentDepID = (int)currentRow[Budget.DEP_ID_FIELD];
+				DateTime currentDate = (DateTime)currentRow[Budget.DATE_FIELD];
+				string currentCurrency = DataHelper.ToString(currentRow[Countries.CURRENCY_NAME_FIELD]);
 				
 				// A new group starts on a change of department or date.
 				if (currentDepID != lastDepID || lastDate != currentDate)
@@ -213,12 +213,12 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				}
 				else if (lastCurrency != currentCurrency)
 				{
-					decimal currentValue = (decimal)currentRow[Schema.BudgetRealSale.VALUE];
+					decimal currentValue = (decimal)currentRow[BudgetRealSale.VALUE_FIELD];
 					string countryCode = CommonFunctions.GetCountryCodeFromCurrency(currentCurrency, countries);
 					
 					// convert value to last currency
 					double convertedValue = CommonFunctions.ConvertMoney(countryCode, (double)currentValue, lastCurrency, countries);
-					lastRow[Schema.BudgetRealSale.VALUE] = (decimal)lastRow[Schema.BudgetRealSale.VALUE] + (decimal)convertedValue;	// Join rows
+					lastRow[BudgetRealSale.VALUE_FIELD] = (decimal)lastRow[BudgetRealSale.VALUE_FIELD] + (decimal)convertedValue;	// Join rows
 					// The row is only marked deleted; later GetChanges calls on this table will
 					// report it.
 					currentRow.Delete();	// hide row (will be handled by presentation layer)
@@ -377,7 +377,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 				transaction.Commit();
 				// The log is written only after a successful commit.
-				LogSystem.AddToMemLog("Budget", LogActionType.Edit, 
+				LogSystem.AddToMemLog("Budget", LogActionType.Updated, 
 					"Departments", departmentID);
 			}
 			catch (Exception ex) 
@@ -424,12 +424,12 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 						// version would throw.
 						if (row.RowState == DataRowState.Deleted)
 						{
-							date = (DateTime)row[Schema.Budget.DATE, DataRowVersion.Original];
+							date = (DateTime)row[Budget.DATE_FIELD, DataRowVersion.Original];
 							typeID = (int)row["TYPE_ID", DataRowVersion.Original];
 						}
 						else
 						{
-							date = (DateTime)row[Schema.Budget.DATE];
+							date = (DateTime)row[Budget.DATE_FIELD];
 							typeID = (int)row["TYPE_ID"];
 						}
 
@@ -439,9 +439,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 						if (row.RowState != DataRowState.Deleted)
 						{
-							decimal value = (decimal)row[Schema.Budget.VALUE];
+							decimal value = (decimal)row[Budget.VALUE_FIELD];
 							// The currency name is passed on as countryCode to the insert.
-							string countryCode = DataHelper.ToString(row[Schema.Countries.CURRENCY_NAME]);
+							string countryCode = DataHelper.ToString(row[Countries.CURRENCY_NAME_FIELD]);
 
 							data.InsertBudget(departmentID, date, typeID, value, countryCode, transaction);
 						}
@@ -456,11 +456,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 						DateTime date;
 						if (row.RowState == DataRowState.Deleted)
 						{
-							date = (DateTime)row[Schema.Budget.DATE, DataRowVersion.Original];
+							date = (DateTime)row[Budget.DATE_FIELD, DataRowVersion.Original];
 						}							
 						else
 						{
-							date = (DateTime)row[Schema.Budget.DATE];
+							date = (DateTime)row[Budget.DATE_FIELD];
 						}
 
 						// Real sales are replaced per department and day, with no type.
@@ -468,8 +468,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 						if (row.RowState != DataRowState.Deleted)
 						{
-							decimal value = (decimal)row[Schema.Budget.VALUE];
-							string countryCode = DataHelper.ToString(row[Schema.Countries.CURRENCY_NAME]);
+							decimal value = (decimal)row[Budget.VALUE_FIELD];
+							string countryCode = DataHelper.ToString(row[Countries.CURRENCY_NAME_FIELD]);
 
 							realSaleData.InsertBudgetRealSale(departmentID, date, value, countryCode, transaction);
 						}
@@ -477,7 +477,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				}
 
 				transaction.Commit();
-				LogSystem.AddToMemLog("Budget", LogActionType.Edit, 
+				LogSystem.AddToMemLog("Budget", LogActionType.Updated, 
 					"Departments", departmentID);
 
 				// AcceptChanges runs only after commit, so on failure the rows keep their states
@@ -527,9 +527,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					// matching row.
 					budgetRealSale.FindDateRow(date, out row);
 
-					int changedDepartmentID = (int)row[Schema.BudgetRealSale.DEP_ID];
-					decimal changedValue = (decimal)row[Schema.BudgetRealSale.VALUE];
-					string changedCurrencyName = DataHelper.ToString(row[Schema.Countries.CURRENCY_NAME]);
+					int changedDepartmentID = (int)row[BudgetRealSale.DEP_ID_FIELD];
+					decimal changedValue = (decimal)row[BudgetRealSale.VALUE_FIELD];
+					string changedCurrencyName = DataHelper.ToString(row[Countries.CURRENCY_NAME_FIELD]);
 
 					// add to rows that will be contained to budget for company
 					budgetRealSaleChanges.AddNewRow(changedDepartmentID, date, changedValue, changedCurrencyName);
@@ -544,9 +544,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 					// Budget rows are read through BudgetRealSale column names, so both tables
 					// must use the same column names.
-					int changedDepartmentID = (int)row[Schema.BudgetRealSale.DEP_ID];
-					decimal changedValue = (decimal)row[Schema.BudgetRealSale.VALUE];
-					string changedCurrencyName = DataHelper.ToString(row[Schema.Countries.CURRENCY_NAME]);
+					int changedDepartmentID = (int)row[BudgetRealSale.DEP_ID_FIELD];
+					decimal changedValue = (decimal)row[BudgetRealSale.VALUE_FIELD];
+					string changedCurrencyName = DataHelper.ToString(row[Countries.CURRENCY_NAME_FIELD]);
 
 					// add to rows that will be contained to budget for company
 					budgetChanges.AddNewRow(changedDepartmentID, date, typeID, changedValue, changedCurrencyName);

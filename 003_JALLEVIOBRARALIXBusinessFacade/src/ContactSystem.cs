@@ -55,7 +55,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			contactTypeData.UpdateContactTypes(contactTypes, transaction);
 			// Translations are re-keyed only from the updated rows captured above, within the
 			// caller's transaction context.
-			translations.UpdateValueIDs(TranslationTypes.CONTACT_TYPE_TRANSLATION, 
+			translations.UpdateValueIDs(TranslationTypes.CONTACT, 
 				updatedRows, "TYPE_ID");
 
 			LogSystem.AddAsChangesToMemLog("Contact types", updatedRows, 

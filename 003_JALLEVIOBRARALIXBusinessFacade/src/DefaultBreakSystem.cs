@@ -76,18 +76,18 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// Changed-row tables are read before saving, because the save resets row states
 				// and the insert map is needed after it.
 				DataHelper.GetChangedRowTables(
-					defaultBreakSets, Schema.DefaultBreakSets.SET_ID, out inserted_sets_rows, out updated_sets_rows, out deleted_sets_rows);
+					defaultBreakSets, DefaultBreakSets.SET_ID_FIELD, out inserted_sets_rows, out updated_sets_rows, out deleted_sets_rows);
 				Hashtable inserted_editions_rows, updated_editions_rows, deleted_editions_rows;
 				DataHelper.GetChangedRowTables(
-					defaultBreakSetEditions, Schema.DefaultBreakSetEditions.EDITION_ID, out inserted_editions_rows, out updated_editions_rows, out deleted_editions_rows);
+					defaultBreakSetEditions, DefaultBreakSetEditions.EDITION_ID_FIELD, out inserted_editions_rows, out updated_editions_rows, out deleted_editions_rows);
 				
 				// Delete/edit rows from child table
 				DataHelper.UpdateChangedRowsFromSubTable(
-					defaultBreakSetEditions, defaultBreakDefs, Schema.DefaultBreakSetEditions.EDITION_ID, inserted_editions_rows, ref updated_editions_rows, deleted_editions_rows);
+					defaultBreakSetEditions, defaultBreakDefs, DefaultBreakSetEditions.EDITION_ID_FIELD, inserted_editions_rows, ref updated_editions_rows, deleted_editions_rows);
 
 				// Delete/edit rows from child table
 				DataHelper.UpdateChangedRowsFromSubTable(
-					defaultBreakSets, defaultBreakSetEditions, Schema.DefaultBreakSets.SET_ID, inserted_sets_rows, ref updated_sets_rows, deleted_sets_rows);
+					defaultBreakSets, defaultBreakSetEditions, DefaultBreakSets.SET_ID_FIELD, inserted_sets_rows, ref updated_sets_rows, deleted_sets_rows);
 	
 				// Update set rows
 				

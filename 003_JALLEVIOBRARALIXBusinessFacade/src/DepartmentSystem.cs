@@ -4,7 +4,6 @@ using JALLEVIO.BRARALIX.Common.Data;
 using System.Data.SqlClient;
 using System.Collections;
 using System.Data;
-using JALLEVIO.BRARALIX.Common.Filters;
 using JALLEVIO.BRARALIX.Common;
 
 namespace JALLEVIO.BRARALIX.BusinessFacade
@@ -59,7 +58,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			data.UpdateDepartment(isInsert, ref departmentRow, trans);
 
 			// vlozi se rovnou do mem logu
-			LogSystem.AddToMemLog("Department", isInsert ? LogActionType.Insert : LogActionType.Update, 
+			LogSystem.AddToMemLog("Department", isInsert ? LogActionType.Added : LogActionType.Updated, 
 				"Departments", (int) departmentRow["DEP_ID"]);
 		}
 
@@ -69,7 +68,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			data.RenameDepartment(departmentRow);
 
 			// vlozi se rovnou do mem logu
-			LogSystem.AddToMemLog("Department", LogActionType.Update, "Departments", 
+			LogSystem.AddToMemLog("Department", LogActionType.Updated, "Departments", 
 				(int) departmentRow["DEP_ID"]);
 		}
 
@@ -79,7 +78,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			data.RenameDepartment(depID, departmentName, departmentFullName, departmentExportID, municipalityID);
 
 			// vlozi se rovnou do mem logu
-			LogSystem.AddToMemLog("Department", LogActionType.Update, "Departments", depID); 
+			LogSystem.AddToMemLog("Department", LogActionType.Updated, "Departments", depID); 
 		}
 
 
@@ -210,7 +209,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			roleData.UpdateDepRoles(depRoles);
 
 			// Translations are re-keyed after the save, so they follow new role IDs.
-			translations.UpdateValueIDs(TranslationTypes.DepRoles, changedRows, "ROLE_ID");
+			translations.UpdateValueIDs(TranslationTypes.DEP_ROLE, changedRows, "ROLE_ID");
 
 			// log zmen
 			LogSystem.AddAsChangesToMemLog("Dep roles", changedRows, deletedRows, addedRows);
@@ -228,7 +227,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 			// log zmen
 			if (logChanges)
-				LogSystem.AddToMemLog("Dep role defs", LogActionType.Change, "Departments", depRoleDefs.DepartmentID);
+				LogSystem.AddToMemLog("Dep role defs", LogActionType.Changed, "Departments", depRoleDefs.DepartmentID);
 		}
  
 		public DepRoles GetDepRoles(string countryCode) 

@@ -6,9 +6,7 @@ using System.Drawing;
 using System.Text;
 
 using JALLEVIO.BRARALIX.Common;
-using JALLEVIO.BRARALIX.Common.Auth;
 using JALLEVIO.BRARALIX.Common.Data;
-using JALLEVIO.BRARALIX.Common.Log;
 
 using JALLEVIO.BRARALIX.DataAccess;
 
@@ -438,11 +436,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				{
 					type = typeof(int);
 				}
-				else if(c == ContactListFields.BirthDate.ToString() || c == ContactListFields.StartDate.ToString() || c == ContactListFields.EndDate.ToString())
+				else if(c == ContactListFields.BirthDate.ToString() || c == ContactListFields.Employment_Date.ToString() || c == ContactListFields.Employment_EndDate.ToString())
 				{
 					type = typeof(DateTime);
 				}
-				else if(c == ContactListFields.HourlyPayment.ToString()	|| c == ContactListFields.MonthlyPayment.ToString() || c == ContactListFields.MonthlyHours.ToString())
+				else if(c == ContactListFields.HourlySal.ToString()	|| c == ContactListFields.MonthlySal.ToString() || c == ContactListFields.HoursPerMonth.ToString())
 				{
 					type = typeof(decimal);
 				}
@@ -481,7 +479,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			{
 				return employee["FIRST_NAME"];
 			}
-			else if(field == ContactListFields.Name)
+			else if(field == ContactListFields.LastName)
 			{
 				return employee["LAST_NAME"];
 			}
@@ -498,15 +496,15 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					return Int32.Parse((string)employee["CARD_ID"]);
 				}
 			}
-			else if(field == ContactListFields.StartDate)
+			else if(field == ContactListFields.Employment_Date)
 			{
 				return employee["START_DATE"];
 			}
-			else if(field == ContactListFields.EndDate)
+			else if(field == ContactListFields.Employment_EndDate)
 			{
 				return employee["END_DATE"];
 			}
-			else if(field == ContactListFields.Age)
+			else if(field == ContactListFields.AgeNextBirthday)
 			{
 				if(employee["BIRTH_DATE"] != DBNull.Value)
 				{
@@ -521,7 +519,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					return DBNull.Value;
 				}
 			}
-			else if(field == ContactListFields.Employed)
+			else if(field == ContactListFields.YearsWorkedNextYear)
 			{
 				if(employee["START_DATE"] != DBNull.Value)
 				{
@@ -545,11 +543,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			{
 				return employee["SALARY_NR"];
 			}
-			else if(field == ContactListFields.DepartmentName)
+			else if(field == ContactListFields.Department)
 			{
 				return departmentName;
 			}
-			else if(field == ContactListFields.EmailAddress)
+			else if(field == ContactListFields.Email)
 			{
 				// contacts is only loaded when the fields include a contact field, so this branch
 				// needs that check to have been true.
@@ -564,7 +562,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				int positionType;
 				return Employees.GetEmployeePosition(employee, positions, out positionType);
 			}
-			else if(field == ContactListFields.HourlyPayment)
+			else if(field == ContactListFields.HourlySal)
 			{
 				if(salaryRow != null)
 				{
@@ -578,7 +576,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					return DBNull.Value;
 				}
 			}
-			else if(field == ContactListFields.MonthlyPayment)
+			else if(field == ContactListFields.MonthlySal)
 			{
 				if(salaryRow != null)
 				{
@@ -590,7 +588,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					return DBNull.Value;
 				}
 			}
-			else if(field == ContactListFields.MonthlyHours)
+			else if(field == ContactListFields.HoursPerMonth)
 			{
 				if(salaryRow != null)
 				{

@@ -3,7 +3,6 @@ using JALLEVIO.BRARALIX.DataAccess;
 using JALLEVIO.BRARALIX.Common.Data;
 using System.Data.SqlClient;
 using JALLEVIO.BRARALIX.Common;
-using JALLEVIO.BRARALIX.Common.Filters;
 
 namespace JALLEVIO.BRARALIX.BusinessFacade
 {
@@ -36,7 +35,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 			// Translations are re-keyed from changedRows after the save, so they follow any IDs
 			// the database assigned to new rows.
-			translations.UpdateValueIDs(TranslationTypes.Experience, changedRows, "ID");
+			translations.UpdateValueIDs(TranslationTypes.EXPERIENCE, changedRows, "ID");
 
 			LogSystem.AddAsChangesToMemLog("Experience", changedRows, deletedRows, addedRows);
 		}

@@ -104,11 +104,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// The log is written only after a successful commit. A departmentID of -1 means
 				// the export was made per employee rather than per department.
 				if(departmentID != -1)
-					LogSystem.AddToMemLog("Results", LogActionType.ExportData, "Departments", departmentID);
+					LogSystem.AddToMemLog("Results", LogActionType.Exported, "Departments", departmentID);
 				else
 				{
 					Hashtable ids = results.GetEmployeeRowTable();
-					LogSystem.AddToMemLog("Results", LogActionType.ExportData, "Employees", ids);
+					LogSystem.AddToMemLog("Results", LogActionType.Exported, "Employees", ids);
 				}
 
   			}
@@ -236,11 +236,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// Employees are logged one by one only for an employee-based unlock. A department
 				// unlock writes a single entry.
 				if(departmentID == -1)
-					LogSystem.AddToMemLog("Results", LogActionType.ExportLockOff, "Employees", employeeRecord.EmployeeID);
+					LogSystem.AddToMemLog("Results", LogActionType.Unlocked, "Employees", employeeRecord.EmployeeID);
 			}
 
 			if(departmentID != -1)
-				LogSystem.AddToMemLog("Results", LogActionType.ExportLockOff, "Departments", departmentID);
+				LogSystem.AddToMemLog("Results", LogActionType.Unlocked, "Departments", departmentID);
 
 			if(employeeIDList.Length > 0)
 			{
@@ -489,18 +489,18 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// to select this layout.
 				this.totalSumFiles.Rows.Add ( new object[] { -1, "Total sum" } ); 
 
-				this.totalSumFileDetails.AddNewFieldRow(true, -1, ExportFileDetailFields.EmployeeName);
+				this.totalSumFileDetails.AddNewFieldRow(true, -1, ExportFileDetailFields.EMPLOYEE_NAME);
                 this.totalSumFileDetails.AddNewConstantRow(true, -1, ", ");
-				this.totalSumFileDetails.AddNewFieldRow(true, -1, ExportFileDetailFields.DepartmentName);
+				this.totalSumFileDetails.AddNewFieldRow(true, -1, ExportFileDetailFields.DEP_NAME);
                 this.totalSumFileDetails.AddNewConstantRow(true, -1, ":");
 
 				this.totalSumFileDetails.AddNewConstantRow(false, -1, " ", 10);
-				this.totalSumFileDetails.AddNewFieldRow(false, -1, ExportFileDetailFields.AccountDesc);
+				this.totalSumFileDetails.AddNewFieldRow(false, -1, ExportFileDetailFields.ACCOUNT_DESC);
 				this.totalSumFileDetails.AddNewConstantRow(false, -1, " [");
-				this.totalSumFileDetails.AddNewFieldRow(false, -1, ExportFileDetailFields.SumHours, "0.00");
+				this.totalSumFileDetails.AddNewFieldRow(false, -1, ExportFileDetailFields.HOURS_TOTAL, "0.00");
                 this.totalSumFileDetails.AddNewConstantRow(false, -1, " hours]");
                 this.totalSumFileDetails.AddNewConstantRow(false, -1, " = ");
-				this.totalSumFileDetails.AddNewFieldRow(false, -1, ExportFileDetailFields.SumPay, "0.00");
+				this.totalSumFileDetails.AddNewFieldRow(false, -1, ExportFileDetailFields.SUM_TOTAL, "0.00");
 			}
 
             totalSumFiles = this.totalSumFiles;
@@ -580,7 +580,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 				object fieldValue;
 
-                if(ExportFileDetails.GetDetailType(exportFileDetailRow) == ExportFileDetailTypes.Constant)
+                if(ExportFileDetails.GetDetailType(exportFileDetailRow) == ExportFileDetailTypes.CONST)
                 {
                     fieldValue = DataHelper.ToString(exportFileDetailRow["PARAMETER"]);
                 }
@@ -634,7 +634,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
                 object fieldValue;
 
-                if(ExportFileDetails.GetDetailType(exportFileDetailRow) == ExportFileDetailTypes.Constant)
+                if(ExportFileDetails.GetDetailType(exportFileDetailRow) == ExportFileDetailTypes.CONST)
                 {
                     fieldValue = DataHelper.ToString(exportFileDetailRow["PARAMETER"]);
                 }
@@ -663,17 +663,17 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			switch(field)
 			{
-				case ExportFileDetailFields.DepartmentExportID: 
+				case ExportFileDetailFields.DEP_ID: 
 					return resultRow["DEP_EXPORT_ID"];
-				case ExportFileDetailFields.DepartmentName: 
+				case ExportFileDetailFields.DEP_NAME: 
 					return resultRow["DEP_NAME"];
-				case ExportFileDetailFields.AccountID: 
+				case ExportFileDetailFields.ACCOUNT_ID: 
 					return resultDetailRow["ACCOUNT_ID"];
-				case ExportFileDetailFields.ExportAccountID: 
+				case ExportFileDetailFields.EXPORT_ACCOUNT_ID: 
 					return DataHelper.ToString(resultDetailRow["EXPORT_ACCOUNT_ID"]);
-				case ExportFileDetailFields.AccountDesc: 
+				case ExportFileDetailFields.ACCOUNT_DESC: 
 					return DataHelper.ToString(resultDetailRow["ACCOUNT_DESC"]);
-				case ExportFileDetailFields.PeriodEndDate:
+				case ExportFileDetailFields.PERIOD:
 					string salaryPeriodStr = (string)resultRow["SALARY_PERIOD"];
 					// SALARY_PERIOD is assumed to end with a 10-character date followed by one
 					// trailing character; the date is cut from 11 characters before the end. For a
@@ -681,42 +681,42 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					// strings throw.
 					string salaryPeriodEndDateStr = salaryPeriodStr.Substring(salaryPeriodStr.Length - 11, 10);
 					return DateTime.Parse(salaryPeriodEndDateStr);
-				case ExportFileDetailFields.ExportRecordDate: 
+				case ExportFileDetailFields.DATE: 
 					return resultRow["DATE"];
-				case ExportFileDetailFields.Hours: 
+				case ExportFileDetailFields.HOURS: 
 					// Minutes are converted to decimal hours, for example 90 minutes gives 1.5. A
 					// null value counts as 0.
 					return DataHelper.ToInt(resultDetailRow["MINUTES"], 0) / 60.0;
-				case ExportFileDetailFields.PayPerHour: 
+				case ExportFileDetailFields.HOURLY_SATS: 
 					return DataHelper.ToDouble(resultDetailRow["PAY_PER_HOUR"], 0);
-				case ExportFileDetailFields.Pay: 
+				case ExportFileDetailFields.SUM: 
 					return DataHelper.ToDouble(resultDetailRow["PAY_SUM"], 0);
-				case ExportFileDetailFields.SumHours: 
+				case ExportFileDetailFields.HOURS_TOTAL: 
 					return getDetailFieldSumHours(resultRow, resultDetailRow, results, resultDetails, ref sumTable);
-				case ExportFileDetailFields.SumPay: 
+				case ExportFileDetailFields.SUM_TOTAL: 
 					return getDetailFieldSumPay(resultRow, resultDetailRow, results, resultDetails, ref sumTable);
-				case ExportFileDetailFields.EmployeeID: 
+				case ExportFileDetailFields.EMPLOYEE_ID: 
 					return resultRow["EMPLOYEE_ID"];
-				case ExportFileDetailFields.EmployeeSalaryNr: 
+				case ExportFileDetailFields.EMPLOYEE_SALARY_NR: 
 					return resultRow["SALARY_NR"];
-				case ExportFileDetailFields.EmployeeName: 
+				case ExportFileDetailFields.EMPLOYEE_NAME: 
 					return resultRow["EMPLOYEE_NAME"];
-				case ExportFileDetailFields.EmployeeAdrStreet: 
+				case ExportFileDetailFields.EMPLOYEE_ADDRESS: 
                     { 
                        DataRow addressRow = getEmployeeAddress((int)resultRow["EMPLOYEE_ID"]);
                        return addressRow != null ? addressRow["STREET"] : null;
                     }
-				case ExportFileDetailFields.EmployeeAdrZip: 
+				case ExportFileDetailFields.EMPLOYEE_POST_NR: 
                     { 
                        DataRow addressRow = getEmployeeAddress((int)resultRow["EMPLOYEE_ID"]); 
                        return addressRow != null ? addressRow["ZIP"] : null;
                     }
-				case ExportFileDetailFields.EmployeeAdrCity: 
+				case ExportFileDetailFields.EMPLOYEE_CITY: 
                     { 
                        DataRow addressRow = getEmployeeAddress((int)resultRow["EMPLOYEE_ID"]);
                        return addressRow != null ? addressRow["CITY"] : null;
                     }
-				case ExportFileDetailFields.EmployeeBankAccount: 
+				case ExportFileDetailFields.EMPLOYEE_BANK_ACCOUNT_NR: 
 					return getEmployeeBankAccount((int)resultRow["EMPLOYEE_ID"]);
 				default: 
 					throw new ApplicationException(string.Format("{0} field not implemented", field.ToString()));

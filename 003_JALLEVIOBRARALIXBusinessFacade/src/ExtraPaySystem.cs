@@ -3,7 +3,6 @@ using System.Collections;
 using System.Data.SqlClient;
 using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
-using JALLEVIO.BRARALIX.Common.Filters;
 using JALLEVIO.BRARALIX.DataAccess;
 
 namespace JALLEVIO.BRARALIX.BusinessFacade

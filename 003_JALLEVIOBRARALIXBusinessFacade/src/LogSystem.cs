@@ -25,15 +25,15 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			if (addedRows != null && addedRows.Count > 0) 
 			{
-				LogSystem.AddToMemLog(objectName, 0, LogActionType.TableRowChange, LogActionType.Add.ToString(), addedRows);
+				LogSystem.AddToMemLog(objectName, 0, LogActionType.Changed, LogActionType.Added.ToString(), addedRows);
 			}
 			if (updatedRows != null && updatedRows.Count > 0) 
 			{
-				LogSystem.AddToMemLog(objectName, 0, LogActionType.TableRowChange, LogActionType.Update.ToString(), updatedRows);
+				LogSystem.AddToMemLog(objectName, 0, LogActionType.Changed, LogActionType.Updated.ToString(), updatedRows);
 			}
 			if (deletedRows != null && deletedRows.Count > 0) 
 			{
-				LogSystem.AddToMemLog(objectName, 0, LogActionType.TableRowChange, LogActionType.Delete.ToString(), deletedRows);
+				LogSystem.AddToMemLog(objectName, 0, LogActionType.Changed, LogActionType.Deleted.ToString(), deletedRows);
 			}
 		}
 
@@ -110,18 +110,18 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 				// An update to an object whose add is still pending is already covered by that add
 				// entry.
-				if (actionType == LogActionType.Update)
+				if (actionType == LogActionType.Updated)
 				{
-					string addKey = CommonFunctions.GetKey(objectID, (int)LogActionType.Add);
+					string addKey = CommonFunctions.GetKey(objectID, (int)LogActionType.Added);
 					if (objectIDAndActions.ContainsKey(addKey))
 					{
 						// Nothing to write
 						return;
 					}
 				} 
-				else if (actionType == LogActionType.Delete) 
+				else if (actionType == LogActionType.Deleted) 
 				{
-					string addKey = CommonFunctions.GetKey(objectID, (int)LogActionType.Add);
+					string addKey = CommonFunctions.GetKey(objectID, (int)LogActionType.Added);
 					// Deleting an object whose add is still pending cancels both, so nothing is
 					// logged for it.
 					if (objectIDAndActions.ContainsKey(addKey))
@@ -131,7 +131,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 						return;
 					}
 
-					string updateKey = CommonFunctions.GetKey(objectID, (int)LogActionType.Update);
+					string updateKey = CommonFunctions.GetKey(objectID, (int)LogActionType.Updated);
 					// A pending update becomes pointless once the object is deleted, so only the
 					// delete is kept.
 					if (objectIDAndActions.ContainsKey(updateKey))

@@ -25,7 +25,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			positionData.UpdatePositions(positions, transaction);
 			// Translations for new positions are re-pointed to the IDs the save assigned to
 			// inserted rows.
-			translations.UpdateValueIDs(TranslationTypes.Position, insertedRows, "ID");
+			translations.UpdateValueIDs(TranslationTypes.POSITION, insertedRows, "ID");
 
 			LogSystem.AddAsChangesToMemLog("Positions", insertedRows, modifiedRows, deletedRows);
 		}

@@ -86,8 +86,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					DateTime time;
 					foreach(DataRow regRow in registrations.Rows)
 					{
-						employeeID = (int)regRow[Registrations.employeeIDCol];
-						time = (DateTime)regRow[Registrations.timeCol];
+						employeeID = (int)regRow[Registrations.EMPLOYEE_ID_FIELD];
+						time = (DateTime)regRow[Registrations.TIME_FIELD];
 
 						if (periods.ContainsKey(employeeID))
 						{
@@ -198,9 +198,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// then add rows for those employees
 			foreach (DataRow regRow in registrations.Rows)
 			{
-				employeeID = (int)regRow[Registrations.employeeIDCol];
-				depID = (int)regRow[Registrations.depIDCol];
-				date = ((DateTime)regRow[Registrations.timeCol]).Date;
+				employeeID = (int)regRow[Registrations.EMPLOYEE_ID_FIELD];
+				depID = (int)regRow[Registrations.DEP_ID_FIELD];
+				date = ((DateTime)regRow[Registrations.TIME_FIELD]).Date;
 				
 				// filter out registrations outside the start date
 				// and end date
@@ -219,14 +219,14 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 					// employee row is missing in the plan, add it
 					DataRow newPlanRow = plan.NewRow();
-					newPlanRow[Plan.depIDCol] = depID;
+					newPlanRow[Plan.DEP_ID_FIELD] = depID;
 					
 					// copy the data from existing employee row
 					Plan.FillWithEmployeeData(ref newPlanRow, planRow);
 
 				
 					// Added rows are marked as not coming from the agreement.
-					newPlanRow[Plan.fromAgreementCol] = false;
+					newPlanRow[Plan.FROM_AGREEMENT_FIELD] = false;
 
 					// A second registration for the same employee and department on another day
 					// finds this added row through FindRow and is not added twice.
@@ -238,9 +238,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// then add rows for those employees
 			foreach (DataRow row in regPlanChanges.Rows)
 			{
-				employeeID = (int)row[RegDetails.employeeIDCol];
-				depID = (int)row[RegDetails.depIDCol];
-				date = ((DateTime)row[RegDetails.regDateCol]).Date;
+				employeeID = (int)row[RegDetails.EMPLOYEE_ID_FIELD];
+				depID = (int)row[RegDetails.DEP_ID_FIELD];
+				date = ((DateTime)row[RegDetails.REG_DATE_FIELD]).Date;
 				
 				// filter out registrations outside the start date
 				// and end date
@@ -257,12 +257,12 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 					// employee row is missing in the plan, add it
 					DataRow newPlanRow = plan.NewRow();
-					newPlanRow[Plan.depIDCol] = depID;
+					newPlanRow[Plan.DEP_ID_FIELD] = depID;
 					
 					// copy the data from existing employee row
 					Plan.FillWithEmployeeData(ref newPlanRow, planRow);
 
-					newPlanRow[Plan.fromAgreementCol] = false;
+					newPlanRow[Plan.FROM_AGREEMENT_FIELD] = false;
 
 					plan.Rows.Add(newPlanRow);
 				}
@@ -277,8 +277,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// go through the rows of the plan
 			foreach(DataRow row in plan.Rows)
 			{
-				employeeID = (int)row[Plan.employeeIDCol];
-				depID = (int)row[Plan.depIDCol];
+				employeeID = (int)row[Plan.EMPLOYEE_ID_FIELD];
+				depID = (int)row[Plan.DEP_ID_FIELD];
 
 				// for each day of the plan search and fill in the corresponding registrations
 				for(DateTime date = plan.StartDate; date <= plan.EndDate; date = date.AddDays(1))
@@ -314,8 +314,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// go through the rows of the plan
 			foreach(DataRow row in plan.Rows)
 			{
-				employeeID = (int)row[Plan.employeeIDCol];
-				depID = (int)row[Plan.depIDCol];
+				employeeID = (int)row[Plan.EMPLOYEE_ID_FIELD];
+				depID = (int)row[Plan.DEP_ID_FIELD];
 
 				// Both plans are expected to hold a row for every row of the target plan;
 				// FindRow's result is ignored, so a missing row is only noticed when its cell is
@@ -518,8 +518,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				for(DateTime date = plan.StartDate; date <= plan.EndDate; date = date.AddDays(1))
 				{
 					string colName = date.ToString("yyyy-MM-dd");
-					int employeeID = (int)row[Plan.employeeIDCol];
-					int depID = (int)row[Plan.depIDCol];
+					int employeeID = (int)row[Plan.EMPLOYEE_ID_FIELD];
+					int depID = (int)row[Plan.DEP_ID_FIELD];
 					
 					DataRow regRow;
 					// A null value means no manual edit exists for this cell and the registered
@@ -530,7 +530,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					{
 						if (editedCells != null)
 						{
-							int planID = (int)row[Plan.planIDCol];
+							int planID = (int)row[Plan.PLAN_ID_FIELD];
 							string key = CommonFunctions.GetKey(planID, colName);
 							// The key is the plan ID and date, and the edit row is stored with it;
 							// a second plan row with the same plan ID and date would make Add
@@ -562,7 +562,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				if (wrongRegistrations)
 				{
 					issueList.Add(new TimeIssue(Resources.GetString("WrongRegistrations"),
-						IssueType.Error, isOverFlexTime, isApproved));
+						IssueType.WrongData, isOverFlexTime, isApproved));
 				}
 
 				// No registrations against a nonzero plan ends the check early, so no length, time
@@ -570,7 +570,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				if (isZeroReg && !isZeroPlan && regTSCol.TimeStrings.Count == 0)
 				{
 					issueList.Add(new TimeIssue(Resources.GetString("NoRegistrations"),
-						IssueType.OtherIssue, isOverFlexTime, isApproved));
+						IssueType.NoData, isOverFlexTime, isApproved));
 
 					return issueList;
 				}
@@ -593,14 +593,14 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				if(regLength > plannedLength)
 				{
 					issueList.Add(new TimeIssue(Resources.GetString("MoreThenPlanned") 
-						+ diffLengthStr, IssueType.Length, 
+						+ diffLengthStr, IssueType.Time, 
 						diffLength, isOverFlexTime, isApproved));
 				}
 				// less time is spended than planned
 				else if(regLength < plannedLength)
 				{
 					issueList.Add(new TimeIssue(Resources.GetString("LessThenPlanned") 
-						+ diffLengthStr, IssueType.Length, 
+						+ diffLengthStr, IssueType.Time, 
 						diffLength, isOverFlexTime, isApproved));
 				}
 
@@ -626,14 +626,14 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					if(regMinStartTime < plannedMinStartTime)
 					{
 						issueList.Add(new TimeIssue(Resources.GetString("EarlyArrival") 
-							+ diffMinStartTimeStr, IssueType.Time, 
+							+ diffMinStartTimeStr, IssueType.Arrival, 
 							diffMinStartTime, isOverFlexTime, isApproved));
 					}
 					// arrives later than planned
 					else if(regMinStartTime > plannedMinStartTime)
 					{
 						issueList.Add(new TimeIssue(Resources.GetString("LateArrival") 
-							+ diffMinStartTimeStr, IssueType.Time, 
+							+ diffMinStartTimeStr, IssueType.Arrival, 
 							diffMinStartTime, isOverFlexTime, isApproved));
 					}
 				}
@@ -660,14 +660,14 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					if(regMaxEndTime < plannedMaxEndTime)
 					{
 						issueList.Add(new TimeIssue(Resources.GetString("EarlyDeparture") 
-							+ diffEndTimeStr, IssueType.OtherTime, 
+							+ diffEndTimeStr, IssueType.Departure, 
 							diffEndTime, isOverFlexTime, isApproved));
 					}
 					// departes later than planned
 					else if(regMaxEndTime > plannedMaxEndTime)
 					{
 						issueList.Add(new TimeIssue(Resources.GetString("LateDeparture") 
-							+ diffEndTimeStr, IssueType.OtherTime, 
+							+ diffEndTimeStr, IssueType.Departure, 
 							diffEndTime, isOverFlexTime, isApproved));
 					}
 				}
@@ -731,7 +731,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			else
 			{
 				issueList.Add(new TimeIssue(Resources.GetString("WrongValue"),
-					IssueType.Error, isOverFlexTime, isApproved));
+					IssueType.WrongData, isOverFlexTime, isApproved));
 			}
 
 			return issueList;

@@ -8,7 +8,7 @@ using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
 using JALLEVIO.BRARALIX.BusinessRules;
 using JALLEVIO.BRARALIX.Common.Reports;
-using JALLEVIO.BRARALIX.Common.Configuration;
+using static JALLEVIO.BRARALIX.Common.Configuration;
 using System.Globalization;
 
 namespace JALLEVIO.BRARALIX.BusinessFacade
@@ -245,25 +245,24 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                             // A manual shortage period gets no hours or salary, since those values
                             // are already in the other balance rows. It still gets sort, account
                             // and paid values.
-                            if (payPeriod.Type != PayPeriodTypes.Manual || payPeriod.ManualType != ManualPayPeriodTypes.Shortage) // all needed cost values are already included in other balance rows
+                            if (payPeriod.Type != PayPeriodTypes.Manual || payPeriod.ManualType != ManualPayPeriodTypes.UT) // all needed cost values are already included in other balance rows
                             {
                                 // Build specific regtime hours
                                 //
-                                if (payPeriod.Type == PayPeriodTypes.RegTime)
+                                if (payPeriod.Type == PayPeriodTypes.Normal)
                                 {
                                     costRow["Registered"] = regDaySpec.RegisteredTime.TotalHours;
                                 }
-                                else if (payPeriod.Type == PayPeriodTypes.FlexedHoursForNormal ||
+                                else if (payPeriod.Type == PayPeriodTypes.Absence ||
                                      payPeriod.Type == PayPeriodTypes.Manual || // normal pay includes all time
-                                     (!Options.FullNormalTime && (payPeriod.Type == PayPeriodTypes.Evening || //add only over norm evening and night time
-                                                                  payPeriod.Type == PayPeriodTypes.Night)))
+                                     (!Options.FullNormalTime && payPeriod.Type == PayPeriodTypes.SHIFT)) //add only over norm evening and night time
                                 {
 
                                     costRow["Registered"] = payPeriodLength.TotalHours;
 
                                     // Normal time is calculated from normal time pay periods (not regtime) 
                                     //
-                                    if (payPeriod.Type != PayPeriodTypes.RegTime)
+                                    if (payPeriod.Type != PayPeriodTypes.Normal)
                                     {
                                         totalNormalTimeLength += payPeriodLength;
                                     }
@@ -277,13 +276,13 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                             costRow["Sorting"] = payPeriod.GetSortedKey();
                             costRow["IsExtraPay"] = false;
 
-                            if (payPeriod.Type == PayPeriodTypes.Evening || payPeriod.Type == PayPeriodTypes.Night)
+                            if (payPeriod.Type == PayPeriodTypes.SHIFT)
                             {
                                 totalWorkTimeLength += payPeriodLength;
                             }
 
                             string salaryAccount = null;
-                            if (payPeriod.Type == PayPeriodTypes.FlexedHoursForNormal)
+                            if (payPeriod.Type == PayPeriodTypes.Absence)
                             {
                                 StringBuilder accountsBld = new StringBuilder();
                                 Hashtable accountIds = new Hashtable();
@@ -339,7 +338,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
                             // Only on first breakdown row!
                             //
-                            if (payPeriod.Type == PayPeriodTypes.RegTime)
+                            if (payPeriod.Type == PayPeriodTypes.Normal)
                             {
                                 costRow["Agreed"] = regDaySpec.AgreedTime.TotalHours;
                                 costRow["Planned"] = regDaySpec.PlannedTime.TotalHours;
@@ -351,7 +350,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                             }
                             // Set timebank value on first breakdown row only!
                             //
-                            else if (payPeriod.Type != PayPeriodTypes.FlexedHoursForNormal && payPeriod.Type != PayPeriodTypes.ProjectsHour)
+                            else if (payPeriod.Type != PayPeriodTypes.Absence && payPeriod.Type != PayPeriodTypes.ProjectsHour)
                             {
                                 double timeBankHours = regDaySpec.ShouldUseTimebank ? payPeriod.CalculateTimeBankHours() : 0;
                                 costRow["Timebank"] = (timeBankHours != 0) ? timeBankHours : DBNull.Value;
@@ -366,7 +365,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
                             // Registration time has no paid row of its own, so it is left out of
                             // the paid total.
-                            if (payPeriod.Type != PayPeriodTypes.RegTime) //reg time is intentionaly not calculated.. because it does not create "Paid Time" row
+                            if (payPeriod.Type != PayPeriodTypes.Normal) //reg time is intentionaly not calculated.. because it does not create "Paid Time" row
                             {
                                 totalPaidTimeLength += paidTimeLength;
                             }
@@ -382,13 +381,13 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                         {
                             DataRow costRow = ((DataTable)table).NewRow();
                             RegReportRegs.CopyData(empRow, ref costRow);
-                            costRow["SalaryType"] = Resources.GetString(PayPeriodTypes.RegTime.ToString());
+                            costRow["SalaryType"] = Resources.GetString(PayPeriodTypes.Normal.ToString());
 
                             costRow["Sorting"] = 0;
                             costRow["IsExtraPay"] = false;
 
                             string salaryAccount = null;
-                            DataRow salAccRow = salaryAccounts.FindAccount(PayPeriodTypes.RegTime.ToString(), -1, regDaySpec.IsHoliday, date);
+                            DataRow salAccRow = salaryAccounts.FindAccount(PayPeriodTypes.Normal.ToString(), -1, regDaySpec.IsHoliday, date);
                             if (salAccRow != null)
                             {
                                 salaryAccount = DataHelper.ToString(salAccRow["EXPORT_ACCOUNT_ID"]);
@@ -465,9 +464,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
             if (regDayPlan != null)
             {
-                // Project departments sort by employee only. The others sort by department first,
+                // Virtual groups sort by employee only. The others sort by department first,
                 // so each employee's block follows department order.
-                if (depType == DepType.Project)
+                if (depType == DepType.Virtual)
                 {
                     ((DataTable)regDayPlan).DefaultView.Sort = string.Format("{0}, {1}",
                         "EMPLOYEE_NAME", "EMPLOYEE_ID");
@@ -650,7 +649,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
                     // Specific Reg Time from balancing
                     //
-                    if (period.Type == PayPeriodTypes.RegTime)
+                    if (period.Type == PayPeriodTypes.Normal)
                     {
                         // Registration-time periods show the registered time of the day rather
                         // than the period's own length.
@@ -660,9 +659,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                     }
                     // Hours are shown only if full normal time is set. Otherwise over-normal hours are shown only.
                     //
-                    else if (period.Type == PayPeriodTypes.FlexedHoursForNormal || period.Type == PayPeriodTypes.Manual ||
+                    else if (period.Type == PayPeriodTypes.Absence || period.Type == PayPeriodTypes.Manual ||
                              !Options.FullNormalTime &&
-                             (period.Type == PayPeriodTypes.Evening || period.Type == PayPeriodTypes.Night)) //add only over norm evening and night time
+                             period.Type == PayPeriodTypes.SHIFT) //add only over norm evening and night time
                     {
                         regBld.AppendLine(period.GetTimePeriodString());
 
@@ -1175,7 +1174,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                     double absenceCountSum = 0;
                     double absenceHoursSum = 0;
 
-                    EmployeeRecord employee = PlanSum.FillEmployeeData(empRow);
+                    EmployeeRecord employee = PlanSum.FillEmployeeData(empRow, new EmployeeRecord());
 
                     // A missing employee in either summary gives a null row, and reading a date
                     // column from it then fails.
@@ -2572,7 +2571,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
             //
             reportDef.AddParameter("FieldCount", parameters.SelectedFields.Count.ToString());
 
-            DataTable fieldNames = parameters.GetSelectedFieldsAsTable();
+            Hashtable fieldNames = parameters.GetSelectedFieldsAsTable();
             string[] contactFields = Enum.GetNames(typeof(ContactListFields));
             // Unused caption slots up to the maximum get a placeholder, so every parameter the
             // layout declares is supplied.

@@ -66,18 +66,18 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// Changed-row tables are taken before any save, while row states still show what
 				// was inserted, updated or deleted.
 				DataHelper.GetChangedRowTables(
-					salaryPeriodSets, Schema.SalaryPeriodSets.SET_ID, out inserted_sets_rows, out updated_sets_rows, out deleted_sets_rows);
+					salaryPeriodSets, SalaryPeriodSets.SET_ID_FIELD, out inserted_sets_rows, out updated_sets_rows, out deleted_sets_rows);
 				Hashtable inserted_periods_rows, updated_periods_rows, deleted_periods_rows;
 				DataHelper.GetChangedRowTables(
-					salaryPeriods, Schema.SalaryPeriods.PERIOD_ID, out inserted_periods_rows, out updated_periods_rows, out deleted_periods_rows);
+					salaryPeriods, SalaryPeriods.PERIOD_ID_FIELD, out inserted_periods_rows, out updated_periods_rows, out deleted_periods_rows);
 				
 				// Delete/edit rows from child table
 				DataHelper.UpdateChangedRowsFromSubTable(
-					salaryPeriods, salaryPeriodTypes, Schema.SalaryPeriods.PERIOD_ID, inserted_periods_rows, ref updated_periods_rows, deleted_periods_rows);
+					salaryPeriods, salaryPeriodTypes, SalaryPeriods.PERIOD_ID_FIELD, inserted_periods_rows, ref updated_periods_rows, deleted_periods_rows);
 
 				// Delete/edit rows from child table
 				DataHelper.UpdateChangedRowsFromSubTable(
-					salaryPeriodSets, salaryPeriods, Schema.SalaryPeriodSets.SET_ID, inserted_sets_rows, ref updated_sets_rows, deleted_sets_rows);
+					salaryPeriodSets, salaryPeriods, SalaryPeriodSets.SET_ID_FIELD, inserted_sets_rows, ref updated_sets_rows, deleted_sets_rows);
 	
 				// Update set rows
 				Hashtable inserted_rows_table = salaryPeriodSets.GetNewRowTable();

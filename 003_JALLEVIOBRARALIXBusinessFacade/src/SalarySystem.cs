@@ -208,7 +208,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// Night periods use the plan without breaks; their time strings are not added to the
 			// overlap list, so night pay does not block normal time.
 			splitAddPayPeriods(planNoBreaksString, overallAgreedPeriodTimeStrings, date, holidayRow, salaryInfo,
-				true, PayPeriodTypes.Night, ref payPeriods, ref uncheckedPeriodTimeStrings, isMinusTime);
+				true, PayPeriodTypes.SHIFT, ref payPeriods, ref uncheckedPeriodTimeStrings, isMinusTime);
 
 			// calculate OT periods
 			splitAddPayPeriods(overallOTPeriodTimeStrings, overallAgreedPeriodTimeStrings, date, holidayRow, salaryInfo,
@@ -383,7 +383,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// calculate night periods
 			IList<string> uncheckedPeriodTimeStrings = new List<string>();
 			splitAddPayPeriods(workedNoBreaksString, overallAgreedPeriodTimeStrings, date, holidayRow, salaryInfo,
-				true, PayPeriodTypes.Night, ref payPeriods, ref uncheckedPeriodTimeStrings, isMinusTime);
+				true, PayPeriodTypes.SHIFT, ref payPeriods, ref uncheckedPeriodTimeStrings, isMinusTime);
 
 			// calculate OT periods
 			splitAddPayPeriods(overallOTPeriodTimeStrings, overallAgreedPeriodTimeStrings, date, holidayRow, salaryInfo,
@@ -500,7 +500,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					string absencePlanName = payPlan.GetCalculatedPayPlanName(date);
 					period = new PayPeriod(periods, PayPeriodTypes.Absence, absencePlanName);
 					period.IsMinusTime = isMinusTime;	// include minustime status to paytype
-					period.TariffType = PayTariffType.AbsencePayPlan;
+					period.TariffType = PayTariffType.Index;
 					period.Tariff = payPlan.GetCalculatedIndexTariff(date);
 					period.Hidden = paidOvertime && !Configuration.Options.ShowUnpaidAbsence;
 					payPeriods.Add(payPeriodKey, period);
@@ -529,7 +529,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// minutes; a period that becomes empty is dropped.
 				if ((period.Type == PayPeriodTypes.OT && !payOT)
 					|| (period.Type == PayPeriodTypes.UT && !payUT)
-					|| (period.Type == PayPeriodTypes.Night && !payShift)
+					|| (period.Type == PayPeriodTypes.SHIFT && !payShift)
 					|| period.Type == PayPeriodTypes.Normal)
 				{
 					if (period.RemoveTimePeriods(absenceScopeTS))
@@ -540,7 +540,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					newPayPeriods.Add(key, period);
 					// Periods the plan pays keep their time. Unless FullNormalTime is set, that
 					// time is taken out of the absence, except for night periods.
-					if (!Configuration.Options.FullNormalTime && period.Type != PayPeriodTypes.Night)
+					if (!Configuration.Options.FullNormalTime && period.Type != PayPeriodTypes.SHIFT)
 					{
 						registeredTimeCol = registeredTimeCol.CutTimeStrings(period.TimePeriods);
 					}
@@ -640,10 +640,10 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 									}
 
 									FlexRuleAddToTBValues addToTimebank = salaryInfo.GetAddToTimebankValue(date);
-									// UT is added to the time bank only with ADD_NOT_OT. OT is
-									// added with any setting except DONT_ADD.
-									if ((period.Type == PayPeriodTypes.UT && addToTimebank == FlexRuleAddToTBValues.ADD_NOT_OT) ||
-										(period.Type == PayPeriodTypes.OT && addToTimebank != FlexRuleAddToTBValues.DONT_ADD))
+									// UT is added to the time bank only with Both. OT is
+									// added with any setting except None.
+									if ((period.Type == PayPeriodTypes.UT && addToTimebank == FlexRuleAddToTBValues.Both) ||
+										(period.Type == PayPeriodTypes.OT && addToTimebank != FlexRuleAddToTBValues.None))
 									{
 										period.AddToTimebank = true;
 									}
@@ -761,7 +761,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 						srTariff.IsOtherSum = false;
 						name = srName;
 					}
-					PayPeriod period = PayPeriod.BuildShiftRolePeriod(timeCheckString, PayPeriodTypes.Shiftrole, name, srTariff);
+					PayPeriod period = PayPeriod.BuildShiftRolePeriod(timeCheckString, PayPeriodTypes.ShiftRole, name, srTariff);
 					// pay shiftrole even if holiday
 					payPeriods.Add(period.GetSortedKey(), period);
 					uncheckedPeriodTimeStrings.Add(timeCheckString);
@@ -1560,7 +1560,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		public bool GetDateSalaryInfo(Salaries emplSalaries, DateTime date, RuleSetEditions ruleSetEditions, RuleDefs ruleDefs, FlexRuleSetEditions flexRuleSetEditions,
 			out SalaryInfo salaryInfo)
 		{
-			return GetDateSalaryInfo(emplSalaries, date, ruleSetEditions, ruleDefs, flexRuleSetEditions, FlexRuleAddToTBValues.INVALID_NOT_USED, out salaryInfo);
+			return GetDateSalaryInfo(emplSalaries, date, ruleSetEditions, ruleDefs, flexRuleSetEditions, FlexRuleAddToTBValues.Undefined, out salaryInfo);
 		}
 		public bool GetDateSalaryInfo(Salaries emplSalaries, DateTime date, RuleSetEditions ruleSetEditions, RuleDefs ruleDefs, FlexRuleSetEditions flexRuleSetEditions,
 			FlexRuleAddToTBValues addToTBValue, out SalaryInfo salaryInfo)
@@ -1767,7 +1767,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			// Outside the agreed period no move rule applies, and the rows are returned as read.
 			if (date >= emplAgreedTime.StartDate && date <= emplAgreedTime.EndDate)
 			{
-				DataRow[] costMoveRuleDefRows = RuleDefs.FindRules(emplAgreedTime.RuleDefRows, RuleTypes.MoveCost);
+				DataRow[] costMoveRuleDefRows = RuleDefs.FindRules(emplAgreedTime.RuleDefRows, RuleTypes.COST_MOVE);
 				if (costMoveRuleDefRows != null && costMoveRuleDefRows.Length > 0)
 				{
 					// remove possible move rule in this day
@@ -1807,8 +1807,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			IList<string> agreedTimeStringsDay = agreedTimeColMoveDay.ToTimeStringList(false);
 			IList<string> planTimeStringsDay = planTimeColMoveDay.ToTimeStringList(false);
-			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
-			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
+			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
+			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
 			bool addedSomething = false;
 			if (agreedTimeColMoveDay.IsValid && agreedTimeCol.IsValid && planTimeColMoveDay.IsValid && planTimeCol.IsValid)
 			{
@@ -1844,8 +1844,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		{
 			IList<string> agreedTimeStrings = agreedTimeCol.ToTimeStringList(false);
 			IList<string> planTimeStrings = planTimeCol.ToTimeStringList(false);
-			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
-			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
+			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
+			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
 			bool removedSomething = false;
 			if (agreedTimeCol.IsValid && planTimeCol.IsValid)
 			{
@@ -2350,7 +2350,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
 			if (date >= emplAgreedTime.StartDate && date <= emplAgreedTime.EndDate)
 			{
-				DataRow[] costMoveRuleDefRows = RuleDefs.FindRules(emplAgreedTime.RuleDefRows, RuleTypes.MoveCost);
+				DataRow[] costMoveRuleDefRows = RuleDefs.FindRules(emplAgreedTime.RuleDefRows, RuleTypes.COST_MOVE);
 				if (costMoveRuleDefRows != null && costMoveRuleDefRows.Length > 0)
 				{
 					// remove possible move rule in this day
@@ -2397,8 +2397,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			IList<string> agreedTimeStringsDay = agreedTimeColMoveDay.ToTimeStringList(false);
 			IList<string> planTimeStringsDay = planTimeColMoveDay.ToTimeStringList(false);
 			IList<string> regTimeStringsDay = regTimeColMoveDay.ToTimeStringList(false);
-			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
-			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
+			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
+			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
 			bool addedSomething = false;
 			if (agreedTimeColMoveDay.IsValid && agreedTimeCol.IsValid && planTimeColMoveDay.IsValid && planTimeCol.IsValid
 				&& regTimeColMoveDay.IsValid && regTimeCol.IsValid)
@@ -2441,8 +2441,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			IList<string> agreedTimeStrings = agreedTimeCol.ToTimeStringList(false);
 			IList<string> planTimeStrings = planTimeCol.ToTimeStringList(false);
 			IList<string> regTimeStrings = regTimeCol.ToTimeStringList(false);
-			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
-			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.MoveCost);
+			bool hasSpecialDayRule = RuleDefs.HasSpecialDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
+			bool hasWeekDayRule = RuleDefs.HasWeekDayRule(costMoveRuleDefRows, date, RuleTypes.COST_MOVE);
 			bool removedSomething = false;
 			if (agreedTimeCol.IsValid && planTimeCol.IsValid && regTimeCol.IsValid)
 			{
@@ -2787,7 +2787,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		}
 		private object getExtraTariffParamValue(PaymentDefParamTypes param, DateTime date, int employeeID, DateTime birthDate, int municipalityID, Departments departments, int departmentID)
 		{
-			if (param == PaymentDefParamTypes.Age)
+			if (param == PaymentDefParamTypes.AGE)
 			{
 				// DateTime.MinValue means no birth date; DBNull is passed on as the parameter
 				// value.
@@ -2800,7 +2800,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					return DBNull.Value;
 				}
 			}
-			else if (param == PaymentDefParamTypes.MunicipalityOfWork)
+			else if (param == PaymentDefParamTypes.REGION)
 			{
 				// -1 or lower means no municipality.
 				if (municipalityID > -1)
@@ -2812,7 +2812,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					return DBNull.Value;
 				}
 			}
-			else if (param == PaymentDefParamTypes.MunicipalityOfEmployment)
+			else if (param == PaymentDefParamTypes.DEP_REGION)
 			{
 				// Find needs the departments table to have a primary key on the department ID. A
 				// missing row gives null, and the indexer then throws.

@@ -86,7 +86,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		public void UpdateShiftRolePlan(ShiftRolePlan shiftRolePlan)
 		{
 			rolePlanData.UpdateShiftRolePlan(shiftRolePlan);
-			LogSystem.AddToMemLog("Shift role plan", LogActionType.Update, "Departments", shiftRolePlan.DepartmentID);
+			LogSystem.AddToMemLog("Shift role plan", LogActionType.Updated, "Departments", shiftRolePlan.DepartmentID);
 		}
 
 		/// <summary>

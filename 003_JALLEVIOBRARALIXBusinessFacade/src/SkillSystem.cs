@@ -22,7 +22,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			DataHelper.GetChangedRowTables(skills, "ID", out insertedRows, out modifiedRows, out deletedRows);
 
 			data.UpdateSkills(skills, transaction);
-			translations.UpdateValueIDs(TranslationTypes.Skill, insertedRows, "ID");
+			translations.UpdateValueIDs(TranslationTypes.SKILL, insertedRows, "ID");
 
 			LogSystem.AddAsChangesToMemLog("Skills", insertedRows, modifiedRows, deletedRows);
 		}

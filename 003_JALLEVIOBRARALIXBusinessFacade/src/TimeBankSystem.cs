@@ -7,7 +7,7 @@ using System.Text;
 using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
 using JALLEVIO.BRARALIX.DataAccess;
-using JALLEVIO.BRARALIX.Common.Configuration;
+using static JALLEVIO.BRARALIX.Common.Configuration;
 
 namespace JALLEVIO.BRARALIX.BusinessFacade
 {
@@ -30,7 +30,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
         Plan planNoHolidays = null;
         Hashtable holidayCells = null;
 		Absences absences = null;
-        EmployeeRecord employeeRec = null;
+        EmployeeRecord employeeRec;
         Hashtable extraReadPlans = null;
 
         #region public methods
@@ -612,11 +612,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                             TimeSpan length = period.GetPeriodLength();
                             double tmp = 0;
 
-                            // Normal time and vacation-to-withdraw count toward normal hours.
+                            // Normal time and absence count toward normal hours.
                             // Saved remaining vacation contributes nothing. Every other type adds
                             // its own time bank hours.
-                            if (period.Type == PayPeriodTypes.Normaltid ||
-                                period.Type == PayPeriodTypes.SemesterTillUttag)
+                            if (period.Type == PayPeriodTypes.Normal ||
+                                period.Type == PayPeriodTypes.Absence)
                             {
                                 hoursNormalTB += length.TotalHours;
                             }
@@ -629,9 +629,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                                     // With FullNormalTime, hours of other types that are not added
                                     // to the time bank are subtracted from normal time. More time,
                                     // and other-time periods marked as sums, are exempt.
-                                    if (Options.FullNormalTime && period.Type != PayPeriodTypes.Mertid)
+                                    if (Options.FullNormalTime && period.Type != PayPeriodTypes.MoreTime)
                                     {
-                                        if (period.Type != PayPeriodTypes.Ovrigtid || !period.IsOtherSum)
+                                        if (period.Type != PayPeriodTypes.ShiftRole || !period.IsOtherSum)
                                             hoursNormalTB -= length.TotalHours;
                                     }
                                 }
@@ -642,11 +642,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                             tmp = CommonFunctions.TimeHoursRoundToMinutes(tmp);
                             hoursToTimebank += tmp;
 
-                            if (period.Type == PayPeriodTypes.Mertid)
+                            if (period.Type == PayPeriodTypes.MoreTime)
                                 moreTimeHoursToTimebank += length.TotalHours;
                             if (returnRegDaySpecList)
                             {
-                                double payPeriodPay = period.ApplyTariff(defaultHourlySats);
+                                double payPeriodPay = (double)period.ApplyTariff(defaultHourlySats);
                                 double periodPay = (double)payPeriodPay * length.TotalHours
                                     + period.PlusPeriodPay;
                                 period.CalculatedSalary = periodPay;
@@ -659,9 +659,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                                     paidTimeLength += length;
                                 }
 
-                                if (period.Type == PayPeriodTypes.Normaltid ||
-                                    (period.Type == PayPeriodTypes.ManualPay &&
-                                    period.ManualType == ManualPayPeriodTypes.Normaltid))
+                                if (period.Type == PayPeriodTypes.Normal ||
+                                    (period.Type == PayPeriodTypes.Manual &&
+                                    period.ManualType == ManualPayPeriodTypes.Normal))
                                 {
                                     normalHours += periodPay;
                                 }
@@ -756,8 +756,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                                             string.Format("Extra pay {0} ({1})",
                                             ExtraPayDefs.GetExtraPayTypeText(epRow),
                                             reference);
-                                        PayPeriod period = new PayPeriod(null,
-                                            PayPeriodTypes.Extraersattning, purpose);
+                                        PayPeriod period = new PayPeriod((string)null,
+                                            PayPeriodTypes.Extra, purpose);
                                         period.CalculatedSalary = extraPayTariff;
                                         period.IntName = intName;
                                         payPeriods.Add(period);

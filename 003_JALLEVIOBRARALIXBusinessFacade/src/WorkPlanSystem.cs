@@ -6,7 +6,7 @@ using System.Text;
 using JALLEVIO.BRARALIX.DataAccess;
 using JALLEVIO.BRARALIX.BusinessRules;
 using JALLEVIO.BRARALIX.Common;
-using JALLEVIO.BRARALIX.Common.Configuration;
+using static JALLEVIO.BRARALIX.Common.Configuration;
 using JALLEVIO.BRARALIX.Common.Data;
 
 namespace JALLEVIO.BRARALIX.BusinessFacade
@@ -490,13 +490,13 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
         {
           issues.Add(new TimeIssue(
             Resources.GetString("MoreThenAgreed") + lengthDiffStr,
-            IssueType.WorkTime, lengthDiff, true, false));
+            IssueType.Time, lengthDiff, true, false));
         }
         else if (planLength < agreedLength)
         {
           issues.Add(new TimeIssue(
             Resources.GetString("LessThenAgreed") + lengthDiffStr,
-            IssueType.WorkTime, lengthDiff, true, false));
+            IssueType.Time, lengthDiff, true, false));
         }
 
         // Break is a child issue - a separate issue is added only when break times
@@ -541,7 +541,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
       else
       {
         issues.Add(new TimeIssue(Resources.GetString("WrongValue"),
-          IssueType.InvalidTime, true, false));
+          IssueType.WrongData, true, false));
       }
 
       return issues;

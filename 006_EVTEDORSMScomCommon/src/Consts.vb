@@ -1,6 +1,10 @@
 Public Enum NodeType As Byte
     Group
     Department
+    ' The names 027 uses for the members above
+    GROUP_NODE = Group
+    DEP_NODE = Department
+    Stores = Department
 End Enum
 
 Public Enum TableTypes As Byte
@@ -40,6 +44,30 @@ Public Enum TableTypes As Byte
     ScheduleTotal
 
     SMS_License
+
+    ' The names 026 and 027 use for the members above
+    AllDepartments = DepartmentsAll
+    ChildDepartments = DepartmentsChild
+    Departments = DepartmentsChild
+    GroupsByEmployee = DepartmentsTotal
+    GroupDepartment = DepartmentsWithGroups
+    SCH_DEPARTMENTS = DepartmentsWithGroups
+    EmployeesByDeps = EmployeesWithDeps
+    Employees = EmployeesWithDeps
+    DepartmentEmployees = EmployeesByDep
+    SessionReceivers = EmployeesFromSession
+    Groups_and_Employers = EmployeesByGroups
+    EMPLOYEES_BY_GROUP = EmployeesByGroups
+    DataForInsert = EmployeeForInsert
+    SMSReceivers = EmployeesSMS
+    SMS_RECEIVERS = EmployeesSMS
+    EMPLOYEES_BY_SCHEDULE_FULL_INFO = EmployeesBySchedule
+    ScheduleEmployees = ASP_EmployeesBySchedule
+    EmployeeList = ManagerList
+    GroupSchedule = ScheduleTotal
+    SCHEDULE = ScheduleTotal
+    RemoteObjectURL = Configuration
+    License = SMS_License
 End Enum 'TableTypes
 
 ''' <summary>
@@ -57,6 +85,17 @@ Public Enum ScalarTypes As Byte
     DBObjectExists
     BRARALIXLicence
     SMSLicense
+
+    ' The names 026 uses for the members above
+    ManagerData = Manager
+    GroupExistence = GroupExist
+    URLExistence = RemObjExists
+    Get_URL = RemObjURL
+    ScheduleSMS_ShowName = SMScom_SchSMS_ShowName
+    ConfigExistence_ScheduleSMS_ShowName = Exists_SMScom_SchSMS_ShowName
+    BRARALIX_Exist = DBObjectExists
+    BRARALIX_License = BRARALIXLicence
+    SMS_License = SMSLicense
 End Enum
 Public Enum SMSType As Byte
     INFO
@@ -70,6 +109,14 @@ Public Enum DBObjectType As Byte
     TGroups
     TSMSlog
     TSMSlicense
+
+    ' The names 026 uses for the members above
+    DeleteGroup = PDeleteGroup
+    EmployeePool = TEmployeePool
+    GroupEmployee = TEmployeesInGroups
+    GroupList = TGroups
+    SMSlog = TSMSlog
+    License = TSMSlicense
 End Enum
 
 

@@ -112,10 +112,14 @@ Public Structure TimeOfWatch
         End Get
     End Property
 
-    Public ReadOnly Property DateFrom() As DateTime
+    Public Property DateFrom() As DateTime
         Get
             Return pDateFrom.Date
         End Get
+        Set(ByVal Value As DateTime)
+            ' Moves the start to the given day and keeps its time.
+            pDateFrom = Value.Date.Add(pDateFrom.TimeOfDay)
+        End Set
     End Property
     Private ReadOnly Property DateTo() As DateTime
         Get

@@ -1057,7 +1057,7 @@ SendEvent:
         Dim SqlString As String = Query.Query
 
         'PATCH...
-        If (Query.TableName = CustomDataTypes.TableNames.TimeBank) Then
+        If (Query.TableName = CustomDataTypes.TableNames.TimeBanks) Then
             dt = Me.FillTimeBank(SqlString, Connection, Query.TableCaption)
         Else
             'Fill one table
@@ -1146,7 +1146,7 @@ SendEvent:
     'Can be used for SysX call
     Private Function CMSTableNameToSyncTableName(ByVal TableName As CustomDataTypes.TableNames) As Integer
         Select Case TableName
-            Case CustomDataTypes.TableNames.Schedule
+            Case CustomDataTypes.TableNames.Schedules
                 Return 3
             Case CustomDataTypes.TableNames.Departments
                 Return 0
@@ -1154,11 +1154,11 @@ SendEvent:
                 Return 1
             Case CustomDataTypes.TableNames.Messages
                 Return 2
-            Case CustomDataTypes.TableNames.ScheduleBreaks
+            Case CustomDataTypes.TableNames.PlannedBreaks
                 Return 4
-            Case CustomDataTypes.TableNames.TimeBank
+            Case CustomDataTypes.TableNames.TimeBanks
                 Return 5
-            Case CustomDataTypes.TableNames.Contacts
+            Case CustomDataTypes.TableNames.ContactDetails
                 Return 6
             Case Else
                 Throw New ArgumentException
@@ -1171,7 +1171,7 @@ SendEvent:
     Private Function SyncTableNameToCMSTableName(ByVal TableType As Int32) As CustomDataTypes.TableNames
         Select Case TableType
             Case 3
-                Return CustomDataTypes.TableNames.Schedule
+                Return CustomDataTypes.TableNames.Schedules
             Case 0
                 Return CustomDataTypes.TableNames.Departments
             Case 1
@@ -1179,11 +1179,11 @@ SendEvent:
             Case 2
                 Return CustomDataTypes.TableNames.Messages
             Case 4
-                Return CustomDataTypes.TableNames.ScheduleBreaks
+                Return CustomDataTypes.TableNames.PlannedBreaks
             Case 5
-                Return CustomDataTypes.TableNames.TimeBank
+                Return CustomDataTypes.TableNames.TimeBanks
             Case 6
-                Return CustomDataTypes.TableNames.Contacts
+                Return CustomDataTypes.TableNames.ContactDetails
             Case Else
                 Throw New ArgumentException
         End Select
@@ -1372,7 +1372,7 @@ SendEvent:
         Select Case queryName
             Case CustomDataTypes.TableNames.Employees, _
                     CustomDataTypes.TableNames.Departments, _
-                    CustomDataTypes.TableNames.TimeBank
+                    CustomDataTypes.TableNames.TimeBanks
 
                 If IsNothing(departments) OrElse departments = String.Empty Then
                     If queryName = CustomDataTypes.TableNames.Departments Then
@@ -1385,10 +1385,10 @@ SendEvent:
                 End If
 
 
-            Case CustomDataTypes.TableNames.Terminals
+            Case CustomDataTypes.TableNames.AllTerminals
                 query = query.Replace("%1", WinCEterminalType)
 
-            Case CustomDataTypes.TableNames.WebTerminal
+            Case CustomDataTypes.TableNames.SelectedTerminals
                 query = query.Replace("%1", sTerminalIds)
 
             Case CustomDataTypes.TableNames.Messages
@@ -1399,11 +1399,11 @@ SendEvent:
                     query = query.Replace("%1", departments).Replace("%2", sTerminalIds).Replace("%3", JALLEVIO.Convert.SQLStrings.ConvertToSQLDate(Now))
                 End If
 
-            Case CustomDataTypes.TableNames.Terminal_Type
+            Case CustomDataTypes.TableNames.TerminalsList
                 query = query.Replace("%1", departments).Replace("%2", WinCEterminalType)
 
-            Case CustomDataTypes.TableNames.ScheduleBreaks, _
-                    CustomDataTypes.TableNames.Schedule
+            Case CustomDataTypes.TableNames.PlannedBreaks, _
+                    CustomDataTypes.TableNames.Schedules
 
                 Dim datTo As DateTime
                 Dim datFrom As DateTime
@@ -1543,9 +1543,9 @@ SendEvent:
                     IncludeDepartmentData(DepiList, ti, resQueue)
                 Case CustomDataTypes.TableNames.Messages
                     IncludeMessageData(DepiList, ti, iTermID, resQueue)
-                Case CustomDataTypes.TableNames.Schedule
+                Case CustomDataTypes.TableNames.Schedules
                     IncludeScheduleData(DepiList, ti, resQueue)
-                Case CustomDataTypes.TableNames.TimeBank
+                Case CustomDataTypes.TableNames.TimeBanks
                     IncludeTimeBankData(timeBankFrom, timeBankTo, DepiList, ti, resQueue)
             End Select
             If Me.TerminateThread = 1 Then Return Nothing
@@ -1594,7 +1594,7 @@ SendEvent:
         Dim sEmpIDs As String = JALLEVIO.Common.Max.Data.GetCommaSeparatedIdString(dtEmployees, "Id", False)
         Dim dtContacts As Data.DataTable = ti.GetContacts(sEmpIDs)
         If dtContacts Is Nothing Then dtContacts = New Data.DataTable
-        dtContacts.TableName = CustomDataTypes.TableNames.Contacts.ToString
+        dtContacts.TableName = CustomDataTypes.TableNames.ContactDetails.ToString
         Return dtContacts
     End Function 'GetContacts
 
@@ -1709,7 +1709,7 @@ SendEvent:
         Else
             DBSch = dsSchedule
         End If
-        DBSch.TableName = CustomDataTypes.TableNames.Schedule.ToString
+        DBSch.TableName = CustomDataTypes.TableNames.Schedules.ToString
         ' Only the schedule table goes through the date-to-string conversion. Breaks are enqueued
         ' unchanged.
         QueueTables.Enqueue(Me.SysXScheduleDateToString(DBSch))
@@ -1720,7 +1720,7 @@ SendEvent:
         Else
             DBSB = dsBreaks
         End If
-        DBSB.TableName = CustomDataTypes.TableNames.ScheduleBreaks.ToString
+        DBSB.TableName = CustomDataTypes.TableNames.PlannedBreaks.ToString
         QueueTables.Enqueue(DBSB)
     End Sub
 
@@ -1792,7 +1792,7 @@ SendEvent:
         Else
             DBTmB = tmBanks
         End If
-        DBTmB.TableName = CustomDataTypes.TableNames.TimeBank.ToString
+        DBTmB.TableName = CustomDataTypes.TableNames.TimeBanks.ToString
         QueueTable.Enqueue(DBTmB)
     End Sub
 

@@ -13,7 +13,7 @@ Public Class CMSclient
 
     Public Function ReceivedObjectAnalyzer(ByVal MsgType As CustomDataTypes.MessageType, ByVal data As Object, ByVal ClientIP As System.Net.IPAddress) As String
         Select Case MsgType
-            Case CustomDataTypes.MessageType.TerminalClockings
+            Case CustomDataTypes.MessageType.msgUpdateINNtable
                 System.Diagnostics.Trace.WriteLine("Clockings from Terminal received !!! ")
                 'Receive the clockings 
                 Dim _receivedClockings As CustomDataTypes.ClockingsToCMS = CType(data, CustomDataTypes.ClockingsToCMS)
@@ -29,16 +29,16 @@ Public Class CMSclient
 
                 strToSend = Integer.MaxValue.ToString & "|" & ClientIP.ToString & "|"
                 If nSavedRowsToFromDB = -1 Then
-                    strToSend &= CInt(CustomDataTypes.WebCheckTerminalType.CMSERROR).ToString & "|0"
+                    strToSend &= CInt(CustomDataTypes.ReplyToBRARALIX.failed).ToString & "|0"
                 Else
-                    strToSend &= CInt(CustomDataTypes.WebCheckTerminalType.CMSCONFIRMATION).ToString & "|" & nSavedRowsToFromDB.ToString
+                    strToSend &= CInt(CustomDataTypes.ReplyToBRARALIX.terminalClockingsReceived).ToString & "|" & nSavedRowsToFromDB.ToString
                 End If
 
                 If _receivedClockings.iUserID = -33 Then ' Special user: no confirmation is sent
                     Return sError
                 End If
                 Return sError & SendResult(_receivedClockings.sPOKip, strToSend)
-            Case CustomDataTypes.MessageType.POKrequest, CustomDataTypes.MessageType.SimpleTextMessage
+            Case CustomDataTypes.MessageType.msgPOKclient, CustomDataTypes.MessageType.msgDataSet
                 System.Diagnostics.Trace.WriteLine("BRARALIX request received !!! ")
                 Dim dstrueq As New DataSet
                 dstrueq = CType(data, DataSet)
@@ -73,14 +73,14 @@ Public Class CMSclient
         Dim cms As New SenderCMS
 
         Select Case dsServados(0).Rows(0).Item("msgType")
-            Case ((CustomDataTypes.MessageType.CMStableRequest).ToString)
+            Case ((CustomDataTypes.MessageType.All_Data_Request).ToString)
                 ' Handles the CMS table request
                 Dim dstrueq(dsServados(2).Rows.Count - 1) As CustomDataTypes.QueryToTable
                 dstrueq = CommonProcedures.DataTableToQueryList(dsServados(2))
                 strSummary &= cms.SendTables(myTerminals, dstrueq)  ' Send the CMS table UPDATE to the BRARALIX 
                 bSendResult = True
 
-            Case ((CustomDataTypes.MessageType.deleteClockings).ToString)
+            Case ((CustomDataTypes.MessageType.Data_Request).ToString)
                 Try
                     Dim CMSreqType As CustomDataTypes.CMSRequestType = CType([Enum].Parse(GetType(CustomDataTypes.CMSRequestType), CStr(dsServados(0).Rows(0).Item("CMSRequestType"))), CustomDataTypes.CMSRequestType)
                     Dim ClientIPendPoint As String = Nothing
@@ -104,7 +104,7 @@ Public Class CMSclient
                 End Try
 
 
-            Case ((CustomDataTypes.MessageType.SimpleTextMessage).ToString)
+            Case ((CustomDataTypes.MessageType.msgDataSet).ToString)
         End Select
 
 
@@ -149,7 +149,7 @@ Public Class CMSclient
         End If
 
         Dim iNoOfRetries As Byte = 0
-        While Not cms.SendMessage(textToSend, ClientIP, ClientPort, CustomDataTypes.MessageType.CMScommandResult)
+        While Not cms.SendMessage(textToSend, ClientIP, ClientPort, CustomDataTypes.MessageType.msgQueryToDataTable)
             iNoOfRetries = CByte(iNoOfRetries + 1)
 
             If iNoOfRetries = 3 Then

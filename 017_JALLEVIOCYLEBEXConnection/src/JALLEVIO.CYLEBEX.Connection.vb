@@ -294,7 +294,7 @@ Public Class Sender
             Else
                 ' For Table messages myMessage must be a DataTable, as it is cast here to log its
                 ' name.
-                If msgType = CustomDataTypes.MessageType.Table Then
+                If msgType = CustomDataTypes.MessageType.msgDataTable Then
                     Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message sent, client: " & endPoint.ToString & " data table " & CType(myMessage, System.Data.DataTable).TableName)
                 Else
                     Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message sent, client: " & endPoint.ToString & " type " & msgType.ToString)

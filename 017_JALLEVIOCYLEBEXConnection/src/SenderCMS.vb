@@ -132,7 +132,7 @@ Public Class SenderCMS
         For i As Integer = 0 To terminalsToDelClck.GetUpperBound(0)
             OutputForUser("Sending request for terminal " & terminalsToDelClck(i).TerminalEndPoint.ToString())
             Try
-                If m_Sender.SendMessage(request, terminalsToDelClck(i).TerminalEndPoint, CustomDataTypes.MessageType.M_CMS_REQ) = True Then
+                If m_Sender.SendMessage(request, terminalsToDelClck(i).TerminalEndPoint, CustomDataTypes.MessageType.msgCMSRequest) = True Then
                     OutputForUser("Request sent to Terminal " & terminalsToDelClck(i).TerminalEndPoint.ToString())
                 Else
                     OutputForUser("Failed to sent request to Terminal " & terminalsToDelClck(i).TerminalEndPoint.ToString())
@@ -188,9 +188,9 @@ Public Class SenderCMS
                 checkedTerminals(i).Clear()
             Next
             Select Case type
-                Case CMSRequestType.M_CMS_REQ_GETCLOCKINGS
+                Case CMSRequestType.rqSendClocking
                     sResult = "Sending request for getting Clockings to selected terminal(s)."
-                Case CMSRequestType.M_CMS_REQ_DELETECLOCKINGS
+                Case CMSRequestType.rqDeleteClocking
                     sResult = "Sending request for deleting Clockings from selected terminal(s)."
             End Select
 
@@ -216,7 +216,7 @@ Public Class SenderCMS
                             ' Lets the window repaint and handle input between sends, since this
                             ' loop runs until every terminal is done.
                             Application.DoEvents()
-                            If m_Sender.SendMessage(request, checkedTerminals(i).TerminalEndPoint, CustomDataTypes.MessageType.M_CMS_REQ) = True Then
+                            If m_Sender.SendMessage(request, checkedTerminals(i).TerminalEndPoint, CustomDataTypes.MessageType.msgCMSRequest) = True Then
                                 checkedTerminals(i).MarkAsSent = True
                                 sResult = "Request sent to Terminal " & checkedTerminals(i).TerminalEndPoint.ToString()
                                 OutputForUser(sResult)
@@ -303,7 +303,7 @@ Public Class SenderCMS
         ' query list (type 1) must be loaded before the terminal list (type 0).
         For i As Integer = 0 To m_tables.GetUpperBound(0)
 
-            If m_tables(i).TableName = CustomDataTypes.TableNames.Terminals Then
+            If m_tables(i).TableName = CustomDataTypes.TableNames.TerminalsList Then
 
                 sqlforTerminals = m_tables(i).Query
                 Exit For
@@ -415,7 +415,7 @@ Public Class SenderCMS
                             ' is.
                             queryArray(i).Query = queryArray(i).Query.Replace("%1", CustomDataTypes.defaultAppSettings.sDepartmentsIds)
 
-                        Case CustomDataTypes.TableNames.Terminals
+                        Case CustomDataTypes.TableNames.TerminalsList
 
                             ' For the terminal list the %1 placeholder is always filled with "1".
                             queryArray(i).Query = queryArray(i).Query.Replace("%1", "1")
@@ -474,7 +474,7 @@ Public Class SenderCMS
                         Dim resultSet As DataSet = Nothing
                         POKdb.ExecuteQuery(query, resultSet, CurrentSettings.ConnectionString)
                         terminalTables(index) = DataSetManagement.DataTypeConvertor.DataSetToDataTable(resultSet, table.TableName.ToString)
-                    Case CustomDataTypes.TableNames.Terminals
+                    Case CustomDataTypes.TableNames.TerminalsList
                         Dim resultTable As New DataTable
                         resultTable.TableName = table.TableName.ToString
                         resultTable.Columns.Add("Ip", GetType(String))
@@ -517,7 +517,7 @@ Public Class SenderCMS
                         If terminalTables(i).Rows.Count = 0 Then
                             terminals(i).MarkAsNoData = True
 
-                        ElseIf m_Sender.SendMessage(terminalTables(i), terminals(i).TerminalEndPoint, CustomDataTypes.MessageType.M_CMS_TABLE) = True Then
+                        ElseIf m_Sender.SendMessage(terminalTables(i), terminals(i).TerminalEndPoint, CustomDataTypes.MessageType.msgDataTable) = True Then
                             terminals(i).MarkAsSent = True
                             OutputForUser("Table sent to terminal " & terminals(i).TerminalEndPoint.ToString)
                         Else

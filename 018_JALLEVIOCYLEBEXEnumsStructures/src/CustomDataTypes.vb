@@ -47,6 +47,12 @@ Public Class CustomDataTypes
         msgDataSet = &H64
         msgDataTable = &H74
         msgQueryToDataTable = &H71
+        ' Request header words, sent by name in the header's msgType column.
+        All_Data_Request = &H61
+        Data_Request = &H62
+        ' Only the CMS may send these.
+        Options = &H6F
+        Connection = &H63
     End Enum
 
     ''' <summary>
@@ -341,6 +347,8 @@ Public Class CustomDataTypes
         version
         status
         DBbackup
+        AdmnAddCRegStat
+        AdmnDelCommSt
     End Enum
 
     Public Structure CRegAdminRequest
@@ -398,6 +406,16 @@ Public Class CustomDataTypes
         PlannedBreaks = &H50
         TerminalsList = &H4C
         ContactDetails = &H5A
+        Groups_Departments = &H47
+        EMPLOYEE_CARDS = &H4B
+        TUR = &H55
+        ' Table words of the SysX CMS reports, in the order of their status codes 0 to 5.
+        CLIENT_REGISTRATION_DATA = 0
+        HOUR_CODE_DATA
+        SCHEDULE_DATA
+        CONTR_ORG_DATA
+        CLOCKINGS
+        CLIENT_POSITION_DATA
     End Enum
     Public Structure QueryToTable
         Public TableCaption As String
@@ -413,6 +431,7 @@ Public Class CustomDataTypes
         SystemX
         POKcollectCl
         SysXcollectCl
+        WEB_MANAGER
     End Enum
 
     Public Enum ReplyToBRARALIX As Byte

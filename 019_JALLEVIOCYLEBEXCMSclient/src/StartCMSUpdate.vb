@@ -254,7 +254,7 @@ Public Class StartCMSUpdate
         Dim sDepartments As String
 
         sSQLQuery = "SELECT AVD_NR As ""Id"" FROM AVDELING"
-        Call POKdb.ExecuteQuery(sSQLQuery, DTable, Enums_Structures.CustomDataTypes.TableNames.BRARALIX_Departments.ToString, frmUpdateCMS.m_AppSettings.ConnectionString)
+        Call POKdb.ExecuteQuery(sSQLQuery, DTable, Enums_Structures.CustomDataTypes.TableNames.Departments.ToString, frmUpdateCMS.m_AppSettings.ConnectionString)
 
         sDepartments = ""
         Try

@@ -134,7 +134,7 @@ Public Class frmSendData
         ' Must come first, because the settings below work on the controls it creates.
         Me.InitializeComponent()
 
-        appMode = ClientApplication.BRARALIX_Desktop
+        appMode = ClientApplication.BRARALIX
         sendingProgress = Procedures.SysXcommon.SendingStatus.Ready
 
         Me.tableQueries = queriesForGettingTables
@@ -169,7 +169,7 @@ Public Class frmSendData
                       ByVal filePath As String)
         Me.InitializeComponent()
 
-        appMode = ClientApplication.BRARALIX_GetCl
+        appMode = ClientApplication.POKcollectCl
 
         Me.InitialSettingsCollectClockings()
         ' filePath must end with a path separator, because "cmslog" is appended directly.
@@ -222,7 +222,7 @@ Public Class frmSendData
                       ByVal getStatusInterval As Integer)
         Me.InitializeComponent()
 
-        appMode = ClientApplication.SysX_GetCl
+        appMode = ClientApplication.SysXcollectCl
 
         Me.InitialSettingsCollectClockings()
 
@@ -345,7 +345,7 @@ Public Class frmSendData
     End Sub
 
     Private Sub UpdateCloseText()
-        If appMode = ClientApplication.BRARALIX_GetCl Then CloseLogFile()
+        If appMode = ClientApplication.POKcollectCl Then CloseLogFile()
         lblWaitNotification.Text = My.Resources.Messages.txtWait
         lblProgressCreg.Text = My.Resources.Messages.txtClosingApp
         prgUpdateCreg.Value = prgUpdateCreg.Minimum
@@ -385,7 +385,7 @@ Public Class frmSendData
 
         If sendingProgress = Procedures.SysXcommon.SendingStatus.Ready Then
             sendingProgress = Procedures.SysXcommon.SendingStatus.Not_Start
-            If appMode = ClientApplication.BRARALIX_GetCl Then CloseLogFile()
+            If appMode = ClientApplication.POKcollectCl Then CloseLogFile()
 
         ElseIf sendingProgress = Procedures.SysXcommon.SendingStatus.Sending Then
             Return False
@@ -457,13 +457,13 @@ Public Class frmSendData
     ''' </summary>
     Private Sub tmrStart_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrStart.Tick
         tmrStart.Enabled = False
-        If appMode = ClientApplication.BRARALIX_Desktop Then
+        If appMode = ClientApplication.BRARALIX Then
             _SendDataFromBRARALIX()
-        ElseIf appMode = ClientApplication.SysX_Desktop Then
+        ElseIf appMode = ClientApplication.SystemX Then
             _SendDataFromSysX()
-        ElseIf appMode = ClientApplication.BRARALIX_GetCl Then
+        ElseIf appMode = ClientApplication.POKcollectCl Then
             CollectClockingsToBRARALIX()
-        ElseIf appMode = ClientApplication.SysX_GetCl Then
+        ElseIf appMode = ClientApplication.SysXcollectCl Then
             _CollectClockingsToSysX()
         End If
     End Sub
@@ -529,7 +529,7 @@ Public Class frmSendData
             m_senderToCMS = New Sender(Me, New Sender.SendingResult(AddressOf SendingResult), m_filePath)
 
             m_senderToCMS.StartSending(m_sendingIndex)
-            m_senderToCMS.SetData(cmsRequest, sHost, MessageType.Data_Transfer, m_sendingIndex, CustomDataTypes.FileType.Not_File)
+            m_senderToCMS.SetData(cmsRequest, sHost, MessageType.msgPOKclient, m_sendingIndex, CustomDataTypes.FileType.undefined)
         Catch ex As Exception
             m_senderToCMS = Nothing
 
@@ -570,7 +570,7 @@ Public Class frmSendData
             m_senderToCMS = New Sender(Me, New Sender.SendingResult(AddressOf SendingResult), m_filePath)
 
             m_senderToCMS.StartSending(m_sendingIndex)
-            m_senderToCMS.SetData(myMessage, hostEndPoint, msgType, m_sendingIndex, CustomDataTypes.FileType.Not_File)
+            m_senderToCMS.SetData(myMessage, hostEndPoint, msgType, m_sendingIndex, CustomDataTypes.FileType.undefined)
         Catch ex As Exception
             m_senderToCMS = Nothing
 
@@ -649,7 +649,7 @@ Public Class frmSendData
         WriteLine("[" & Now.ToString & "] User ID " & frmUpdateCMS.m_AppSettings.iUserID.ToString & " has asked for clockings.")
         ' The grid must exist before sending, because replies are matched against its rows.
         ModifyFormForDataExchange()
-        If Not SendingDataOrGetClIsStarted(cmsRequest, sHost, MessageType.Clockings_Request) Then Exit Sub
+        If Not SendingDataOrGetClIsStarted(cmsRequest, sHost, MessageType.msgPOKclient) Then Exit Sub
         lblProgressCreg.Text = My.Resources.Messages.prgText_getClock5
         prgUpdateCreg.PerformStep()
         Exit Sub
@@ -698,8 +698,8 @@ Public Class frmSendData
         dtCMSsystemCreg = CommonProcedures.CreateCMSclientDataTable(MessageType.Data_Request, _
                         m_sendingIndex, _
                         m_sendingIndex, _
-                        CMSRequestType.Clocking, _
-                        ClientApplication.SysX_Desktop, _
+                        CMSRequestType.rqSendClocking, _
+                        ClientApplication.SystemX, _
                         sConnectionStr, frmUpdateCMS.m_AppSettings.iUserID)
 
         dtCMSsystem(0) = dtCMSsystemCreg
@@ -712,7 +712,7 @@ Public Class frmSendData
         WriteLine("[" & Now.ToString & "] User ID " & frmUpdateCMS.m_AppSettings.iUserID.ToString & " has asked for clockings.")
 
 
-        If SendingDataOrGetClIsStarted(dsRequestNetwork, CType(CMSendPoint, IPEndPoint), MessageType.Data_Transfer) Then
+        If SendingDataOrGetClIsStarted(dsRequestNetwork, CType(CMSendPoint, IPEndPoint), MessageType.msgPOKclient) Then
             lblProgressCreg.Text = My.Resources.Messages.prgText_getClock5
             prgUpdateCreg.PerformStep()
         End If
@@ -793,10 +793,10 @@ Public Class frmSendData
 
         If byTimeOut Then
             Select Case appMode
-                Case CustomDataTypes.ClientApplication.BRARALIX_Desktop, CustomDataTypes.ClientApplication.SysX_Desktop
+                Case CustomDataTypes.ClientApplication.BRARALIX, CustomDataTypes.ClientApplication.SystemX
                     lblWaitNotification.Text = My.Resources.SysXsendData.txtSomeReportsNotReceived
                     '"At least one report from CMS was't received by timeout. See log for more info."
-                Case CustomDataTypes.ClientApplication.BRARALIX_GetCl, CustomDataTypes.ClientApplication.SysX_GetCl
+                Case CustomDataTypes.ClientApplication.POKcollectCl, CustomDataTypes.ClientApplication.SysXcollectCl
                     lblWaitNotification.Text = My.Resources.SysXsendData.txtSomeTermNotReceived
                     '"At least one terminal wasn't received. See log for more info."
             End Select
@@ -804,10 +804,10 @@ Public Class frmSendData
         Else
 
             Select Case appMode
-                Case CustomDataTypes.ClientApplication.BRARALIX_Desktop, CustomDataTypes.ClientApplication.SysX_Desktop
+                Case CustomDataTypes.ClientApplication.BRARALIX, CustomDataTypes.ClientApplication.SystemX
                     lblWaitNotification.Text = My.Resources.SysXsendData.txtAllReportsAreReceived
                     '"Received report about all table from CMS"
-                Case CustomDataTypes.ClientApplication.BRARALIX_GetCl, CustomDataTypes.ClientApplication.SysX_GetCl
+                Case CustomDataTypes.ClientApplication.POKcollectCl, CustomDataTypes.ClientApplication.SysXcollectCl
                     lblWaitNotification.Text = My.Resources.SysXsendData.txtAllClAreReceived
                     '"All information were received from CMS"
             End Select
@@ -830,7 +830,7 @@ Public Class frmSendData
     ''' </summary>
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.btnCancel.Enabled = False
-        If appMode = ClientApplication.BRARALIX_GetCl Then CloseLogFile()
+        If appMode = ClientApplication.POKcollectCl Then CloseLogFile()
         Me.Close()
     End Sub
 
@@ -930,9 +930,9 @@ Public Class frmSendData
             tmrPrgBar.Enabled = True
         Else
             Select Case appMode
-                Case CustomDataTypes.ClientApplication.BRARALIX_Desktop, CustomDataTypes.ClientApplication.SysX_Desktop
+                Case CustomDataTypes.ClientApplication.BRARALIX, CustomDataTypes.ClientApplication.SystemX
                     SetCMSAsOffLine(BRARALIX_terminals, grdReport)
-                Case CustomDataTypes.ClientApplication.BRARALIX_GetCl, CustomDataTypes.ClientApplication.SysX_GetCl
+                Case CustomDataTypes.ClientApplication.POKcollectCl, CustomDataTypes.ClientApplication.SysXcollectCl
                     SetCMSAsOffLine(BRARALIX_terminals, grdReport)
             End Select
             m_TaskCregIsFinished = True
@@ -1022,7 +1022,7 @@ Public Class frmSendData
                 Dim report() As String = report_lines(CInt(k)).Split("|")
 
                 Select Case appMode
-                    Case CustomDataTypes.ClientApplication.BRARALIX_Desktop, CustomDataTypes.ClientApplication.SysX_Desktop
+                    Case CustomDataTypes.ClientApplication.BRARALIX, CustomDataTypes.ClientApplication.SystemX
 
                         ' A single short line ends the whole parse with False, and any lines after
                         ' it are ignored.
@@ -1078,7 +1078,7 @@ Public Class frmSendData
                             End If
                         End If
 
-                    Case CustomDataTypes.ClientApplication.BRARALIX_GetCl, CustomDataTypes.ClientApplication.SysX_GetCl
+                    Case CustomDataTypes.ClientApplication.POKcollectCl, CustomDataTypes.ClientApplication.SysXcollectCl
                         If report.Length < 4 Then
                             WriteLine("Clockings are corrupted")
                             ' Exit Function returns the default, False.
@@ -1091,13 +1091,13 @@ Public Class frmSendData
                         If report(2) = "deleted" Then 'to convert wied deleted string in remoteclient
                             report(1) = report(0)
                             report(0) = Int32.MaxValue.ToString
-                            report(2) = CByte(ReplyToBRARALIX.IncorrectMessageForm).ToString
+                            report(2) = CByte(ReplyToBRARALIX.corrupted).ToString
                             report(3) = "0"
                         End If
                         ' Only lines whose first field equals Int32.MaxValue as text
                         ' ("2147483647") are treated as clocking results. Other lines are ignored.
                         If report(0) = Int32.MaxValue.ToString Then
-                            Dim replyStatus As ReplyToBRARALIX = ReplyToBRARALIX.ClocingMessageFailed
+                            Dim replyStatus As ReplyToBRARALIX = ReplyToBRARALIX.failed
                             Dim clockingCount As Integer = 0
                             ' If the status or count does not convert, the line keeps the defaults
                             ' ClocingMessageFailed and 0. A bad line is still counted rather than
@@ -1113,7 +1113,7 @@ Public Class frmSendData
                                                                              ", received clockings count: " & _
                                                                              clockingCount.ToString)
                             Select Case replyStatus
-                                Case ReplyToBRARALIX.ClockingReceived, ReplyToBRARALIX.ClocingMessageFailed, ReplyToBRARALIX.TerminalOffLine, ReplyToBRARALIX.IncorrectMessageForm, ReplyToBRARALIX.ClockingRequst
+                                Case ReplyToBRARALIX.terminalClockingsReceived, ReplyToBRARALIX.failed, ReplyToBRARALIX.TerminalOffLine, ReplyToBRARALIX.corrupted, ReplyToBRARALIX.RequestIsSent
 
                                     If AllTermMarkedAsReceived(report(1), replyStatus, clockingCount) Then
                                         PrepareFormForExit(False)
@@ -1289,23 +1289,23 @@ Public Class frmSendData
         For i As Integer = 0 To grdReport.RowCount - 1
             ' IncorrectMessageForm matches every row, and each of those rows is counted below.
             If grdReport.Rows.Item(i).Cells(DGVSENDING_COLNAME_ENDPOINT).Value = sIP Or _
-            receivedStatus = CustomDataTypes.ReplyToBRARALIX.IncorrectMessageForm Then
+            receivedStatus = CustomDataTypes.ReplyToBRARALIX.corrupted Then
                 With grdReport
                     Select Case receivedStatus
-                        Case ReplyToBRARALIX.ClockingReceived
+                        Case ReplyToBRARALIX.terminalClockingsReceived
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Value = clockingsCount.ToString _
                                 & My.Resources.Messages.txtClockings
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Style.ForeColor = Color.Green
-                        Case ReplyToBRARALIX.ClocingMessageFailed
+                        Case ReplyToBRARALIX.failed
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Value = My.Resources.Messages.txtFailed
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Style.ForeColor = Color.Red
                         Case ReplyToBRARALIX.TerminalOffLine
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Value = My.Resources.Messages.txtOffLine
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Style.ForeColor = Color.Red
-                        Case ReplyToBRARALIX.IncorrectMessageForm
+                        Case ReplyToBRARALIX.corrupted
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Value = My.Resources.Messages.txtMsgCorrupted
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Style.ForeColor = Color.Red
-                        Case ReplyToBRARALIX.ClockingRequst 'message is sent
+                        Case ReplyToBRARALIX.RequestIsSent 'message is sent
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Value = My.Resources.Messages.txtCollecting
                             .Rows.Item(i).Cells(DGVSENDING_COLNAME_STATUS).Style.ForeColor = Color.SeaGreen
                     End Select
@@ -1313,7 +1313,7 @@ Public Class frmSendData
                     ' ClockingRequst only shows that collecting has started. Every other status
                     ' counts as a final answer. A second final answer for the same address
                     ' increments the count again.
-                    If receivedStatus <> ReplyToBRARALIX.ClockingRequst Then
+                    If receivedStatus <> ReplyToBRARALIX.RequestIsSent Then
                         iReceivedClockingCount = iReceivedClockingCount + 1
                     End If
 
@@ -1324,7 +1324,7 @@ Public Class frmSendData
 
 
                     Dim iAllTermForClocking As Integer
-                    If appMode = ClientApplication.SysX_GetCl Then
+                    If appMode = ClientApplication.SysXcollectCl Then
                         iAllTermForClocking = selectedTermIDs.Length
                     Else
                         ' The expected total comes from selectedTermIDs in SysX_GetCl and from
@@ -1344,7 +1344,7 @@ Public Class frmSendData
                     End If
                     ' For a single-terminal status only the first matching row is processed.
                     ' IncorrectMessageForm continues through all rows.
-                    If receivedStatus <> ReplyToBRARALIX.IncorrectMessageForm Then
+                    If receivedStatus <> ReplyToBRARALIX.corrupted Then
                         Return result
                     End If
                 End With
@@ -1362,7 +1362,7 @@ Public Class frmSendData
         Dim cmsRequest As DataSet
         Dim dt As DataTable = Nothing
 
-        dt = CMSclientCommon.CreateCMSclientDataTable(MessageType.Data_Request, m_sendingIndex, CMSRequestType.Clocking)
+        dt = CMSclientCommon.CreateCMSclientDataTable(MessageType.Data_Request, m_sendingIndex, CMSRequestType.rqSendClocking)
 
         Dim arrayDT(1) As DataTable
         arrayDT(0) = dt
@@ -1450,7 +1450,7 @@ Public Class frmSendData
                    ByVal timeBankTo As Date)
 
         Me.InitializeComponent()
-        appMode = ClientApplication.SysX_Desktop
+        appMode = ClientApplication.SystemX
         sendingProgress = Procedures.SysXcommon.SendingStatus.Ready
 
         sCMSendPoint = CMSaddress
@@ -1488,7 +1488,7 @@ Public Class frmSendData
                ByVal getStatusInterval As Integer)
 
         Me.InitializeComponent()
-        appMode = ClientApplication.SysX_GetCl
+        appMode = ClientApplication.SysXcollectCl
 
         Me.InitialSettingsCollectClockings()
 
@@ -1635,7 +1635,7 @@ Public Class frmSendData
 
         Dim dgvMain As DataGridView
         Select Case appMode
-            Case ClientApplication.BRARALIX_GetCl, ClientApplication.SysX_GetCl
+            Case ClientApplication.POKcollectCl, ClientApplication.SysXcollectCl
                 dgvMain = grdReport
             Case Else : dgvMain = grdReport
         End Select
@@ -1679,7 +1679,7 @@ Public Class frmSendData
     Private Sub AdjustControlLocations(ByVal Mode As SendingMode)
         Dim dgvMain As DataGridView
         Select Case appMode
-            Case ClientApplication.BRARALIX_GetCl, ClientApplication.SysX_GetCl
+            Case ClientApplication.POKcollectCl, ClientApplication.SysXcollectCl
                 dgvMain = grdReport
             Case Else : dgvMain = grdReport
         End Select
@@ -1734,7 +1734,7 @@ Public Class frmSendData
     Private Sub AddGridColumns()
         With grdReport
             Select Case appMode
-                Case ClientApplication.BRARALIX_GetCl, ClientApplication.SysX_GetCl
+                Case ClientApplication.POKcollectCl, ClientApplication.SysXcollectCl
                     .Columns.Add(DGVSENDING_COLNAME_TERMINALID, "ID")
                     .Columns(DGVSENDING_COLNAME_TERMINALID).Visible = False
             End Select
@@ -1742,8 +1742,8 @@ Public Class frmSendData
             .Columns.Add(DGVSENDING_COLNAME_TERMINAL, My.Resources.Messages.colTermName)
             .Columns.Add(DGVSENDING_COLNAME_ENDPOINT, My.Resources.Messages.colTermIP)
             Select Case appMode
-                Case ClientApplication.BRARALIX_Desktop, _
-                    ClientApplication.SysX_Desktop
+                Case ClientApplication.BRARALIX, _
+                    ClientApplication.SystemX
                     .Columns.Add(DGVSENDING_COLNAME_TABLE, My.Resources.Messages.colTableName)
                     .Columns(DGVSENDING_COLNAME_TABLE).Width = 107
             End Select
@@ -1752,7 +1752,7 @@ Public Class frmSendData
             .Columns.Add(DGVSENDING_COLNAME_COMMENTS, My.Resources.Messages.colComments)
 
             Select Case appMode
-                Case ClientApplication.BRARALIX_Desktop, ClientApplication.SysX_Desktop
+                Case ClientApplication.BRARALIX, ClientApplication.SystemX
 
                     .Columns.Add(DGVSENDING_COLNAME_SYSCOLUMN, "sysStatus")
                     .Columns(DGVSENDING_COLNAME_SYSCOLUMN).Visible = False
@@ -1866,7 +1866,7 @@ Public Class frmSendData
     Private Sub FillGridWithCregTerminalsForReceiving()
         Dim times() As String = Nothing
         Dim count As Integer
-        If Me.appMode = ClientApplication.SysX_GetCl Then
+        If Me.appMode = ClientApplication.SysXcollectCl Then
             count = Me.selectedCregStatuses.Length
         Else
             count = Me.m_terminalList.Length
@@ -1877,7 +1877,7 @@ Public Class frmSendData
             Dim sName As String
             Dim sStatus As String
             Dim sIP As String
-            If Me.appMode = ClientApplication.SysX_GetCl Then
+            If Me.appMode = ClientApplication.SysXcollectCl Then
                 sID = selectedCregStatuses(t).TerminalId.ToString
                 sName = selectedCregStatuses(t).Name
                 sStatus = My.Resources.Messages.txtWaiting
@@ -1908,7 +1908,7 @@ Public Class frmSendData
     Private Sub FillGridWithWebClocksForReceiving()
         Dim times() As String = Nothing
         Dim count As Integer
-        If Me.appMode = ClientApplication.SysX_GetCl Then
+        If Me.appMode = ClientApplication.SysXcollectCl Then
             count = Me.selectedWebClocks.Length
         Else
             Throw New ArgumentException("Currently BRARALIX mode is not supported")
@@ -1925,7 +1925,7 @@ Public Class frmSendData
             Dim sName As String
             Dim sStatus As String
             Dim sIP As String
-            If Me.appMode = ClientApplication.SysX_GetCl Then
+            If Me.appMode = ClientApplication.SysXcollectCl Then
                 sID = selectedWebClocks(t).TerminalID.ToString
                 sName = selectedWebClocks(t).Name
                 sStatus = My.Resources.Messages.txtWaiting
@@ -1966,10 +1966,10 @@ Public Class frmSendData
 
     Private Sub PopulateGrid()
         Select Case Me.appMode
-            Case ClientApplication.BRARALIX_Desktop, ClientApplication.SysX_Desktop
+            Case ClientApplication.BRARALIX, ClientApplication.SystemX
                 If TerminalsExist Then FillGridWithCregTerminalsForSending()
                 If TerminalsWebExist Then FillGridWithWebClocksForSending()
-            Case ClientApplication.BRARALIX_GetCl, ClientApplication.SysX_GetCl
+            Case ClientApplication.POKcollectCl, ClientApplication.SysXcollectCl
                 If TerminalsExist Then FillGridWithCregTerminalsForReceiving()
                 If TerminalsWebExist Then FillGridWithWebClocksForReceiving()
         End Select
@@ -1978,14 +1978,14 @@ Public Class frmSendData
     Private Sub InitCregProgressLabel()
         Dim iTermCount As Integer
         Select Case Me.appMode
-            Case ClientApplication.BRARALIX_GetCl
+            Case ClientApplication.POKcollectCl
                 iTermCount = If(Me.m_terminalList Is Nothing, 0, Me.m_terminalList.Length)
-            Case ClientApplication.SysX_GetCl
+            Case ClientApplication.SysXcollectCl
                 iTermCount = If(Me.selectedTermIDs Is Nothing, 0, Me.selectedTermIDs.Length)
         End Select
 
         Select Case Me.appMode
-            Case ClientApplication.BRARALIX_GetCl, ClientApplication.SysX_GetCl
+            Case ClientApplication.POKcollectCl, ClientApplication.SysXcollectCl
                 lblProgressCreg.Text = My.Resources.Messages.txtAllTerm & iTermCount.ToString & My.Resources.Messages.txtReceivedClock & Me.iReceivedClockingCount.ToString
         End Select
     End Sub
@@ -2426,7 +2426,7 @@ Public Class frmSendData
                                     New Sender.SendingResult(AddressOf SendingResult), _
                                     m_filePath)
             m_senderToCMS.StartSending(m_sendingIndex)
-            m_senderToCMS.SetData(dsCMSRequest, CmsEndPoint, MessageType.Data_Transfer, m_sendingIndex, CustomDataTypes.FileType.Not_File)
+            m_senderToCMS.SetData(dsCMSRequest, CmsEndPoint, MessageType.msgPOKclient, m_sendingIndex, CustomDataTypes.FileType.undefined)
 
         End If
 
@@ -2522,8 +2522,8 @@ Public Class frmSendData
 
         dtCMSsystemCreg = CommonProcedures.CreateCMSclientDataTable(MessageType.All_Data_Request, _
                                  m_sendingIndex, m_sendingIndex, _
-                                 CMSRequestType.All_date, _
-                                 ClientApplication.SysX_Desktop, _
+                                 CMSRequestType.undefined, _
+                                 ClientApplication.SystemX, _
                                  CMSTableList, sConnectionStr, _
                                  TimebankDateFrom.ToString("yyyy-MM-dd"), TimebankDateTo.ToString("yyyy-MM-dd"), 0)
 
@@ -2628,8 +2628,8 @@ Public Class frmSendData
         dtCMSsystemCreg = CommonProcedures.CreateCMSclientDataTable(MessageType.Data_Request, _
                         m_sendingIndex, _
                         m_sendingIndex, _
-                        CMSRequestType.Clocking, _
-                        ClientApplication.SysX_Desktop, _
+                        CMSRequestType.rqSendClocking, _
+                        ClientApplication.SystemX, _
                         sConnectionStr, _
                         frmUpdateCMS.m_AppSettings.iUserID)
 
@@ -2678,7 +2678,7 @@ Public Class frmSendData
         If AbortSending() Then Exit Sub
 
         WriteLine("[" & Now.ToString & "] User ID " & frmUpdateCMS.m_AppSettings.iUserID.ToString & " has asked for clockings.")
-        If Not SendingDataOrGetClIsStarted(dsCMSRequest, CType(EndPoint, IPEndPoint), MessageType.Data_Transfer) Then Exit Sub
+        If Not SendingDataOrGetClIsStarted(dsCMSRequest, CType(EndPoint, IPEndPoint), MessageType.msgPOKclient) Then Exit Sub
 
         lblProgressCreg.Text = My.Resources.Messages.prgText_getClock5
         prgUpdateCreg.PerformStep()
@@ -2706,7 +2706,7 @@ Public Class frmSendData
 
             m_senderToCMS.StartSending(m_sendingIndex)
             lblProgressCreg.Text = My.Resources.SysXsendData.sendTxt2
-            m_senderToCMS.SetData(dsCMSRequest, CMSEndPoint, MessageType.Data_Transfer, m_sendingIndex, CustomDataTypes.FileType.Not_File)
+            m_senderToCMS.SetData(dsCMSRequest, CMSEndPoint, MessageType.msgPOKclient, m_sendingIndex, CustomDataTypes.FileType.undefined)
         Catch ex As Exception
             m_senderToCMS = Nothing
 
@@ -2762,9 +2762,9 @@ Public Class frmSendData
         If bCloseFormFlag Then Me.Close()
         If TerminalsWebExist AndAlso m_TaskWebRemoteIsFinished Then
             Select Case appMode
-                Case ClientApplication.SysX_Desktop
+                Case ClientApplication.SystemX
                     lblWebUpdateStatus.Text = AnalyzeSendResultGrid()
-                Case ClientApplication.SysX_GetCl
+                Case ClientApplication.SysXcollectCl
                     lblWebUpdateStatus.Text = AnalyzeRequestResultGrid()
                     lblWebUpdateStatus.Height = 60
             End Select

@@ -181,7 +181,7 @@ Public Class frmUpdateCMS
     Private Sub FillTablesCaptions()
         'FillList of the tables basing on the list of queries
         For i As Integer = 0 To m_tables.Length - 1
-            ' The resource key is "table" plus the enum name, so TableNames.T gives "tableT".
+            ' The resource key is "table" plus the enum name, so TableNames.TimeBanks gives "tableT".
             ' m_tables must already be loaded, and SetFormUICulture calls this too.
             m_tables(i).TableCaption = MsgBoxSourceFile.GetString("table" + m_tables(i).TableName.ToString)
         Next
@@ -377,11 +377,11 @@ Public Class frmUpdateCMS
             Select Case sTableName
                 Case CStr(CType(66, TableNames))
                     'Not displayed
-                Case CStr(TableNames.L)
+                Case CStr(TableNames.TerminalsList)
                     'Denied access table is not displayed
                 Case CStr(TableNames.TUR)
                     'Time update request table is not displayed
-                Case CStr(TableNames.T)
+                Case CStr(TableNames.TimeBanks)
                     'Staff state history table is displayed only if time bank is used
                     If bTimeBankUsed Then
                         chkList.Insert(iAdded, m_tables(i).TableCaption)

@@ -119,7 +119,7 @@ Public Class CommonProcedures
                                                    ByVal timeBankTo As String, ByVal userID As Integer) As DataTable
 
     Dim cmsClientTable As New DataTable
-    cmsClientTable.TableName = CustomDataTypes.TableNames.CMS_CLIENT.ToString
+    cmsClientTable.TableName = CustomDataTypes.TableNames.POKclientConfig.ToString
     'column names
     cmsClientTable.Columns.Add("Id", GetType(Integer))
     cmsClientTable.Columns.Add("port", GetType(Integer))
@@ -158,24 +158,24 @@ Public Class CommonProcedures
     tableRow(10) = Nothing
 
     Select Case msgType
-      Case CustomDataTypes.MessageType.Request_Backup
+      Case CustomDataTypes.MessageType.Data_Request
 
         tableRow(4) = requestType.ToString
         tableRow(5) = userID
 
         'add connection string parameters if it's SaaS version
-        If clientType = CustomDataTypes.ClientApplication.EXE_WEB_MANAGER Then
-          tableRow(6) = CustomDataTypes.ClientApplication.EXE_WEB_MANAGER
+        If clientType = CustomDataTypes.ClientApplication.SystemX Then
+          tableRow(6) = CustomDataTypes.ClientApplication.SystemX
           ' Uses the same key value as the Change_Time_Bank branch.
           tableRow(8) = Encode(ConStr, 85264)
         End If
 
       ' Other client types send only the base row for this message.
-      Case CustomDataTypes.MessageType.Change_Time_Bank
+      Case CustomDataTypes.MessageType.All_Data_Request
         'specify parameters, depending on a SaaS version
-        If clientType = CustomDataTypes.ClientApplication.EXE_WEB_MANAGER Then
+        If clientType = CustomDataTypes.ClientApplication.SystemX Then
           tableRow(5) = userID
-          tableRow(6) = CustomDataTypes.ClientApplication.EXE_WEB_MANAGER
+          tableRow(6) = CustomDataTypes.ClientApplication.SystemX
           tableRow(7) = sendingTablesIndexes
           tableRow(8) = Encode(ConStr, 85264)
           tableRow(9) = timeBankFrom
@@ -228,7 +228,7 @@ Public Class CommonProcedures
 
   Public Shared Function TerminalsToDataTable(ByVal terminalsList() As CustomDataTypes.Terminals) As DataTable
     Dim terminalsTable As New DataTable
-    terminalsTable.TableName = CustomDataTypes.TableNames.TERMINALS.ToString
+    terminalsTable.TableName = CustomDataTypes.TableNames.TerminalsList.ToString
     'column names
     terminalsTable.Columns.Add("Id", GetType(Integer))
     terminalsTable.Columns.Add("Name", GetType(String))
@@ -251,7 +251,7 @@ Public Class CommonProcedures
 
   Public Shared Function WebTerminalsToDataTable(ByVal terminalsList() As CustomDataTypes.TerminalWeb) As DataTable
     Dim terminalsTable As New DataTable
-    terminalsTable.TableName = CustomDataTypes.TableNames.TERMINALS.ToString
+    terminalsTable.TableName = CustomDataTypes.TableNames.TerminalsList.ToString
     'column names
     terminalsTable.Columns.Add("Id", GetType(Integer))
     terminalsTable.Columns.Add("Name", GetType(String))
@@ -376,7 +376,7 @@ Public Class CommonProcedures
 
   Public Shared Function QueryListToDataTable(ByVal queryList() As CustomDataTypes.QueryToTable) As DataTable
     Dim queryTable As New DataTable
-    queryTable.TableName = CustomDataTypes.TableNames.QUERY_LIST.ToString
+    queryTable.TableName = CustomDataTypes.TableNames.AllTables.ToString
     'column names
     queryTable.Columns.Add("TableName", GetType(String))
     queryTable.Columns.Add("TableCaption", GetType(String))
@@ -541,13 +541,13 @@ Public Class CommonProcedures
           query = query.Replace("%1", departments)
         End If
 
-      Case CustomDataTypes.TableNames.TERMINAL_TYPES
+      Case CustomDataTypes.TableNames.AllTerminals
         query = query.Replace("%1", WinCEterminalType)
 
-      Case CustomDataTypes.TableNames.TERMINAL_SETTINGS
+      Case CustomDataTypes.TableNames.SelectedTerminals
         query = query.Replace("%1", sTerminalIds)
 
-      Case CustomDataTypes.TableNames.TERMINAL_MESSAGES
+      Case CustomDataTypes.TableNames.Messages
         If IsNothing(departments) OrElse departments = String.Empty Then
           ' Both spellings of the department clause are removed. %3 is today's date.
           query = query.Replace("AND AVDELING.AVD_NR in (%1)", "").Replace("AND PERSON.AVD_NR in (%1)", "").Replace("%2", sTerminalIds).Replace("%3", SQLStrings.ConvertToSQLDate(Now))
@@ -555,10 +555,10 @@ Public Class CommonProcedures
           query = query.Replace("%1", departments).Replace("%2", sTerminalIds).Replace("%3", SQLStrings.ConvertToSQLDate(Now))
         End If
 
-      Case CustomDataTypes.TableNames.TERMINALS
+      Case CustomDataTypes.TableNames.TerminalsList
         query = query.Replace("%1", departments).Replace("%2", WinCEterminalType)
 
-      Case CustomDataTypes.TableNames.SCHEDULES, CustomDataTypes.TableNames.SCHEDULE_SHIFTS
+      Case CustomDataTypes.TableNames.SCHEDULES, CustomDataTypes.TableNames.PlannedBreaks
         Dim datLastDay As DateTime
         Dim sFilledQuery As String
         ' The window always starts on the Monday of the current week. A range of 3 gives Monday

@@ -202,7 +202,7 @@ Partial Public Class CustomConverter
         'Returns the specified lenght in a bytes array.----------------------------------------
         Dim dimension1(4) As Byte
         dimension1(0) = CByte(msgType)
-        If msgType = CustomDataTypes.MessageType.imgResp Then
+        If msgType = CustomDataTypes.MessageType.msgFile Then
             dimension1(1) = CByte(fileType)
             If lengthOrID > 9999 Then
                 lengthOrID = 0
@@ -236,7 +236,7 @@ Partial Public Class CustomConverter
         Dim fs As New FileStream(fileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
         Dim Downbytes As New BinaryReader(fs)
         fileBuffer = Downbytes.ReadBytes(CInt(fs.Length))
-        If msgType = CustomDataTypes.MessageType.imgResp Then
+        If msgType = CustomDataTypes.MessageType.msgFile Then
             fileSize = FileLegthToBytes(fileID, msgType, flType)
         Else
             fileSize = FileLegthToBytes(CInt(fs.Length), msgType)
@@ -284,12 +284,12 @@ Partial Public Class CustomConverter
                                             ByVal objectType As CustomDataTypes.MessageType) As Boolean
         Try
             Select Case objectType
-                Case CustomDataTypes.MessageType.Table, CustomDataTypes.MessageType.TabSetUpAck
+                Case CustomDataTypes.MessageType.msgDataTable, CustomDataTypes.MessageType.msgTerminalSettings
                     Dim dTable As New DataTable
                     dTable = obj
                     dTable.WriteXml(filePath, XmlWriteMode.WriteSchema)
                     Return True
-                Case CustomDataTypes.MessageType.Dataset, CustomDataTypes.MessageType.PDataset, CustomDataTypes.MessageType.Clocking
+                Case CustomDataTypes.MessageType.msgDataSet, CustomDataTypes.MessageType.msgPOKclient, CustomDataTypes.MessageType.msgClocking
                     Dim dSet As New DataSet
                     dSet = obj
                     dSet.WriteXml(filePath, XmlWriteMode.WriteSchema)
@@ -509,27 +509,27 @@ Partial Public Class CustomConverter
         Dim arrayData() As Byte = Nothing
         Try
             Select Case msgType
-                Case CustomDataTypes.MessageType.Querry
+                Case CustomDataTypes.MessageType.msgQueryToDataTable
                     arrayData = GetBytesW(New String(CStr(anyData).ToCharArray), msgType)
-                Case CustomDataTypes.MessageType.imgResp
+                Case CustomDataTypes.MessageType.msgFile
                     Try
                         arrayData = FileToBinaryArray(CStr(anyData), msgType, flType, fileID)
                     Catch ex As Exception
                         Trace.WriteLine("@GetArrayFromData / FAILED to convert file To Byte Array.")
                         Trace.WriteLine("@ERROR:" & ex.Message)
                     End Try
-                Case CustomDataTypes.MessageType.CMSreq
+                Case CustomDataTypes.MessageType.msgCMSRequest
                     Dim request As CustomDataTypes.CMSRequest = anyData
                     arrayData = CMSRequestToBytes(request)
-                Case CustomDataTypes.MessageType.CRegAdmnReq
+                Case CustomDataTypes.MessageType.msgCRegAdminRequest
                     Dim request As CustomDataTypes.CRegAdminRequest = anyData
                     arrayData = CRegAdminRequestToBytes(request)
                     If arrayData.Length < 8 Then 'No data longer than 2 BRARALIX IDs at this moment
                         arrayData = Nothing
                     End If
-                Case CustomDataTypes.MessageType.Table, CustomDataTypes.MessageType.Dataset, _
-                    CustomDataTypes.MessageType.PDataset, CustomDataTypes.MessageType.TabSetUpAck, _
-                    CustomDataTypes.MessageType.Clocking
+                Case CustomDataTypes.MessageType.msgDataTable, CustomDataTypes.MessageType.msgDataSet, _
+                    CustomDataTypes.MessageType.msgPOKclient, CustomDataTypes.MessageType.msgTerminalSettings, _
+                    CustomDataTypes.MessageType.msgClocking
                     Dim XMLFilePath As String = filePath & "SendingTable.xml"
                     If System.IO.File.Exists(XMLFilePath) Then
                         Try
@@ -572,7 +572,7 @@ Partial Public Class CustomConverter
         'Send an admin request.
         Dim requestBytes(11) As Byte
         Dim msgBytes() As Byte = Nothing
-        requestBytes(0) = CByte(CustomDataTypes.MessageType.CRegAdmnReq)
+        requestBytes(0) = CByte(CustomDataTypes.MessageType.msgCRegAdminRequest)
         requestBytes(1) = CByte(request.Type)
         Try
             Array.Copy(IPaddressToBytes(request.CRegAdminIP), 0, requestBytes, 2, 4)
@@ -606,11 +606,11 @@ Partial Public Class CustomConverter
         Dim receivedDataSet As DataSet
         Try
             Select Case objectType
-                Case CustomDataTypes.MessageType.Table, CustomDataTypes.MessageType.TabSetUp
+                Case CustomDataTypes.MessageType.msgDataTable, CustomDataTypes.MessageType.msgTerminalSettings
                     receivedDataTable = New DataTable
                     receivedDataTable.ReadXml(filePath)
                     Return receivedDataTable
-                Case CustomDataTypes.MessageType.Dataset, CustomDataTypes.MessageType.PDataset, CustomDataTypes.MessageType.Clocking
+                Case CustomDataTypes.MessageType.msgDataSet, CustomDataTypes.MessageType.msgPOKclient, CustomDataTypes.MessageType.msgClocking
                     receivedDataSet = New DataSet
                     receivedDataSet.ReadXml(filePath, XmlReadMode.ReadSchema)
                     Return receivedDataSet
@@ -641,7 +641,7 @@ Partial Public Class CustomConverter
         Dim returnObject As Object = Nothing
         Try
             Select Case msgType
-                Case CustomDataTypes.MessageType.Querry
+                Case CustomDataTypes.MessageType.msgQueryToDataTable
                     '- Extraction of the information from the W querry string
                     Dim totalBytes() As Byte = Nothing
                     Dim buffer() As Byte
@@ -664,16 +664,16 @@ Partial Public Class CustomConverter
                     Loop
                     querryText = DecodeQueryW(totalBytes, totalBytes.Length - 1) 'Length of the total bytes without the first byte indicating network service, e.i. (W or Q)
                     returnObject = querryText
-                Case CustomDataTypes.MessageType.Dataset, CustomDataTypes.MessageType.PDataset, _
-                    CustomDataTypes.MessageType.Table, CustomDataTypes.MessageType.TabSetUp, _
-                    CustomDataTypes.MessageType.Clocking
+                Case CustomDataTypes.MessageType.msgDataSet, CustomDataTypes.MessageType.msgPOKclient, _
+                    CustomDataTypes.MessageType.msgDataTable, CustomDataTypes.MessageType.msgTerminalSettings, _
+                    CustomDataTypes.MessageType.msgClocking
                     TempFileName = ReceiveFile(CurrentSocket, msgType, flType, tempFilePath)
                     If IsNothing(TempFileName) Then
                         Trace.WriteLine("[" & Now.ToString & "] @NetworkStreamToObject / Failed to receive network stream.")
                         Return Nothing
                     End If
                     returnObject = FileToObject(TempFileName, msgType)
-                Case CustomDataTypes.MessageType.CMSreq
+                Case CustomDataTypes.MessageType.msgCMSRequest
                     CurrentSocket.Receive(Downbytes, Downbytes.Length, SocketFlags.None)
                     Dim CMSrequest As CustomDataTypes.CMSRequest = ArrayToCMSRequest(Downbytes)
                     CMSrequest.IP = Nothing
@@ -681,7 +681,7 @@ Partial Public Class CustomConverter
                         Trace.WriteLine("@NetworkStreamToObject / Error getting port to reply for request.")
                     End If
                     returnObject = CMSrequest
-                Case CustomDataTypes.MessageType.ClockingsUpload
+                Case CustomDataTypes.MessageType.msgUpdateINNtable
                     '1- Receive the file
                     Dim FI As New CustomDataTypes.FileNameAndAdditionalInfo
                     FI = ReceiveFileWithInfo(CurrentSocket, 10, tempFilePath)
@@ -691,9 +691,9 @@ Partial Public Class CustomConverter
                     End If
                     Dim convInfo As New CustomDataTypes.ClockingsToCMS
                     convInfo = BytesToClockingsSet(FI.info)
-                    convInfo.Clockings = FileToObject(FI.Name, CustomDataTypes.MessageType.Table)
+                    convInfo.Clockings = FileToObject(FI.Name, CustomDataTypes.MessageType.msgDataTable)
                     returnObject = convInfo
-                Case CustomDataTypes.MessageType.imgResp
+                Case CustomDataTypes.MessageType.msgFile
                     Dim tempFileName1 As String = ReceiveFile(CurrentSocket, msgType, flType, tempFilePath)
                     returnObject = tempFileName1
                 Case Else

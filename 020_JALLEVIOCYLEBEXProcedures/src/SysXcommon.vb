@@ -120,6 +120,13 @@ Public Class SysXcommon
         listeningForReports
         closingListener
         listenerIsClosed
+        ' The names the CMS client form uses.
+        Ready = notStarted
+        Not_Start = abortSending
+        Waiting_CMS = sendingComplete
+        Get_Status = listeningForReports
+        Force_Close = closingListener
+        Stop_GetStatus = listenerIsClosed
     End Enum
     Public Structure TerminalsStatus
         Public TerminalId As Integer

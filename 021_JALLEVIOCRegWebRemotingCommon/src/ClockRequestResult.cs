@@ -9,6 +9,8 @@ namespace JALLEVIO.CRegWeb.Remoting.Common
         NoData,
         Offline,
         Failed,
-        Success
+        Success,
+        Finished = Success,
+        Started = Retrieving
     }
 }

@@ -8,6 +8,7 @@ namespace JALLEVIO.CRegWeb.Remoting.Common
         Success,
         Failed,
         NoData,
-        Offline
+        Offline,
+        Skipped = NoData
     }
 }

@@ -917,24 +917,34 @@ Public Class clsDataControl
         If Not URLExists() Then
             Return String.Empty
         Else
-            Dim URL As String = CType(ExecuteScalar(ScalarTypes.Get_URL, Nothing), String)
+            Dim URL As String = CType(ExecuteScalar(ScalarTypes.Get_URL, ManagerArgs()), String)
             Return URL
         End If
     End Function
 
     Public Function ScheduleSMS_ShowName() As Boolean
-        Dim isShown As Boolean = CType(ExecuteScalar(ScalarTypes.ScheduleSMS_ShowName, Nothing), Boolean)
+        Dim isShown As Boolean = CType(ExecuteScalar(ScalarTypes.ScheduleSMS_ShowName, ManagerArgs()), Boolean)
         Return isShown
     End Function
 
     Private Function URLExists() As Boolean
-        Dim Exists As Boolean = CType(ExecuteScalar(ScalarTypes.URLExistence, Nothing), Boolean)
+        Dim Exists As Boolean = CType(ExecuteScalar(ScalarTypes.URLExistence, ManagerArgs()), Boolean)
         Return Exists
     End Function
 
     Private Function ConfigExists_ScheduleSMS_ShowName() As Boolean
-        Dim ConfigExists As Boolean = CType(ExecuteScalar(ScalarTypes.ConfigExistence_ScheduleSMS_ShowName, Nothing), Boolean)
+        Dim ConfigExists As Boolean = CType(ExecuteScalar(ScalarTypes.ConfigExistence_ScheduleSMS_ShowName, ManagerArgs()), Boolean)
         Return ConfigExists
+    End Function
+
+    ''' <summary>
+    ''' The settings are stored per manager, so they are read for the same manager.
+    ''' </summary>
+    Private Function ManagerArgs() As QueryParameters
+        Dim Args As New QueryParameters
+        Args.SQLParameters = New SqlParameter() {New SqlParameter("@MANAGER_ID", SqlDbType.Int)}
+        Args.SQLParameters(0).Value = ManagerID
+        Return Args
     End Function
 
     Public Sub StoreRemObjURL(ByVal URL As String)
@@ -1448,7 +1458,7 @@ Public Class clsDataControl
             tmpReceiver = New clsSMSwithReceivers
             SMSHeader = ""
             ScheduleSMS_ShowName()
-            tmpReceiver.SMS = AssembleMessage(CurrSchedule.SCHEDULE(), SchBegin, SchEnd)
+            tmpReceiver.SMS = AssembleMessage(CurrSchedule.SCHEDULE, SchBegin, SchEnd)
             Dim Employee As Integer
             For Each Employee In CurrSchedule.RECEIVERS
                 tmpReceiver.Receivers.Add(Employee)

@@ -18,6 +18,8 @@ static class TSql
     public static string Rewrite(string sql)
     {
         string top = null;
+        // EXEC dbo.name @a, @b  (a procedure called from a text command)
+        sql = Regex.Replace(sql, @"^\s*EXEC(?:UTE)?\s+(?:dbo\.)?(\w+)\s*(.*?)\s*$", "CALL $1($2)", RegexOptions.IgnoreCase | RegexOptions.Singleline);
         sql = Forms.Replace(sql, m =>
         {
             var v = m.Value;

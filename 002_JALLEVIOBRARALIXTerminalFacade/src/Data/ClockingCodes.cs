@@ -2,9 +2,6 @@ using System.Data.SqlClient;
 using System.Xml.XPath;
 using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
-using JALLEVIO.BRARALIX.Common.Validation;
-using JALLEVIO.BRARALIX.TimeAndAttendanceFacade;
-using JALLEVIO.BRARALIX.TimeAndAttendanceFacade.Data;
 using JALLEVIO.BRARALIX.TerminalFacade.Data;
 
 namespace JALLEVIO.BRARALIX.TerminalFacade.Data

@@ -132,7 +132,7 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
                     employeeID,
                     secondDepID,
                     time,
-                    RegCodes.ClockIn,
+                    RegCodes.In,
                     fromWeb);
             }
         }
@@ -166,10 +166,10 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
             {
                 case ClockingCodes.FirstTimeClockIn:
                 case ClockingCodes.ClockIn:
-                    return RegCodes.ClockIn;
+                    return RegCodes.In;
                 case ClockingCodes.ClockOut:
                 case ClockingCodes.DepChange:
-                    return RegCodes.ClockOut;
+                    return RegCodes.Out;
                 case ClockingCodes.BreakIn:
                     return RegCodes.BreakIn;
                 case ClockingCodes.BreakOut:

@@ -5,7 +5,6 @@ using System.Security.Principal;
 
 using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
-using JALLEVIO.BRARALIX.Common.Config;
 using JALLEVIO.BRARALIX.BusinessFacade;
 
 namespace JALLEVIO.BRARALIX.TerminalFacade.Data
@@ -138,6 +137,7 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
             if(costBudgetRows != null)
             {
                 string countryCode = CommonFunctions.GetCountryCodeFromCurrency(currency, countries);
+                string budgetCurrency = countryCode != null ? "EUR" : currency;
 
                 foreach(DataRow costBudget in costBudgetRows.Rows)
                 {
@@ -151,13 +151,13 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
 
                     // Every row comes back as a change even where only one cell was edited; null
                     // cells become deletes.
-                    budgetRow = budget.AddNewRow(departmentID, date, 1, convertToBudgetCurrency(turnover, countries, countryCode));
+                    budgetRow = budget.AddNewRow(departmentID, date, 1, convertToBudgetCurrency(turnover, countries, countryCode), budgetCurrency);
                     setBudgetRowState(budgetRow, costBudget.RowState, turnover);
 
-                    budgetRow = budget.AddNewRow(departmentID, date, 2, convertToBudgetCurrency(workCost, countries, countryCode));
+                    budgetRow = budget.AddNewRow(departmentID, date, 2, convertToBudgetCurrency(workCost, countries, countryCode), budgetCurrency);
                     setBudgetRowState(budgetRow, costBudget.RowState, workCost);
 
-                    budgetRow = budgetRealSale.AddNewRow(departmentID, date, convertToBudgetCurrency(realTurnover, countries, countryCode));
+                    budgetRow = budgetRealSale.AddNewRow(departmentID, date, convertToBudgetCurrency(realTurnover, countries, countryCode), budgetCurrency);
                     setBudgetRowState(budgetRow, costBudget.RowState, realTurnover);
                 }
             }

@@ -2,7 +2,6 @@ using System;
 using System.Data;
 using System.ComponentModel;
 
-using JALLEVIO.BRARALIX.Common.Config;
 using JALLEVIO.BRARALIX.Common.Data;
 using JALLEVIO.BRARALIX.BusinessFacade;
 

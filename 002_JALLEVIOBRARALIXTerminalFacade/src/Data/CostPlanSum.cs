@@ -86,9 +86,9 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
             // selects a specific category, any other Extra prefix falls to other extra pay, and
             // the rest is ordinary salary.
             string postfix = "Extra";
-            string extraPayTypeExtraVPName = String.Format("{0}_{1}", postfix, ExtraPayTypes.ExtraVP.ToString());
-            string extraPayTypeExtraSocName = String.Format("{0}_{1}", postfix, ExtraPayTypes.ExtraSoc.ToString());
-            string extraPayTypeExtraInsName = String.Format("{0}_{1}", postfix, ExtraPayTypes.ExtraIns.ToString());
+            string extraPayTypeExtraVPName = String.Format("{0}_{1}", postfix, ExtraPayTypes.VacationPay.ToString());
+            string extraPayTypeExtraSocName = String.Format("{0}_{1}", postfix, ExtraPayTypes.SocialSecurity.ToString());
+            string extraPayTypeExtraInsName = String.Format("{0}_{1}", postfix, ExtraPayTypes.InsurancePay.ToString());
 
             foreach (DataRow row in exportResultSum.Rows)
             {
@@ -184,9 +184,9 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
             string convertToCurrency)
         {
             string postfix = "Extra";
-            string extraPayTypeExtraVPName = String.Format("{0}_{1}", postfix, ExtraPayTypes.ExtraVP.ToString());
-            string extraPayTypeExtraSocName = String.Format("{0}_{1}", postfix, ExtraPayTypes.ExtraSoc.ToString());
-            string extraPayTypeExtraInsName = String.Format("{0}_{1}", postfix, ExtraPayTypes.ExtraIns.ToString());
+            string extraPayTypeExtraVPName = String.Format("{0}_{1}", postfix, ExtraPayTypes.VacationPay.ToString());
+            string extraPayTypeExtraSocName = String.Format("{0}_{1}", postfix, ExtraPayTypes.SocialSecurity.ToString());
+            string extraPayTypeExtraInsName = String.Format("{0}_{1}", postfix, ExtraPayTypes.InsurancePay.ToString());
 
 			DataRow planRow = FindAddRow(regDaySpec.PlanDate);
 			addToRowValue(ref planRow, AGREED_HOURS_FIELD, (decimal) regDaySpec.AgreedTime.TotalHours);

@@ -5,7 +5,6 @@ using System.Security.Principal;
 
 using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
-using JALLEVIO.BRARALIX.Common.Config;
 using JALLEVIO.BRARALIX.BusinessFacade;
 
 namespace JALLEVIO.BRARALIX.TerminalFacade.Data
@@ -172,7 +171,8 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
                             valueBudgetCurrency = convertToBudgetCurrency(value, countries, countryCode);
                         }
 
-                        DataRow budgetRow = budget.AddNewRow(departmentID, date, typeId, valueBudgetCurrency);
+                        DataRow budgetRow = budget.AddNewRow(departmentID, date, typeId, valueBudgetCurrency,
+                            (typeId == 1 || typeId == 2) && countryCode != null ? "EUR" : currency);
 
                         // The row state is forced after adding so saving treats it as an update or
                         // delete rather than an insert.
@@ -180,7 +180,8 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
                     }
                     else // El tipo Real
                     {
-                        DataRow budgetRow = budgetRealSale.AddNewRow(departmentID, date, convertToBudgetCurrency(value, countries, countryCode));
+                        DataRow budgetRow = budgetRealSale.AddNewRow(departmentID, date, convertToBudgetCurrency(value, countries, countryCode),
+                            countryCode != null ? "EUR" : currency);
 
                         setBudgetRowState(budgetRow, costTypedBudget.RowState, value);
                     }

@@ -4,7 +4,6 @@ using System.Data;
 using System.Data.SqlClient;
 using System.ComponentModel;
 using JALLEVIO.BRARALIX.Common.Data;
-using JALLEVIO.Core.BusinessFacade;
 using JALLEVIO.BRARALIX.TerminalFacade.Data;
 
 namespace JALLEVIO.BRARALIX.TerminalFacade.Data
