@@ -2,6 +2,8 @@ Imports JALLEVIO.CYLEBEX.Enums_Structures
 Imports JALLEVIO.CYLEBEX.SQLClient
 Imports JALLEVIO.CYLEBEX.Procedures
 Imports System.Net
+Imports JALLEVIO.Common.Max
+Imports JALLEVIO.Security.Cryptography
 
 Public Class CMSclient
     Public Shared m_settings As CustomDataTypes.AppSettings
@@ -58,14 +60,18 @@ Public Class CMSclient
             Return strFailure
         End If
 
+        m_settings = CustomDataTypes.defaultAppSettings ' getting defaults
+
         Dim myTerminals(dsServados(1).Rows.Count - 1) As CustomDataTypes.Terminals
         myTerminals = CommonProcedures.DataTableToTerminals(dsServados(1), m_settings.sDepartmentsIds)
 
         Dim strSummary As String = "Request id" & vbNewLine & dsServados(0).Rows(0).Item("Id") & vbNewLine
 
-        m_settings = CustomDataTypes.defaultAppSettings ' getting defaults
-
-        m_settings.ConnectionString = CStr(dsServados(0).Rows(0).Item("connectionStr")) ' getting connectionString of current BRARALIX
+        If IsDBNull(dsServados(0).Rows(0).Item("connectionStr")) Then ' SysX clients send it coded
+            m_settings.ConnectionString = TwoWayCoding.Decode(CStr(dsServados(0).Rows(0).Item("codedConStr")), 85264)
+        Else
+            m_settings.ConnectionString = Sql.RemoveConnStrSubSection(CStr(dsServados(0).Rows(0).Item("connectionStr")), "Provider") ' getting connectionString of current BRARALIX
+        End If
         If (m_settings.ConnectionString.LastIndexOf("=") = m_settings.ConnectionString.Length - 1) Then
             m_settings.ConnectionString &= ClientIP.ToString
         End If
@@ -137,6 +143,7 @@ Public Class CMSclient
     Private Function SendResult(ByVal ClientIP As String, ByVal ClientPort As Integer, ByVal textToSend As String) As String
         Dim summaryResult As String = Nothing
         Dim cms As New SenderCMS
+        Listener.AddReport(ClientPort, textToSend) ' the client polls for it by request id (the port)
 
         ' Just a quick check
         summaryResult &= "Ping to client. Pinging " & ClientIP & vbNewLine
