@@ -282,6 +282,7 @@ namespace JALLEVIO.BRARALIX.TerminalFacade
 		{
 			// The connection string passes through AddEncryptionToConnStr before it is stored.
 			Configuration.ConnectionString = CommonFunctions.AddEncryptionToConnStr(connectionString);
+			Configuration.ShiftRoleTimeStringMarks = new ShiftRoleSystem().GetShiftRoles().GetTimeStringMarkDictionary();
 		}
 
 		#region General

@@ -1228,8 +1228,7 @@ SendEvent:
         Try
             Dim ChannelProtocol As String = RemotingProtocol
             Dim iPort As Int32 = INITIAL_PORT
-            JALLEVIO.Common.Max.Remoting.InitHttpChannel(ChannelProtocol, iPort, CONNECTION_TIMEOUT, iErrorCode, sErrorLocation, sErrorLocation, True)
-            Return True
+            Return JALLEVIO.Common.Max.Remoting.InitHttpChannel(ChannelProtocol, iPort, CONNECTION_TIMEOUT, iErrorCode, sErrorMessage, sErrorLocation, True)
         Catch ta As Threading.ThreadAbortException
             Throw
         Catch ex As Exception
@@ -1434,7 +1433,7 @@ SendEvent:
         Dim da As New SqlClient.SqlDataAdapter(QueryText, Connection)
         Dim ds As New Data.DataSet
         da.Fill(ds)
-        Dim dt As Data.DataTable = Me.DataSetToDataTable(ds, ResulTableName)
+        Dim dt As Data.DataTable = JALLEVIO.CYLEBEX.DataSetManagement.DataTypeConvertor.DataSetToDataTable(ds, ResulTableName)
         Return dt
     End Function
 
@@ -1468,24 +1467,6 @@ SendEvent:
         Catch ex As Exception
             Return Date.MinValue
         End Try
-    End Function
-
-    Private Function DataSetToDataTable(ByVal ds As Data.DataSet, ByVal tableName As String) As Data.DataTable
-        Dim dt As New Data.DataTable
-        If ds.Tables.Count = 0 Then
-            dt.TableName = tableName
-            Return dt
-        End If
-
-        'Copy columns
-        dt = ds.Tables(0).Clone
-        dt.TableName = tableName
-
-        'Copy rows (one per table in dataset)
-        For rowIndex As Int32 = 0 To ds.Tables.Count - 1
-            dt.Rows.Add(ds.Tables(rowIndex).Rows(0).ItemArray)
-        Next
-        Return dt
     End Function
 
     Private Sub GetTimeBankStrings(ByVal dtConfig As Data.DataTable, ByRef sTimeBankFrom As String, ByRef sTimeBankTo As String)

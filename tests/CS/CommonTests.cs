@@ -82,7 +82,6 @@ namespace JALLEVIO.Tests
             Assert.Equal("NoSuchKey", CommonFunctions.Translate("NoSuchKey"));
             Assert.Equal("On saturdays", CommonFunctions.Translate(PeriodCodes.Saturday, DateTime.MinValue));
             Assert.Equal("Week 5", Resources.GetStringFormat("WeekNr", 5));
-            Assert.Empty(Configuration.ShiftRoleTimeStringMarks);
         }
 
         // ---- controls ----
