@@ -149,6 +149,28 @@ Public Class frmCheck
     End Sub
 
     Private Sub bgwCheck_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwCheck.DoWork
+        Dim Data As clsForValidationThread = CType(e.Argument, clsForValidationThread)
+        Dim Accepted As Boolean
+        ' The channel is released again, so the SMS window can register its own.
+        Dim Channel As New Runtime.Remoting.Channels.Http.HttpClientChannel
+        Try
+            Runtime.Remoting.Channels.ChannelServices.RegisterChannel(Channel, False)
+            Dim Checker As iSMSLicenseCheck = CType(Activator.GetObject(GetType(iSMSLicenseCheck), Data.RemObjUrl), iSMSLicenseCheck)
+            Accepted = Checker.CheckSMSLicense(Data.BRARALIXLicense, Data.SMSLicense)
+        Catch ex As Exception
+            Data.ErrorMessage = ex.Message
+            Me.Invoke(New dShowMessage(AddressOf ShowExceptionMessage), MsgType.REM_EXCEPTION, ex.Message)
+            Return
+        Finally
+            Runtime.Remoting.Channels.ChannelServices.UnregisterChannel(Channel)
+        End Try
+        Try
+            If Accepted Then Me.Invoke(New dAddLicense(AddressOf DataControl.InsertLicense), Data.SMSLicense)
+            Me.Invoke(New dChangeFormStatus(AddressOf SetActivationStatus), Accepted)
+        Catch ex As Exception
+            Data.ErrorMessage = ex.Message
+            Me.Invoke(New dShowMessage(AddressOf ShowExceptionMessage), MsgType.APP_EXCEPTION, ex.Message)
+        End Try
     End Sub
 
 #End Region

@@ -118,9 +118,9 @@ Public Class CMSclient
         Dim ts As TimeSpan = (Now).Subtract(timeStart)
         strSummary &= "Time taken: " & ts.ToString & "." & vbNewLine
 
-        ' Send summary to BRARALIX through the Net
+        ' Send the report lines to BRARALIX through the Net; the summary stays in the log
         If bSendResult Then
-            strSummary &= SendResult(ClientIP.ToString, CInt(dsServados(0).Rows(0).Item("port")), strSummary)
+            strSummary &= SendResult(ClientIP.ToString, CInt(dsServados(0).Rows(0).Item("port")), String.Join(vbCrLf, cms.SendingReport))
         End If
 
         Return strSummary ' Means all commands were sent

@@ -25,6 +25,12 @@ Public Class SenderCMS
     Private m_Listener As Listener
 
     Private m_Sender As Sender
+    ''' <summary>
+    ''' SendTables' results as the CMS client's report grid reads them, one per terminal and table:
+    ''' "endpoint|name|table~OK, NO or No data~resend count, No such data in data base or Failed to get
+    ''' data from data base" (a terminal whose table could not be built is never tried).
+    ''' </summary>
+    Public SendingReport As New List(Of String)
 
     Public Sub New()
         ' With this constructor m_Listener stays Nothing, so the overload of ReceiveDeleteClocking
@@ -608,6 +614,9 @@ Public Class SenderCMS
             ' in order.
             res = res & DataFromPOKtoTerminal(checkedTables(table), checkedTerminals, CMSclient.m_settings)
             For index As Integer = 0 To checkedTerminals.GetUpperBound(0)
+                SendingReport.Add(checkedTerminals(index).TerminalEndPoint.ToString & "|" & checkedTerminals(index).Name & "|" & checkedTables(table).TableName.ToString & "~" & _
+                                  If(checkedTerminals(index).IsNoDataToSend, "No data~No such data in data base", If(checkedTerminals(index).GetSendingTimes = 0, "NO~Failed to get data from data base", _
+                                  If(checkedTerminals(index).RequestIsSent, "OK~", "NO~") & (checkedTerminals(index).GetSendingTimes - 1).ToString)))
                 'reinitialize sending status
                 checkedTerminals(index).Clear()
             Next

@@ -72,7 +72,7 @@ Public Class StartCMSUpdate
             ' does not stop loading.
             If Not IsNothing(CMSclientCommon.userSettings(0)) Then  'Language
                 Try
-                    Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo(CMSclientCommon.userSettings(0))
+                    Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo(CStr(CMSclientCommon.userSettings(0)))
                 Catch ex As Exception
                     MsgBox("Error: " & ex.Message, MsgBoxStyle.Information, ".Net / Send data / SetUICulture")
                 End Try

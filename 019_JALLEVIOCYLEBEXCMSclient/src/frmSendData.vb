@@ -1015,7 +1015,7 @@ Public Class frmSendData
         WriteLine("[" & Now.ToString & "] Report is received")
 
         Try
-            Dim report_lines() As String = sReport.Split(ControlChars.CrLf)
+            Dim report_lines() As String = sReport.Split(New String() {ControlChars.CrLf}, StringSplitOptions.None)
             For k As Integer = 0 To report_lines.Length - 1
                 ' Fields are separated by '|'. In send modes a line is ip|name|table groups. In
                 ' collect modes a line is marker|address|reply status|clocking count.

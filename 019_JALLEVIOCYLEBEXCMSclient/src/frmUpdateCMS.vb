@@ -16,6 +16,8 @@ Public Class frmUpdateCMS
     Private m_terminalList() As Terminals
     'List of tables for updating process (config file)
     Private m_tables() As QueryToTable
+    'm_tables index of each table list item
+    Private m_listedTables As New List(Of Integer)
     'Language jump table
     Private UICultureTable As New Hashtable
     'Logging is set up OK
@@ -282,8 +284,8 @@ Public Class frmUpdateCMS
         Dim SelectedList(chkLstTables.CheckedItems.Count - 1) As QueryToTable
         Dim i As Integer = 0
         For Each iChecked As Integer In chkLstTables.CheckedIndices
-            SelectedList(i) = m_tables(iChecked)
-            selectedTables(i) = m_tables(iChecked).TableName
+            SelectedList(i) = m_tables(m_listedTables(iChecked))
+            selectedTables(i) = m_tables(m_listedTables(iChecked)).TableName
             'Writing selected tables to log
             If i = 0 Then
                 Me.Write("Tables: " & SelectedList(i).TableName.ToString)
@@ -303,7 +305,7 @@ Public Class frmUpdateCMS
     Private Sub ChangeCaptionToTableListItems()
         'FillList of the tables basing on the list of queries
         For i As Integer = 0 To chkLstTables.Items.Count - 1
-            chkLstTables.Items(i) = m_tables(i).TableCaption
+            chkLstTables.Items(i) = m_tables(m_listedTables(i)).TableCaption
         Next
     End Sub
     Private Sub LoadTerminalAndTablesLists()
@@ -384,11 +386,11 @@ Public Class frmUpdateCMS
                 Case CStr(TableNames.TimeBanks)
                     'Staff state history table is displayed only if time bank is used
                     If bTimeBankUsed Then
-                        chkList.Insert(iAdded, m_tables(i).TableCaption)
+                        chkList.Insert(iAdded, m_tables(i).TableCaption) : m_listedTables.Add(i)
                         iAdded += 1
                     End If
                 Case Else
-                    chkList.Insert(iAdded, m_tables(i).TableCaption)
+                    chkList.Insert(iAdded, m_tables(i).TableCaption) : m_listedTables.Add(i)
                     iAdded += 1
             End Select
         Next

@@ -6,7 +6,7 @@ using System.Runtime.Remoting.Channels.Http;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using EVTEDOR.SMScom.RALNONO;
-using EVTEDOR.SMScom.Common.SMS;
+using static EVTEDOR.SMScom.Common.SMS;
 using JALLEVIO.Security.Cryptography;
 using JALLEVIO.ActivationForms;
 
@@ -46,7 +46,7 @@ namespace JALLEVIO.CMS_SMS_COMobjects
         {
             try
             {
-                string configFile = UserConfigFile + EVTEDOR.SMScom.Common.SMS.SettingsValues.comObjectsUserSettingsFile;
+                string configFile = UserConfigFile + EVTEDOR.SMScom.Common.SMS.Consts.settingFile;
                 string selectedLang = SetSelectedLanguage(configFile);
                 conStr = ClearConnStr(conStr);
                 EVTEDOR.SMScom.BRARALIX.DBActions.clsDataControl DC = new EVTEDOR.SMScom.BRARALIX.DBActions.clsDataControl(conStr);
@@ -58,12 +58,12 @@ namespace JALLEVIO.CMS_SMS_COMobjects
                     case INFO:
                     case SCHED:
                         SMS_Mode smsMode = default(SMS_Mode);
-                        if (Mode == INFO) smsMode = SMS_Mode.Info;
-                        if (Mode == SCHED) smsMode = SMS_Mode.Scheduler;
+                        if (Mode == INFO) smsMode = SMS_Mode.INFO;
+                        if (Mode == SCHED) smsMode = SMS_Mode.SCHEDULE;
                         ShowForm(DC, smsMode);
                         break;
                     case GROUPS:
-                        ShowForm(DC, SMS_Mode.Search);
+                        ShowForm(DC, SMS_Mode.GROUPS);
                         break;
                     case ALL:
                         frmContainer mng = new frmContainer(DC);
@@ -84,13 +84,13 @@ namespace JALLEVIO.CMS_SMS_COMobjects
 
             switch (Mode)
             {
-                case SMS_Mode.Info:
-                case SMS_Mode.Scheduler:
+                case SMS_Mode.INFO:
+                case SMS_Mode.SCHEDULE:
                     frmEmployeesPool defaultView = new frmEmployeesPool(DC);
-                    defaultView.SwitchView(Mode);
+                    defaultView.SwitchView((SMSFormMode)Mode);
                     defaultView.ShowDialog();
                     break;
-                case SMS_Mode.Search:
+                case SMS_Mode.GROUPS:
                     frmManageVG managerUI = new frmManageVG(DC);
                     managerUI.ShowDialog();
                     break;
@@ -108,8 +108,8 @@ namespace JALLEVIO.CMS_SMS_COMobjects
 
         private string ClearConnStr(string InputString)
         {
-            System.Data.OleDb.OleDbConnectionStringBuilder source = new System.Data.OleDb.OleDbConnectionStringBuilder(InputString);
-            System.Data.OleDb.OleDbConnectionStringBuilder target = new System.Data.OleDb.OleDbConnectionStringBuilder();
+            System.Data.Common.DbConnectionStringBuilder source = new System.Data.Common.DbConnectionStringBuilder { ConnectionString = InputString };
+            System.Data.Common.DbConnectionStringBuilder target = new System.Data.Common.DbConnectionStringBuilder();
             target.Add("server", source["Data Source"]);
             target.Add("database", source["Initial Catalog"]);
             target.Add("user id", source["user id"]);

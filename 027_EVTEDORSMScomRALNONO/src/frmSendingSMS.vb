@@ -101,6 +101,13 @@ Public Class frmSendingSMS
         ProceedError = True
         SendSMStoRemObject()
     End Sub
+    ''' <summary>
+    ''' Every run ends here, including failures and cancel, on the form's thread once the dialog
+    ''' is shown. The caller must read ErrorString, not DialogResult, to learn the outcome.
+    ''' </summary>
+    Private Sub bgwSender_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwSender.RunWorkerCompleted
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+    End Sub
     Private Sub bgwSender_ProgressChanged(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwSender.ProgressChanged
         ' The percentage must lie between Minimum and Maximum, or the assignment throws.
         prgSending.Value = e.ProgressPercentage
@@ -191,8 +198,8 @@ Public Class frmSendingSMS
 
                 For Each eReceiver In Receivers
                     Receiver = eReceiver
-                    ' Exit Sub inside the Try still runs the Finally, so a cancelled run also ends
-                    ' with DialogResult OK. The receiver already being sent is finished first.
+                    ' A cancelled run also ends in RunWorkerCompleted with DialogResult OK. The
+                    ' receiver already being sent is finished first.
                     If sendingIsCanceled Then Exit Sub
                     Employee = Receiver.Value
                     SMSsender.SendSMSAtOnce(EmpID, 0, PhoneNumber, Text, SMS.Length, Employee, pExceptionString, BRARALIXLicense)
@@ -279,10 +286,6 @@ Public Class frmSendingSMS
         Catch ex As Exception
             Me.pErrorString = "Exception"
             Me.pExceptionString = ex.Message
-        Finally
-            ' Every path ends here, including failures and cancel. The caller must read
-            ' ErrorString, not DialogResult, to learn the outcome.
-            Me.DialogResult = Windows.Forms.DialogResult.OK
         End Try
     End Sub
     ''' <summary>

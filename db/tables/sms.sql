@@ -1,13 +1,8 @@
--- The SMS feature (parts 026, 027). The six objects that 026 checks for at start-up, the same as its
--- Queries.sql_Create*: groups of a manager, their members, the employee pool, the send log, the SMS
--- licences (no row is seeded). Then what its queries read beside DEPARTMENTS and EMPLOYEES: phone and
--- title of employees, managers and the departments a restricted one may see, per-user settings
--- (620 sender URL, 621 "show name in schedule SMS"), and work schedules in decimal hours.
-CREATE TABLE IF NOT EXISTS SMS_POOL_GROUPS (GROUP_ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, GROUP_NAME NVARCHAR(50) NOT NULL, MANAGER_ID INT NOT NULL);
-CREATE TABLE IF NOT EXISTS EMP_BY_GROUPS (GROUP_ID INT NOT NULL, EMPLOYEE_ID INT NOT NULL);
-CREATE TABLE IF NOT EXISTS SMS_POOL_EMPLOYEES (EMPLOYEE_ID INT NOT NULL PRIMARY KEY);
-CREATE TABLE IF NOT EXISTS SMSlog (ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, MANAGER_ID INT NOT NULL, RECIPIENT_ID INT NOT NULL, SMS_TEXT NVARCHAR(1600) NOT NULL, SMS_LENGTH INT NOT NULL, SENT_DATE DATETIME(3) NOT NULL, SENT_RESULT TINYINT UNSIGNED NOT NULL, ERROR_TYPE TINYINT UNSIGNED NOT NULL);
-CREATE TABLE IF NOT EXISTS SMS_LICENSE (USER_ID INT NOT NULL PRIMARY KEY, LICENSE NVARCHAR(100) NOT NULL);
+-- The SMS feature (parts 026, 027): what its queries read beside DEPARTMENTS and EMPLOYEES. The six
+-- objects that 026 checks for at start-up (groups, members, employee pool, send log, SMS licences,
+-- IES_DELETE_GROUP) its own Queries.sql_Create* make. Here: phone and title of employees, managers and
+-- the departments a restricted one may see, per-user settings (620 sender URL, 621 "show name in
+-- schedule SMS"), and work schedules in decimal hours.
 -- The licences of the installed applications (security schema); the SMS feature reads BRARALIX's.
 CREATE TABLE IF NOT EXISTS INSTALLED_APPS (APP_ID NVARCHAR(20) NOT NULL PRIMARY KEY, LICENSE NVARCHAR(1000) NULL);
 CREATE TABLE IF NOT EXISTS CONTACT_TYPES (TYPE_ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, NAME NVARCHAR(50) NOT NULL, INT_NAME NVARCHAR(50) NULL, VALID_REGEX NVARCHAR(512) NULL);

@@ -159,7 +159,7 @@ public class PlanningDataTests
         Assert.Empty(system.GetWorkPlanChanges(3003, day, day).Rows);
     }
 
-    [Fact(Skip = "Waits for the time-bank tables and procedures of the database issue 11 (TIMEBANK_PRECALC)")]
+    [Fact]
     public void HolidayMaintenanceSavesANewEditionAndClearsTheTimeBankOfItsDays()
     {
         Ready();

@@ -100,12 +100,13 @@ Public Class ConnectionTests
         Dim header As DataTable = CommonProcedures.CreateCMSclientDataTable(MessageType.All_Data_Request, 502, 502, CMSRequestType.undefined, ClientApplication.BRARALIX, ConnStr, 77)
         header.Rows(0)("connectionStr") = "Provider=SQLOLEDB.1;" & ConnStr
         Dim query As New QueryToTable With {.TableName = TableNames.Departments, .TableCaption = "Departments", .Query = "SELECT DEP_ID, NAME FROM DEPARTMENTS WHERE DEP_TYPE = 'D'"}
-        Assert.True(New Sender().SendMessage(Request(header, CommonProcedures.QueryListToDataTable({query})), CMS, MessageType.msgPOKclient))
+        Dim none As New QueryToTable With {.TableName = TableNames.CONTR_ORG_DATA, .TableCaption = "None", .Query = "SELECT DEP_ID, NAME FROM DEPARTMENTS WHERE 1 = 0"}
+        Assert.True(New Sender().SendMessage(Request(header, CommonProcedures.QueryListToDataTable({query, none})), CMS, MessageType.msgPOKclient))
 
-        Dim report As String = PollUntilAnswered(502)
-        Assert.Contains("Terminal: 127.0.0.1:22411, send True", report)
-        Assert.Contains("Terminal: 127.0.0.1:22412, send False" & vbCrLf & "           number of tries to send 2", report)
-        Assert.Contains("Successfully sent: 1, failed 1, no Data to send 0", report)
+        ' One line per terminal and table, as the CMS client's report grid reads it.
+        Assert.Equal("127.0.0.1:22411|Entrance|Departments~OK~0" & vbCrLf & "127.0.0.1:22412|Canteen|Departments~NO~1" & vbCrLf &
+                     "127.0.0.1:22411|Entrance|CONTR_ORG_DATA~No data~No such data in data base" & vbCrLf &
+                     "127.0.0.1:22412|Canteen|CONTR_ORG_DATA~No data~No such data in data base", PollUntilAnswered(502))
         Dim received As New DataTable
         received.ReadXml(IO.Path.Combine(TerminalFolder, "Departments.xml"))
         Assert.Equal(6, received.Rows.Count)

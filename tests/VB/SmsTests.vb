@@ -77,8 +77,11 @@ Public Class SmsDataTests
     End Function
 
     <Fact>
-    Public Sub StartFindsItsObjectsAndNoLicence()
+    Public Sub StartCreatesMissingObjectsAndFindsNoLicence()
         Dim dc As clsDataControl = Manager(7)
+        Exec("DROP PROCEDURE IES_DELETE_GROUP")
+        dc = Manager(7)
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = 'IES_DELETE_GROUP'")))
         Assert.Equal("Anne", dc.ManagerInfo.FirstName)
         Assert.Equal("+4790000007", dc.ManagerInfo.PhoneNumber)
         Assert.False(dc.HasRestrictions)

@@ -45,3 +45,16 @@ Namespace My
         End Property
     End Class
 End Namespace
+
+#If _MyType = "WindowsForms" Then
+Namespace My
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.JALLEVIO.ActivationForms.My.MySettings
+            Get
+                Return Global.JALLEVIO.ActivationForms.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace
+#End If

@@ -1,0 +1,2 @@
+-- Precalculated time bank: minutes and more-time minutes per employee and day (005 TimeBankData).
+CREATE TABLE IF NOT EXISTS TIMEBANK_PRECALC (EMPLOYEE_ID INT NOT NULL, DATE DATETIME NOT NULL, MINUTES INT NULL, MORE_TIME_MIN INT NULL, PRIMARY KEY (EMPLOYEE_ID, DATE));

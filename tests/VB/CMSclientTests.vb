@@ -1,0 +1,165 @@
+Imports System.Data.SqlClient
+Imports System.Windows.Forms
+Imports Xunit
+Imports JALLEVIO.CYLEBEX.CMSclient
+
+''' <summary>
+''' The CMS client (019) started as 022's CMS class starts it, against the CMS service (017's start) on
+''' its own database jallevio_cms019 and port 22380, and the terminal stand-in at KLOKKER 41 (22421) and 42 (22422),
+''' both on 127.0.0.1 (INN files both under the terminal of that address, 41).
+''' </summary>
+Public Class CMSclientTests
+    Private Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio_cms019;User ID=sa;Password=jallevio"
+    Private Shared ReadOnly UserPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019") & "/"
+    Private Shared ReadOnly TerminalFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_terminal")
+    Private Shared ReadOnly Started As Boolean = StartService()
+
+    Private Shared Function StartService() As Boolean
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not IO.Directory.Exists(IO.Path.Combine(dir, "db"))
+            dir = IO.Path.GetDirectoryName(dir)
+        End While
+        Process.Start(New ProcessStartInfo("bash", "db/load.sh jallevio_cms019") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
+        Exec("UPDATE KLOKKER SET COM_PARAMETERE = REPLACE(REPLACE(COM_PARAMETERE, @p0, @p1), @p2, @p3)", ":124", ":2242", ":1237", ":22380")
+        Exec("INSERT INTO TERMINALER (ID, Navn, IP_Adresse) VALUES (@p0, @p1, @p2)", 41, "Entrance", "127.0.0.1")
+        Dim config As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_configs.xml")
+        IO.File.WriteAllText(config, "<configs><settings><SqlConnectionStr>" & ConnStr & "</SqlConnectionStr><ListenerPort>22380</ListenerPort>" &
+                             "<rqMaxSendingRetryCount>1</rqMaxSendingRetryCount><rqPauseBetweenSending>1</rqPauseBetweenSending></settings></configs>")
+        JALLEVIO.CYLEBEX.CMSservice.Program.Start(config)
+        For Each folder As String In {TerminalFolder, TerminalFolder & "42"}
+            If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
+        Next
+        JALLEVIO.Stubs.Terminal.Program.Start(TerminalFolder, 22421)
+        JALLEVIO.Stubs.Terminal.Program.Start(TerminalFolder & "42", 22422)
+        If IO.Directory.Exists(UserPath) Then IO.Directory.Delete(UserPath, True)
+        ' The client reads "XML files\..." from the host's working directory.
+        IO.Directory.SetCurrentDirectory(IO.Path.Combine(dir, "019_JALLEVIOCYLEBEXCMSclient"))
+        Return True
+    End Function
+
+    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
+        Using conn As New SqlConnection(ConnStr), cmd As New SqlCommand(sql, conn)
+            For i As Integer = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            conn.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+        Return CType(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>
+    ''' Pumps messages until done() holds or the seconds are up.
+    ''' </summary>
+    Private Shared Function WaitFor(ByVal done As Func(Of Boolean), ByVal seconds As Integer) As Boolean
+        Dim until As Date = Now.AddSeconds(seconds)
+        While Not done() AndAlso Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Return done()
+    End Function
+
+    Private Shared Function OpenForm(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().FirstOrDefault()
+    End Function
+
+    <Fact>
+    Public Sub SendDataTakesTheTickedTablesToTheTerminalAndListsThemPerTerminal()
+        Assert.True(Started)
+        Dim rows As New List(Of String)
+        Dim sent As Boolean = False
+        Dim deadline As Date = Now.AddSeconds(90)
+        Dim driver As New Timer With {.Interval = 500}
+        AddHandler driver.Tick, Sub()
+                                    Dim dlg As frmSendData = OpenForm(Of frmSendData)()
+                                    Dim main As frmUpdateCMS = OpenForm(Of frmUpdateCMS)()
+                                    If dlg IsNot Nothing Then
+                                        Dim grid As DataGridView = Find(Of DataGridView)(dlg, "grdReport")
+                                        If (grid.Rows.Count > 0 AndAlso grid.Rows.Cast(Of DataGridViewRow).All(Function(r) CStr(r.Cells("Status").Value) <> "Waiting")) OrElse Now > deadline Then
+                                            For Each r As DataGridViewRow In grid.Rows
+                                                rows.Add(r.Cells("TerminalName").Value & "|" & r.Cells("IP").Value & "|" & r.Cells("Table").Value & "|" & r.Cells("Status").Value & "|" & r.Cells("Comments").Value)
+                                            Next
+                                            dlg.Close()
+                                        End If
+                                    ElseIf main IsNot Nothing AndAlso Not sent Then
+                                        sent = True
+                                        main.BeginInvoke(New Action(AddressOf Find(Of Button)(main, "btnSend").PerformClick))
+                                    ElseIf main IsNot Nothing Then
+                                        driver.Stop()
+                                        main.Close()
+                                    End If
+                                End Sub
+        Dim updater As New StartCMSUpdate(UserPath)
+        updater.ShowPrg()
+        StartCMSUpdate.SetSelectedLanguage()
+        updater.SetPrgText()
+        Assert.Equal("", updater.GetParameters(ConnStr, "", "41", 78))
+        driver.Start()
+        Assert.Equal("", updater.frmShow())
+        updater.ReleaseLog()
+
+        Assert.Equal({"Entrance|127.0.0.1:22421|Employees|Sent|", "Entrance|127.0.0.1:22421|Departments|Sent|"}, rows)
+        Dim received As New DataTable
+        received.ReadXml(IO.Path.Combine(TerminalFolder, "CLIENT_REGISTRATION_DATA.xml"))
+        Assert.Equal(1001, CInt(received.Rows(0)("EMPLOYEE_ID")))
+    End Sub
+
+    <Fact>
+    Public Sub CloseReleasesTheUpdateLogWhileTheWindowIsOpen()
+        Assert.True(Started)
+        Dim updater As New StartCMSUpdate(UserPath)
+        updater.ShowPrg()
+        StartCMSUpdate.SetSelectedLanguage()
+        updater.SetPrgText()
+        Assert.Equal("", updater.GetParameters(ConnStr, "", "", 78))
+        Dim driver As New Timer With {.Interval = 500}
+        AddHandler driver.Tick, Sub()
+                                    Dim main As frmUpdateCMS = OpenForm(Of frmUpdateCMS)()
+                                    If main Is Nothing Then Return
+                                    driver.Stop()
+                                    updater.frmClose()
+                                    Trace.WriteLine("after close")
+                                    main.Close()
+                                End Sub
+        driver.Start()
+        updater.frmShow()
+        Dim log As String = IO.File.ReadAllText(UserPath & "cmslog\CmsUpdate.log")
+        Assert.Contains("CMS Update started", log)
+        Assert.DoesNotContain("after close", log)
+    End Sub
+
+    <Fact>
+    Public Sub CollectClockingsShowsTheCountPerTerminalAndStoresThem()
+        Assert.True(Started)
+        Dim clockings As New DataTable("Clockings")
+        clockings.Columns.Add("EmployeeId", GetType(Integer))
+        clockings.Columns.Add("sDate", GetType(String))
+        clockings.Columns.Add("TimeClocked", GetType(Decimal))
+        clockings.Columns.Add("ClockingCode", GetType(Integer))
+        clockings.Columns.Add("Type", GetType(Integer))
+        clockings.Rows.Add(1001, "2026-12-14", 7.5D, 1, 1)
+        clockings.Rows.Add(1001, "2026-12-14", 15.75D, 2, 2)
+        clockings.Rows.Add(1001, "2026-12-15", 7.25D, 1, 1)
+        clockings.WriteXml(IO.Path.Combine(TerminalFolder, "clockings.xml"), XmlWriteMode.WriteSchema)
+        clockings.Rows.RemoveAt(2)
+        clockings.WriteXml(IO.Path.Combine(TerminalFolder & "42", "clockings.xml"), XmlWriteMode.WriteSchema)
+
+        StartCMSUpdate.SetSelectedLanguage(UserPath, True)
+        Using gt As New frmSendData(ConnStr, "41,42", 78, UserPath)
+            gt.Show()
+            Dim grid As DataGridView = Find(Of DataGridView)(gt, "grdReport")
+            Dim progress As Label = Find(Of Label)(gt, "lblProgressCreg")
+            ' Both confirmations come back in one status poll; the rows are told apart by host only.
+            Assert.True(WaitFor(Function() progress.Text = "Terminals: 2, received: 2", 60))
+            Assert.Equal({"Entrance", "Canteen"}, grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("TerminalName").Value)))
+            gt.Close()
+            gt.CloseLogFile()
+        End Using
+        Assert.Equal(5, CInt(Exec("SELECT COUNT(*) FROM INN WHERE BRUKER_ID = @p0 AND KLOKKE_ID = @p1", 78, 41)))
+        Assert.Contains("has asked for clockings", IO.File.ReadAllText(UserPath & "cmslog\CollectClockings.log"))
+    End Sub
+End Class
