@@ -9,7 +9,7 @@ Imports JALLEVIO.CYLEBEX.Procedures
 Public Module Program
     Sub Main(ByVal args() As String)
         Trace.Listeners.Add(New ConsoleTraceListener())
-        Start(If(args.Length > 0, args(0), CustomConstants.POKclientConfigFile.Replace("\"c, IO.Path.DirectorySeparatorChar)))
+        Start(If(args.Length > 0, args(0), CustomConstants.POKclientConfigFile))
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
 

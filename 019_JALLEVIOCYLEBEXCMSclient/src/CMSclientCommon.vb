@@ -35,7 +35,7 @@ Public Class CMSclientCommon
     ''' Rows TableName, TableCaption, Query of the query list file; Nothing when it is missing.
     ''' </summary>
     Public Shared Function GetQueryList() As QueryToTable()
-        Dim queryFile As String = CustomConstants.POKclientQueryFile.Replace("\"c, Path.DirectorySeparatorChar)
+        Dim queryFile As String = CommonProcedures.LocalFilePath(CustomConstants.POKclientQueryFile)
         If Not File.Exists(queryFile) Then Return Nothing
         Dim ds As New DataSet
         ds.ReadXml(queryFile)

@@ -478,12 +478,20 @@ Public Class CommonProcedures
 
 #Region "Application technical information"
 
+  ''' <summary>
+  ''' A relative file path as the code writes it ("XML files\configs.xml"), with this system's separator.
+  ''' </summary>
+  Public Shared Function LocalFilePath(ByVal sFile As String) As String
+    Return sFile.Replace("\"c, IO.Path.DirectorySeparatorChar)
+  End Function
+
   Public Shared Function LoadApplicationSettings(ByVal sConfigFile As String) As CustomDataTypes.AppSettings
     Dim settings As CustomDataTypes.AppSettings
     settings = Nothing
     Dim configSet As DataSet
     Dim configRow As DataRow
 
+    sConfigFile = LocalFilePath(sConfigFile)
     If IO.File.Exists(sConfigFile) Then
       configSet = New DataSet
       configSet.ReadXml(sConfigFile)

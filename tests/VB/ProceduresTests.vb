@@ -88,10 +88,14 @@ Public Class ProceduresTests
 
     <Fact>
     Public Sub LoadApplicationSettingsFromFileOrDefaults()
-        Dim file As String = Path.Combine(TempPath, "ProceduresTests.configs.xml")
+        ' The code names the file relative to the working directory, with a backslash.
+        Dim file As String = Directory.CreateDirectory(Path.Combine(TempPath, "ProceduresTests")).FullName & "/configs.xml"
         IO.File.WriteAllText(file, "<configs><config><SqlConnectionStr>Data Source=localhost</SqlConnectionStr>" &
                              "<ListenerPort>1300</ListenerPort><TerminalsId>4,5</TerminalsId><StatusInterval>30</StatusInterval></config></configs>")
-        Dim settings As AppSettings = CommonProcedures.LoadApplicationSettings(file)
+        Dim current As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(TempPath)
+        Dim settings As AppSettings = CommonProcedures.LoadApplicationSettings("ProceduresTests\configs.xml")
+        Directory.SetCurrentDirectory(current)
         Assert.Equal("Data Source=localhost", settings.ConnectionString)
         Assert.Equal(1300, settings.ListenerPort)
         Assert.Equal("4,5", settings.sTerminalsIds)
