@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -13,27 +12,13 @@ using Xunit;
 /// </summary>
 public class COMobjectsTests
 {
-    const string HostConnStr = "Provider=SQLOLEDB.1;Data Source=localhost,1433;Initial Catalog=jallevio_com;User ID=sa;Password=jallevio";
-    static readonly string Root = FindRoot();
-    static readonly bool Loaded = LoadDatabase();
-
-    static string FindRoot()
-    {
-        string dir = Path.GetDirectoryName(typeof(COMobjectsTests).Assembly.Location);
-        while (!Directory.Exists(Path.Combine(dir, "db"))) dir = Path.GetDirectoryName(dir);
-        return dir;
-    }
-
-    static bool LoadDatabase()
-    {
-        Process.Start(new ProcessStartInfo("bash", "db/load.sh jallevio_com") { WorkingDirectory = Root, UseShellExecute = false }).WaitForExit();
-        return true;
-    }
+    static readonly TestDb Db = new TestDb("jallevio_com");
+    static readonly string HostConnStr = "Provider=SQLOLEDB.1;" + Db.ConnStr;
 
     /// <summary>The CMS client reads "XML files\..." from the host's working directory.</summary>
-    static void InCmsClientFolder() => Directory.SetCurrentDirectory(Path.Combine(Root, "019_JALLEVIOCYLEBEXCMSclient"));
+    static void InCmsClientFolder() => Directory.SetCurrentDirectory(Path.Combine(TestDb.Root, "019_JALLEVIOCYLEBEXCMSclient"));
 
-    public COMobjectsTests() { Assert.True(Loaded); }
+    public COMobjectsTests() { Assert.NotNull(Db); }
 
     /// <summary>Runs start while handle acts on every modal window it opens; returns them as "type: caption", in order.</summary>
     static List<string> Modals(Action start, Action<Form> handle)

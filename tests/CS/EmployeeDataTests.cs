@@ -1,10 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Data.SqlClient;
-using System.Diagnostics;
 using System.Drawing;
-using System.IO;
 using System.Linq;
 using JALLEVIO.BRARALIX.BusinessFacade;
 using JALLEVIO.BRARALIX.Common;
@@ -22,15 +19,13 @@ using Xunit;
 /// </summary>
 public class EmployeeDataTests
 {
-    const string ConnStr = "Data Source=localhost,1433;Initial Catalog=jallevio_emp;User ID=sa;Password=jallevio";
+    static readonly TestDb Db = new TestDb("jallevio_emp");
+    static readonly string ConnStr = Db.ConnStr;
     static readonly bool Loaded = LoadDatabase();
     static readonly DateTime May13 = new DateTime(2024, 5, 13);
 
     static bool LoadDatabase()
     {
-        string dir = Path.GetDirectoryName(typeof(EmployeeDataTests).Assembly.Location);
-        while (!Directory.Exists(Path.Combine(dir, "db"))) dir = Path.GetDirectoryName(dir);
-        Process.Start(new ProcessStartInfo("bash", "db/load.sh jallevio_emp") { WorkingDirectory = dir, UseShellExecute = false }).WaitForExit();
         Exec("DELETE FROM EMPLOYEES"); // the reference data's own rows would be counted and listed too
         Exec("DELETE FROM TERMINALS");
         Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME, FULL_NAME, DEP_TYPE) VALUES (41, 'Shop', 'Demo Shop', 'D'), (42, 'Store', 'Demo Store', 'D'), (43, 'Group', 'Demo Group', 'V')");
@@ -49,20 +44,12 @@ public class EmployeeDataTests
         return true;
     }
 
-    static object Exec(string sql)
-    {
-        using (SqlConnection c = new SqlConnection(ConnStr))
-        {
-            c.Open();
-            return new SqlCommand(sql, c).ExecuteScalar();
-        }
-    }
+    static object Exec(string sql) => Db.Exec(sql);
 
     static TerminalInterface Terminal()
     {
         Assert.True(Loaded);
-        // The code takes the country of its texts from the UI culture's name, as on a Norwegian desktop.
-        System.Threading.Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo("nb-NO");
+        TestDb.OnNorwegianDesktop();
         return new TerminalInterface(ConnStr);
     }
 

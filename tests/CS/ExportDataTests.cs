@@ -20,16 +20,14 @@ using Xunit;
 /// 42 (NO) have stored results for 4 March 2024: 8 agreed and 7.5 paid hours in 41, 4 and 4 in 42,
 /// with statistics of 1500 NOK salary and 180 NOK holiday pay.
 /// </summary>
-public class ExportDataTests
+public class ExportDataTests : IDisposable
 {
-    const string ConnStr = "Data Source=localhost,1433;Initial Catalog=jallevio_export;User ID=sa;Password=jallevio";
+    static readonly TestDb Db = new TestDb("jallevio_export");
+    static readonly string ConnStr = Db.ConnStr;
     static readonly bool Loaded = LoadDatabase();
 
     static bool LoadDatabase()
     {
-        string dir = Path.GetDirectoryName(typeof(ExportDataTests).Assembly.Location);
-        while (!Directory.Exists(Path.Combine(dir, "db"))) dir = Path.GetDirectoryName(dir);
-        Process.Start(new ProcessStartInfo("bash", "db/load.sh jallevio_export") { WorkingDirectory = dir, UseShellExecute = false }).WaitForExit();
         Exec("INSERT INTO COUNTRIES (COUNTRY_CODE, NAME, CURRENCY_NAME, IS_DEFAULT, RATE_TO_EUR) VALUES ('NO', 'Norway', 'NOK', 1, 10)");
         Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME, FULL_NAME) VALUES (41, 'Shop', 'Shop Oslo'), (42, 'Cafe', NULL), (43, 'Office', NULL)");
         Exec("INSERT INTO EMPLOYEES (EMPLOYEE_ID, DEP_ID, LAST_NAME, FIRST_NAME, FULL_NAME, COUNTRY_CODE, START_DATE) VALUES (4101, 41, 'Berg', 'Ola', 'Ola Berg', 'NO', '2020-01-01')");
@@ -47,20 +45,19 @@ public class ExportDataTests
         return true;
     }
 
-    static object Exec(string sql)
+    // The holidays read here are cached for the whole process; other databases' tests must not see them.
+    public void Dispose()
     {
-        using (SqlConnection c = new SqlConnection(ConnStr))
-        {
-            c.Open();
-            return new SqlCommand(sql, c).ExecuteScalar();
-        }
+        HolidaySystem.ClearGeneratedPeriodHolidays();
     }
+
+    static object Exec(string sql) => Db.Exec(sql);
 
     static void Ready()
     {
         Assert.True(Loaded);
         Configuration.ConnectionString = ConnStr;
-        System.Threading.Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo("nb-NO");
+        TestDb.OnNorwegianDesktop();
     }
 
     /// <summary>Builds a report as on a Norwegian desktop, whose regional setting gives the report's language.</summary>
@@ -298,6 +295,78 @@ public class ExportDataTests
         DataRow hours = data.Rows.Cast<DataRow>().Single(r => (string)r["RowType"] == "Hours"), summary = data.Rows.Cast<DataRow>().Single(r => (string)r["RowType"] == "Summary");
         Assert.Equal("Ola Berg 07:30 07:30", string.Join(" ", hours["Name"], hours["PayHours"], summary["PayHours"]));
         Assert.EndsWith("200,00", (string)summary["Salary"]);
+        report.ToLocalReport();
+    }
+
+    /// <summary>
+    /// The registration day plan of 4-5 March in the Shop, as the client hands it on: Ola Berg's row of the work plan,
+    /// Monday registered 08:00-16:30 on an 08:00-16:00 plan (1000 NOK normal time, 100 NOK for the half hour more,
+    /// an issue over flex time), Tuesday sick (800 NOK).
+    /// </summary>
+    static RegDayPlan ShopRegDayPlan()
+    {
+        DateTime monday = new DateTime(2024, 3, 4), tuesday = monday.AddDays(1);
+        Plan plan = new WorkPlanSystem().GetDepartmentWorkPlan(41, new PositionSystem().GetPositions("NO"), monday, tuesday);
+        RegDayPlan regDayPlan = new RegDayPlan(monday, tuesday);
+        DataRow row = regDayPlan.FindAddRow(plan.Rows.Cast<DataRow>().Single(), "Shop");
+        row["2024-03-04"] = new RegDaySpec
+        {
+            Agreed = "0800-1600", AgreedTime = TimeSpan.FromHours(8), Planned = "0800-1600", PlannedTime = TimeSpan.FromHours(8),
+            Registered = "0800-1630", RegisteredTime = TimeSpan.FromHours(8.5), WorkedTime = TimeSpan.FromHours(8.5), PaidTime = TimeSpan.FromHours(8.5), BalanceTime = TimeSpan.FromHours(0.5),
+            Issues = new List<TimeIssue> { new TimeIssue("Over flex time", IssueType.FlexTime, true, false) },
+            PayPeriods = new List<PayPeriod> { new PayPeriod("0800-1600") { CalculatedSalary = 1000 }, new PayPeriod("1600-1630", PayPeriodTypes.MoreTime, "MoreTime") { CalculatedSalary = 100 } },
+            ExtraPayReportItems = new List<ExtraPayReportItem>()
+        };
+        PayPeriod sick = new PayPeriod("0800-1600", PayPeriodTypes.Absence, "Absence 100%") { CalculatedSalary = 800 };
+        sick.DataList.Add(new AbsenceSystem().GetEmployeeAbsences(4101, tuesday).Rows[0]);
+        row["2024-03-05"] = new RegDaySpec { PaidTime = TimeSpan.FromHours(8), Issues = new List<TimeIssue>(), PayPeriods = new List<PayPeriod> { sick }, ExtraPayReportItems = new List<ExtraPayReportItem>() };
+        return regDayPlan;
+    }
+
+    [Fact]
+    public void RegistrationAndSalaryReportsListTheDaysWithTheirSums()
+    {
+        Ready();
+        RegReportUIParams parameters = new RegReportUIParams(false);
+        parameters.LoadDefaultValues();
+        parameters.TBFromEmploymentDate = false;
+        parameters.TBFromDate = new DateTime(2024, 2, 26);
+        IssueFilterSettings filter = new IssueFilterSettings();
+        filter.LoadDefaultValues();
+        RuleSetSystem rules = new RuleSetSystem();
+        RuleSetEditions editions = rules.GetRuleSetEditions();
+        RuleDefs defs = rules.GetRuleDefs();
+        FlexRuleSetEditions flex = new FlexRuleSystem().GetFlexRuleSetEditions();
+        AbsenceReasons reasons = new AbsenceSystem().GetAbsenceReasons();
+        ReportDefinition regReport = OnNorwegianDesktop(() => new ReportSystem().BuildRegReport(DepType.Department, new DepartmentRecord(41, "Shop"), ShopRegDayPlan(), reasons, editions, defs, flex, parameters, filter));
+        ReportDefinition salReport = OnNorwegianDesktop(() => new ReportSystem().BuildSalReport(DepType.Department, new DepartmentRecord(41, "Shop"), ShopRegDayPlan(), reasons, editions, defs, flex, parameters, filter));
+        Func<ReportDefinition, DataRow[]> rows = report => ((DataTable)report.DataSources.Single(d => d.Name == "reportData_REG_REP_REGS").Value).Rows.Cast<DataRow>().ToArray();
+        DataRow[] regRows = rows(regReport), salRows = rows(salReport);
+        Assert.Equal("Over flex time", ((string)regRows[0]["Issues"]).Trim());
+        // The employee's sums of the two days; the registration report adds the time bank before the period:
+        // -8:00 for the unworked Monday of 26 February, plus the half hour more.
+        foreach (DataRow sum in new[] { regRows[2], salRows[2] })
+            Assert.Equal("True 08:00 16:30 16:30 +00:30", string.Join(" ", sum["IsSum"], sum["Plan"], sum["Worked"], sum["SalaryTimes"], (string)sum["BalanceSign"] + sum["Balance"]));
+        Assert.Equal("-07:30", regRows[2]["SalaryTypes"]);
+        Assert.True(salRows[2].IsNull("SalaryTypes"));
+        Assert.Contains(salReport.Parameters, p => p.Name == "IsSalaryReport" && p.Values[0] == "True");
+        regReport.ToLocalReport();
+        salReport.ToLocalReport();
+    }
+
+    [Fact]
+    public void CostReportBreaksTheDaysDownBySalaryTypeWithTheirAccounts()
+    {
+        Ready();
+        Exec("INSERT INTO SALARY_ACCOUNTS (ACCOUNT_TYPE, PAY_PERIOD_TYPE, PAY_PERIOD_NAME, INTERN_ACCOUNT_ID, EXPORT_ACCOUNT_ID) VALUES ('Salary', 'Normal', NULL, 1, '100'), ('Salary', 'Absence', '1', 2, '500')");
+        CostReportUIParams parameters = new CostReportUIParams(false);
+        parameters.LoadDefaultValues();
+        ReportDefinition report = OnNorwegianDesktop(() => new ReportSystem().BuildCostReport(DepType.Department, new DepartmentRecord(41, "Shop"), ShopRegDayPlan(),
+            new AbsenceSystem().GetAbsenceReasons(), new JALLEVIO.BRARALIX.DataAccess.SalaryAccountData().GetSalaryAccounts(), new CountrySystem().GetCountries("NO"), parameters));
+        DataRowView[] rows = ((DataView)report.DataSources.Single(d => d.Name == "reportData_COST_REP_DATA").Value).Cast<DataRowView>().ToArray();
+        // Monday's normal time (agreed, paid and account on its row) and half hour more, Tuesday's sick pay on the absence account.
+        Assert.Equal("100:8:8:1000 ::0.5:100 500::8:800", string.Join(" ", rows.Where(r => !r.Row.IsNull("Paid")).Select(r => string.Format("{0}:{1}:{2}:{3}", r["ExportAccount"], r["Agreed"], r["Paid"], r["Salary"]))));
+        Assert.Equal(1900d, rows.Where(r => !r.Row.IsNull("Salary")).Sum(r => (double)r["Salary"]));
         report.ToLocalReport();
     }
 }

@@ -2,9 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
-using System.Diagnostics;
 using System.Globalization;
-using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Threading;
@@ -23,29 +21,19 @@ using Xunit;
 /// </summary>
 public class OrgDataTests
 {
-    const string ConnStr = "Data Source=localhost,1433;Initial Catalog=jallevio_org;User ID=sa;Password=jallevio";
+    static readonly TestDb Db = new TestDb("jallevio_org");
+    static readonly string ConnStr = Db.ConnStr;
     static readonly bool Loaded = Load();
 
     static bool Load()
     {
-        string dir = Path.GetDirectoryName(typeof(OrgDataTests).Assembly.Location);
-        while (!Directory.Exists(Path.Combine(dir, "db")))
-            dir = Path.GetDirectoryName(dir);
-        Process.Start(new ProcessStartInfo("bash", "db/load.sh jallevio_org") { WorkingDirectory = dir, UseShellExecute = false }).WaitForExit();
         Exec("INSERT INTO COUNTRIES (COUNTRY_CODE, NAME, CURRENCY_NAME, RATE_TO_EUR) VALUES ('NO', 'Norway', 'NOK', 10), ('SE', 'Sweden', 'SEK', 11)");
         Exec("INSERT INTO POSITIONS (ID, NAME) VALUES (5, 'Chef')");
         Exec("INSERT INTO TRANSLATIONS (TYPE, VALUE_ID, COUNTRY_CODE, HE_NAME) VALUES ('COUNTRY', 'SE', 'NO', 'Sverige'), ('BUDGET', '1', 'NO', 'Omsetning')");
         return true;
     }
 
-    static object Exec(string sql)
-    {
-        using (SqlConnection c = new SqlConnection(ConnStr))
-        {
-            c.Open();
-            return new SqlCommand(sql, c).ExecuteScalar();
-        }
-    }
+    static object Exec(string sql) => Db.Exec(sql);
 
     public OrgDataTests()
     {

@@ -1,9 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Data.SqlClient;
-using System.Diagnostics;
-using System.IO;
 using System.Linq;
 using JALLEVIO.BRARALIX.BusinessFacade;
 using JALLEVIO.BRARALIX.Common;
@@ -18,16 +15,14 @@ using Xunit;
 /// Employee 3001 (department 31, NO) works 08-16 with 30 minutes' break on weekdays from 2024-01-01;
 /// 17 May is a Norwegian holiday; 15 May 2024 he is absent; 14 May 2024 is changed by hand to 10-14.
 /// </summary>
-public class PlanningDataTests
+public class PlanningDataTests : IDisposable
 {
-    const string ConnStr = "Data Source=localhost,1433;Initial Catalog=jallevio_plan;User ID=sa;Password=jallevio";
+    static readonly TestDb Db = new TestDb("jallevio_plan");
+    static readonly string ConnStr = Db.ConnStr;
     static readonly bool Loaded = LoadDatabase();
 
     static bool LoadDatabase()
     {
-        string dir = Path.GetDirectoryName(typeof(PlanningDataTests).Assembly.Location);
-        while (!Directory.Exists(Path.Combine(dir, "db"))) dir = Path.GetDirectoryName(dir);
-        Process.Start(new ProcessStartInfo("bash", "db/load.sh jallevio_plan") { WorkingDirectory = dir, UseShellExecute = false }).WaitForExit();
         Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME) VALUES (31, 'Kitchen'), (32, 'Bar')");
         Exec("INSERT INTO EMPLOYEES (EMPLOYEE_ID, DEP_ID, LAST_NAME, FIRST_NAME, FULL_NAME, COUNTRY_CODE, START_DATE, POSITION_ID) VALUES (3001, 31, 'Berg', 'Ola', 'Ola Berg', 'NO', '2020-01-01', 4), " +
             "(3002, 32, 'Dahl', 'Eva', 'Eva Dahl', 'NO', '2020-01-01', 4), (3003, 31, 'Lie', 'Per', 'Per Lie', 'NO', '2020-01-01', 4), (3004, 33, 'Moe', 'Kari', 'Kari Moe', 'NO', '2020-01-01', 4)");
@@ -53,14 +48,13 @@ public class PlanningDataTests
         return true;
     }
 
-    static object Exec(string sql)
+    // The holidays read here are cached for the whole process; other databases' tests must not see them.
+    public void Dispose()
     {
-        using (SqlConnection c = new SqlConnection(ConnStr))
-        {
-            c.Open();
-            return new SqlCommand(sql, c).ExecuteScalar();
-        }
+        HolidaySystem.ClearGeneratedPeriodHolidays();
     }
+
+    static object Exec(string sql) => Db.Exec(sql);
 
     static TerminalInterface Terminal()
     {
@@ -71,8 +65,7 @@ public class PlanningDataTests
     static void Ready()
     {
         Assert.True(Loaded);
-        // The code takes the country of its texts from the UI culture's name, as on a Norwegian desktop.
-        System.Threading.Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo("nb-NO");
+        TestDb.OnNorwegianDesktop();
     }
 
     static string Rows(Schedule schedule)

@@ -1,9 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Data.SqlClient;
-using System.Diagnostics;
-using System.IO;
 using System.Linq;
 using JALLEVIO.BRARALIX.BusinessFacade;
 using JALLEVIO.BRARALIX.Common;
@@ -19,14 +16,12 @@ using Xunit;
 /// </summary>
 public class RuleDataTests : IDisposable
 {
-    const string ConnStr = "Data Source=localhost,1433;Initial Catalog=jallevio_rules;User ID=sa;Password=jallevio";
+    static readonly TestDb Db = new TestDb("jallevio_rules");
+    static readonly string ConnStr = Db.ConnStr;
     static readonly bool Loaded = LoadDatabase();
 
     static bool LoadDatabase()
     {
-        string dir = Path.GetDirectoryName(typeof(RuleDataTests).Assembly.Location);
-        while (!Directory.Exists(Path.Combine(dir, "db"))) dir = Path.GetDirectoryName(dir);
-        Process.Start(new ProcessStartInfo("bash", "db/load.sh jallevio_rules") { WorkingDirectory = dir, UseShellExecute = false }).WaitForExit();
         // The shipped example employee has no country or start date, which a time-bank calculation of all employees needs.
         Exec("DELETE FROM EMPLOYEES");
         Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME) VALUES (51, 'Shop')");
@@ -57,20 +52,12 @@ public class RuleDataTests : IDisposable
         HolidaySystem.ClearGeneratedPeriodHolidays();
     }
 
-    static object Exec(string sql)
-    {
-        using (SqlConnection c = new SqlConnection(ConnStr))
-        {
-            c.Open();
-            return new SqlCommand(sql, c).ExecuteScalar();
-        }
-    }
+    static object Exec(string sql) => Db.Exec(sql);
 
     static TerminalInterface Terminal()
     {
         Assert.True(Loaded);
-        // The code takes the country of its texts from the UI culture's name, as on a Norwegian desktop.
-        System.Threading.Thread.CurrentThread.CurrentUICulture = new System.Globalization.CultureInfo("nb-NO");
+        TestDb.OnNorwegianDesktop();
         return new TerminalInterface(ConnStr);
     }
 

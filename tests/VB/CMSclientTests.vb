@@ -9,17 +9,13 @@ Imports JALLEVIO.CYLEBEX.CMSclient
 ''' both on 127.0.0.1 (INN files both under the terminal of that address, 41).
 ''' </summary>
 Public Class CMSclientTests
-    Private Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio_cms019;User ID=sa;Password=jallevio"
+    Private Shared ReadOnly Db As New TestDb("jallevio_cms019")
+    Private Shared ReadOnly ConnStr As String = Db.ConnStr
     Private Shared ReadOnly UserPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019") & "/"
     Private Shared ReadOnly TerminalFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_terminal")
     Private Shared ReadOnly Started As Boolean = StartService()
 
     Private Shared Function StartService() As Boolean
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not IO.Directory.Exists(IO.Path.Combine(dir, "db"))
-            dir = IO.Path.GetDirectoryName(dir)
-        End While
-        Process.Start(New ProcessStartInfo("bash", "db/load.sh jallevio_cms019") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
         Exec("UPDATE KLOKKER SET COM_PARAMETERE = REPLACE(REPLACE(COM_PARAMETERE, @p0, @p1), @p2, @p3)", ":124", ":2242", ":1237", ":22380")
         Exec("INSERT INTO TERMINALER (ID, Navn, IP_Adresse) VALUES (@p0, @p1, @p2)", 41, "Entrance", "127.0.0.1")
         Dim config As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_configs.xml")
@@ -33,18 +29,12 @@ Public Class CMSclientTests
         JALLEVIO.Stubs.Terminal.Program.Start(TerminalFolder & "42", 22422)
         If IO.Directory.Exists(UserPath) Then IO.Directory.Delete(UserPath, True)
         ' The client reads "XML files\..." from the host's working directory.
-        IO.Directory.SetCurrentDirectory(IO.Path.Combine(dir, "019_JALLEVIOCYLEBEXCMSclient"))
+        IO.Directory.SetCurrentDirectory(IO.Path.Combine(TestDb.Root, "019_JALLEVIOCYLEBEXCMSclient"))
         Return True
     End Function
 
     Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
-        Using conn As New SqlConnection(ConnStr), cmd As New SqlCommand(sql, conn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            conn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
+        Return Db.Exec(sql, values)
     End Function
 
     Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T

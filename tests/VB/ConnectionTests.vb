@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Net
 Imports Xunit
 Imports JALLEVIO.CYLEBEX.Connection
@@ -13,17 +12,13 @@ Imports JALLEVIO.CYLEBEX.SQLClient
 ''' Requests are sent as the CMS client sends them, and read back through its status poll.
 ''' </summary>
 Public Class ConnectionTests
-    Private Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio_cms;User ID=sa;Password=jallevio"
+    Private Shared ReadOnly Db As New TestDb("jallevio_cms")
+    Private Shared ReadOnly ConnStr As String = Db.ConnStr
     Private Shared ReadOnly CMS As New IPEndPoint(IPAddress.Loopback, 22370)
     Private Shared ReadOnly TerminalFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms_terminal_22411")
     Private Shared ReadOnly Started As Boolean = StartService()
 
     Private Shared Function StartService() As Boolean
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not IO.Directory.Exists(IO.Path.Combine(dir, "db"))
-            dir = IO.Path.GetDirectoryName(dir)
-        End While
-        Process.Start(New ProcessStartInfo("bash", "db/load.sh jallevio_cms") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
         Exec("UPDATE KLOKKER SET COM_PARAMETERE = REPLACE(COM_PARAMETERE, @p0, @p1)", ":124", ":2241")
         Exec("INSERT INTO TERMINALER (ID, Navn, IP_Adresse) VALUES (@p0, @p1, @p2)", 41, "Entrance", "127.0.0.1")
         Dim config As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms_configs.xml")
@@ -63,13 +58,7 @@ Public Class ConnectionTests
     End Function
 
     Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
-        Using conn As New SqlConnection(ConnStr), cmd As New SqlCommand(sql, conn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            conn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
+        Return Db.Exec(sql, values)
     End Function
 
     Private Shared Sub WriteTerminalClockings()

@@ -9,7 +9,8 @@ Imports JALLEVIO.BRARALIX.DepartmentMaintenance.ComObjects
 ''' user 9701 is an administrator.
 ''' </summary>
 Public Class DepartmentMaintenanceTests
-    Private Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio;User ID=sa;Password=jallevio"
+    Private Shared ReadOnly Db As New TestDb("jallevio", False)
+    Private Shared ReadOnly ConnStr As String = Db.ConnStr
     Private Const User As Integer = 9701
 
     Public Sub New()
@@ -23,13 +24,7 @@ Public Class DepartmentMaintenanceTests
     End Sub
 
     Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
-        Using conn As New SqlConnection(ConnStr), cmd As New SqlCommand(sql, conn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            conn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
+        Return Db.Exec(sql, values)
     End Function
 
     Private Shared Sub WaitFor(ByVal done As Func(Of Boolean))

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports Xunit
 Imports JALLEVIO.CYLEBEX.Msgs
 
@@ -8,7 +7,8 @@ Imports JALLEVIO.CYLEBEX.Msgs
 ''' and 9202 (9103).
 ''' </summary>
 Public Class MsgsTests
-    Private Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio;User ID=sa;Password=jallevio"
+    Private Shared ReadOnly Db As New TestDb("jallevio", False)
+    Private Shared ReadOnly ConnStr As String = Db.ConnStr
 
     Public Sub New()
         Exec("DELETE FROM Msgs")
@@ -27,13 +27,7 @@ Public Class MsgsTests
     End Sub
 
     Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
-        Using conn As New SqlConnection(ConnStr), cmd As New SqlCommand(sql, conn)
-            For i As Integer = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            conn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
+        Return Db.Exec(sql, values)
     End Function
 
     Private Shared Function AddMsg(ByVal text As String, ByVal type As Integer, ByVal receiver As Integer) As Integer

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Reflection
 Imports System.Resources
 Imports Xunit
@@ -14,17 +13,13 @@ Imports JALLEVIO.MiscForms
 ''' </summary>
 Public Class SmsSenderFixture
     Implements IDisposable
-    Public Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio_smsscreens;User ID=sa;Password=jallevio"
+    Private Shared ReadOnly Db As New TestDb("jallevio_smsscreens")
+    Public Shared ReadOnly ConnStr As String = Db.ConnStr
     Public ReadOnly Url As String
     Public ReadOnly SentFile As String = IO.Path.GetTempFileName()
     Private ReadOnly Sender As Process
 
     Public Sub New()
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not IO.Directory.Exists(IO.Path.Combine(dir, "db"))
-            dir = IO.Path.GetDirectoryName(dir)
-        End While
-        Process.Start(New ProcessStartInfo("bash", "db/load.sh jallevio_smsscreens") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
         Exec("INSERT INTO EMPLOYEES (EMPLOYEE_ID, DEP_ID, LAST_NAME, FIRST_NAME, FULL_NAME) VALUES (2001, 11, 'Berg', 'Ola', 'Ola Berg'), (2002, 11, 'Dahl', 'Eva', 'Eva Dahl'), (2003, 21, 'Lie', 'Per', 'Per Lie')")
         Exec("INSERT INTO EMPLOYEE_CONTACTS (EMPLOYEE_ID, TYPE_ID, VALUE) SELECT EMPLOYEE_ID, 1, CONCAT('+47', EMPLOYEE_ID) FROM EMPLOYEES WHERE EMPLOYEE_ID > 2000")
         Exec("INSERT INTO SMS_MANAGERS (MANAGER_ID, FIRST_NAME, SECOND_NAME, PHONE_NUM, USER_NAME) VALUES (7, 'Anne', 'Moe', '+4790000007', 'anne')")
@@ -33,15 +28,12 @@ Public Class SmsSenderFixture
         l.Start()
         Url = String.Format("tcp://127.0.0.1:{0}/SMSsender.rem", CType(l.LocalEndpoint, Net.IPEndPoint).Port)
         l.Stop()
-        Sender = Process.Start(New ProcessStartInfo("mono", String.Format("SMSsenderStandIn.exe {0} {1}", Url, SentFile)) With {.WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory, .UseShellExecute = False})
+        Sender = Process.Start(New ProcessStartInfo("mono", String.Format("SMSsenderStandIn.exe {0} {1}", Url, SentFile)) With {.WorkingDirectory = TestDb.Bin, .UseShellExecute = False})
         Threading.Thread.Sleep(1500)
     End Sub
 
     Public Shared Function Exec(ByVal sql As String) As Object
-        Using c As New SqlConnection(ConnStr)
-            c.Open()
-            Return New SqlCommand(sql, c).ExecuteScalar()
-        End Using
+        Return Db.Exec(sql)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -263,7 +255,7 @@ Public Class SmsScreensTests
         Dim stored As Object() = Settings.LoadConfigs(cfg, SMS.SettingsValues.userSettingsCaptions)
         Assert.Equal("", stored(0))
         Assert.Equal(Fx.Url & "?2", dc.GetRemObjURL())
-        Assert.Equal("Version " & GetType(frmContainer).Assembly.GetName().Version.ToString(), about)
+        Assert.Equal("Version " & Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString(), about)
         Assert.True(groupsShown)
     End Sub
 

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports Xunit
 Imports EVTEDOR.SMScom.Common
 Imports EVTEDOR.SMScom.BRARALIX.DBActions
@@ -44,16 +43,11 @@ End Class
 ''' stand-in (stubs/SqlServer/start.sh must have run).
 ''' </summary>
 Public Class SmsDataTests
+    Private Shared ReadOnly Db As New TestDb("jallevio_sms")
+    Public Shared ReadOnly ConnStr As String = Db.ConnStr
     Private Shared ReadOnly Loaded As Boolean = LoadDatabase()
-    Public Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio_sms;User ID=sa;Password=jallevio"
 
     Private Shared Function LoadDatabase() As Boolean
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not IO.Directory.Exists(IO.Path.Combine(dir, "db"))
-            dir = IO.Path.GetDirectoryName(dir)
-        End While
-        Dim p As Process = Process.Start(New ProcessStartInfo("bash", "db/load.sh jallevio_sms") With {.WorkingDirectory = dir, .UseShellExecute = False})
-        p.WaitForExit()
         Exec("INSERT INTO EMPLOYEES (EMPLOYEE_ID, DEP_ID, LAST_NAME, FIRST_NAME, FULL_NAME) VALUES (2001, 11, 'Berg', 'Ola', 'Ola Berg'), (2002, 12, 'Dahl', 'Eva', 'Eva Dahl'), (2003, 21, 'Lie', 'Per', 'Per Lie')")
         Exec("INSERT INTO EMPLOYEE_CONTACTS (EMPLOYEE_ID, TYPE_ID, VALUE) SELECT EMPLOYEE_ID, 1, CONCAT('+47', EMPLOYEE_ID) FROM EMPLOYEES WHERE EMPLOYEE_ID > 2000")
         Exec("INSERT INTO SMS_MANAGERS (MANAGER_ID, FIRST_NAME, SECOND_NAME, PHONE_NUM, USER_NAME) VALUES (7, 'Anne', 'Moe', '+4790000007', 'anne'), (8, 'Jon', 'Vik', NULL, 'jon')")
@@ -63,10 +57,7 @@ Public Class SmsDataTests
     End Function
 
     Private Shared Function Exec(ByVal sql As String) As Object
-        Using c As New SqlConnection(ConnStr)
-            c.Open()
-            Return New SqlCommand(sql, c).ExecuteScalar()
-        End Using
+        Return Db.Exec(sql)
     End Function
 
     Private Shared Function Manager(ByVal id As Integer) As clsDataControl

@@ -11,24 +11,23 @@ Imports JALLEVIO.BRARALIX.TerminalFacade
 ''' ADDRESS points at the CRegWeb stand-in, started here on 127.0.0.1 with an empty data folder.
 ''' </summary>
 Public Class WebClockFixture : Implements IDisposable
-    Public Const ConnStr As String = "Data Source=localhost,1433;Initial Catalog=jallevio_syncclient;User ID=sa;Password=jallevio"
+    Public Shared ReadOnly Db As New TestDb("jallevio_syncclient")
+    Public Shared ReadOnly ConnStr As String = Db.ConnStr
     Public Const WebClockId As Integer = 501
     Public Const Licence As String = "LIC-501"
     Public ReadOnly DataFolder As String = Path.Combine(Path.GetTempPath(), "cregweb_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Server As Process
 
     Public Sub New()
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(dir, "db"))
-            dir = Path.GetDirectoryName(dir)
-        End While
-        Process.Start(New ProcessStartInfo("bash", "db/load.sh jallevio_syncclient") With {.WorkingDirectory = dir, .UseShellExecute = False}).WaitForExit()
         Exec("INSERT INTO TERMINALS (ID, NAME, ADDRESS, TYPE, WEB_LICENSE_KEY) VALUES (501, 'Web front', 'http://127.0.0.1:18481/WebClock.rem', 4, 'LIC-501')")
         Exec("INSERT INTO TERMINAL_DEPS (TERMINAL_ID, DEP_ID) VALUES (501, 11)")
         Exec("INSERT INTO EMPLOYEE_CONTACTS (EMPLOYEE_ID, VALUE) VALUES (1001, '+4790000001')")
+        Exec("INSERT INTO AGREEMENTS (ID, EMPLOYEE_ID, NAME, START_DATE, IS_EMPLOYMENT_DATE) VALUES (1, 1001, 'Every day', '2024-01-01', 0)")
+        Exec("INSERT INTO AGREEMENT_DETAILS (AGREEMENT_ID, WEEK_NR, DEP_ID, MONDAY, TUESDAY, WEDNESDAY, THURSDAY, FRIDAY, SATURDAY, SUNDAY) VALUES (1, 1, 11, " &
+             String.Join(", ", Enumerable.Repeat("'0800-1600:030'", 7)) & ")")
         Exec("INSERT INTO Msgs (MsgText, StartDate, EndDate, Type, Receiver) VALUES ('Staff meeting', NOW(), NOW(), 102, 501), ('Other clock', NOW(), NOW(), 102, 502)")
         Directory.CreateDirectory(Path.Combine(DataFolder, Licence))
-        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CRegWebStandIn.exe")
+        Dim exe As String = Path.Combine(TestDb.Bin, "CRegWebStandIn.exe")
         Server = Process.Start(New ProcessStartInfo("mono", """" & exe & """ 18481 """ & DataFolder & """") With {.UseShellExecute = False})
         For i As Integer = 1 To 100
             Try
@@ -42,12 +41,7 @@ Public Class WebClockFixture : Implements IDisposable
     End Sub
 
     Public Shared Sub Exec(ByVal sql As String)
-        Using cn As New SqlConnection(ConnStr)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Db.Exec(sql)
     End Sub
 
     ''' <summary>The web clocks and the server's address as 019 joins them for 007.</summary>
@@ -136,11 +130,11 @@ Public Class SyncClientTests : Implements IClassFixture(Of WebClockFixture)
         Assert.Contains("Session finished.", log.Last())
     End Sub
 
-    ''' <summary>The rows the server stored for the web clock's licence, as "key value" texts.</summary>
-    Private Function Stored(ByVal table As String, ByVal key As String, ByVal value As String) As String()
+    ''' <summary>The rows the server stored for the web clock's licence, as "key value[-value]" texts.</summary>
+    Private Function Stored(ByVal table As String, ByVal key As String, ByVal ParamArray values As String()) As String()
         Dim dt As New DataTable
         dt.ReadXml(Path.Combine(Fx.DataFolder, WebClockFixture.Licence, table & ".xml"))
-        Return dt.Rows.Cast(Of DataRow).Select(Function(r) r(key).ToString() & " " & r(value).ToString()).ToArray()
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) r(key).ToString() & " " & String.Join("-", values.Select(Function(v) r(v)))).ToArray()
     End Function
 
     <Fact>
@@ -150,14 +144,21 @@ Public Class SyncClientTests : Implements IClassFixture(Of WebClockFixture)
             AddHandler client.GridSendTerminalStatusChanged, Sub(args) sent.Add(args)
             client.RunTerminalUpdateSysX(New clsRemoteUpdateParams With {.RemoteURI = Fx.RemoteUri(), .ConnectionString = WebClockFixture.ConnStr,
                 .WebClocks = Fx.WebClocks(), .WeekCount = 1, .TimeBankFrom = Date.Today.AddDays(-7), .TimeBankTo = Date.Today,
-                .Tables = {CustomDataTypes.TableNames.Departments, CustomDataTypes.TableNames.Employees, CustomDataTypes.TableNames.Messages}})
+                .Tables = {CustomDataTypes.TableNames.Departments, CustomDataTypes.TableNames.Employees, CustomDataTypes.TableNames.Messages,
+                           CustomDataTypes.TableNames.Schedules, CustomDataTypes.TableNames.TimeBanks}})
         End Using
         Assert.Empty(Failures)
-        Assert.Equal({"Departments", "Employees", "ContactDetails", "Messages"}, sent.Select(Function(a) a(1).ToString()).ToArray())
+        Assert.Equal({"Departments", "Employees", "ContactDetails", "Messages", "Schedules", "PlannedBreaks", "TimeBanks"}, sent.Select(Function(a) a(1).ToString()).ToArray())
         Assert.All(sent, Sub(a) Assert.Equal(UpdateResult.Success, a(2)))
         Assert.Equal({"11 Assembly"}, Stored("Departments", "Id", "Name"))
         Assert.Equal({"1001 Kari"}, Stored("Employees", "Id", "FirstName"))
         Assert.Equal({"1001 +4790000001"}, Stored("ContactDetails", "EMPLOYEE_ID", "VALUE"))
         Assert.Equal({"501 Staff meeting"}, Stored("Messages", "ReceiverID", "Text"))
+        ' This week of the agreement, 08-16 with a 30 minute break every day, the break placed mid-shift;
+        ' the time bank: eight agreed days of 7.5 hours and no registrations.
+        Dim week As IEnumerable(Of Date) = Enumerable.Range(0, 7).Select(Function(d) Date.Today.AddDays(d - (Date.Today.DayOfWeek + 6) Mod 7))
+        Assert.Equal(week.Select(Function(d) d.ToString("yyyy-MM-dd") & " 8-16").ToArray(), Stored("Schedules", "Date", "From", "To"))
+        Assert.Equal(week.Select(Function(d) d.ToString() & " 11,75-12,25").ToArray(), Stored("ScheduledBreaks", "DateFrom", "TimeFrom", "TimeTo"))
+        Assert.Equal({"1001 -60"}, Stored("TimeBanks", "EmployeeId", "Ammount"))
     End Sub
 End Class
