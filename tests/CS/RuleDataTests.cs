@@ -22,7 +22,7 @@ public class RuleDataTests : IDisposable
 
     static bool LoadDatabase()
     {
-        // The shipped example employee has no country or start date, which a time-bank calculation of all employees needs.
+        // The shipped example employee goes, so that the time banks of all employees are this class's own.
         Exec("DELETE FROM EMPLOYEES");
         Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME) VALUES (51, 'Shop')");
         Exec("INSERT IGNORE INTO COUNTRIES (COUNTRY_CODE, NAME, CURRENCY_NAME, RATE_TO_EUR) VALUES ('NO', 'Norge', 'NOK', 0.085)");
