@@ -6,6 +6,7 @@ using System.Data.SqlClient;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Xml.Linq;
 using JALLEVIO.BRARALIX.BusinessFacade;
 using JALLEVIO.BRARALIX.Common;
 using JALLEVIO.BRARALIX.Common.Data;
@@ -296,6 +297,10 @@ public class ExportDataTests : IDisposable
         Assert.Equal("Ola Berg 07:30 07:30", string.Join(" ", hours["Name"], hours["PayHours"], summary["PayHours"]));
         Assert.EndsWith("200,00", (string)summary["Salary"]);
         report.ToLocalReport();
+        // The definition's data set declares the columns of the table 003 hands it.
+        XDocument definition = XDocument.Load(typeof(ReportDefinition).Assembly.GetManifestResourceStream(report.Path));
+        Assert.Equal(data.Columns.Cast<DataColumn>().Select(c => c.ColumnName), definition.Descendants().Single(e => e.Name.LocalName == "DataSet" && (string)e.Attribute("Name") == "WorkPlanDS_WeekPlan")
+            .Descendants().Where(e => e.Name.LocalName == "DataField").Select(e => e.Value));
     }
 
     /// <summary>
