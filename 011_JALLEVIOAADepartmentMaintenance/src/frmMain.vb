@@ -179,7 +179,7 @@ Public Class frmMain
     Private Sub tsbtnGroupInactive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbtnGroupInactive.Click, tsbtnUnGroupInactive.Click
         ToggleGrouping(tdbgInactive)
     End Sub
-    Private Sub tsbtnActiveDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbtnActiveDelete.Click
+    Private Sub tsbtnActiveDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbtnActiveDelete.Click, tsiDelete.Click
         DeactivateSelected()
     End Sub
     Private Sub tsbtnRestoreInactive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbtnRestoreInactive.Click
@@ -638,7 +638,7 @@ Public Class frmMain
                 fNewDep = fEditDepartment.Department
                 DataControl.AddDepartment(fNewDep)
                 FullRefreshDeps()
-                If fNewDep.SLUTT_DATO <= Date.Today Then
+                If fNewDep.SLUTT_DATO = Date.MinValue OrElse fNewDep.SLUTT_DATO > Date.Today Then
                     SelectDepRecordRow(fNewDep.AVD_NR, fNewDep.OVER_AVD, tdbgActive)
                 Else
                     SelectDepRecordRow(fNewDep.AVD_NR, fNewDep.OVER_AVD, tdbgInactive)
@@ -980,18 +980,19 @@ Public Class frmMain
         MessageBox.Show(msg)
     End Sub
     Private Sub tsbtnActiveRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
-      Handles tsbtnActiveRefresh.Click
+      Handles tsbtnActiveRefresh.Click, tsbtnRefreshInactive.Click
         Dim SelRow As Integer, DepID As Integer, OvrDepID As Integer
-        If tdbgActive.SelectedRows.Count > 0 Then
-            SelRow = tdbgActive.SelectedRows.Item(0)
-            DepID = Data.DBResultToInt(GetSelectedRowValue(SelRow, "AVD_NR", tdbgActive))
-            OvrDepID = Data.DBResultToInt(GetSelectedRowValue(SelRow, "OVER_AVD_FOR_SORTING", tdbgActive))
+        Dim tdbg As C1TrueDBGrid = If(sender Is tsbtnRefreshInactive, tdbgInactive, tdbgActive)
+        If tdbg.SelectedRows.Count > 0 Then
+            SelRow = tdbg.SelectedRows.Item(0)
+            DepID = Data.DBResultToInt(GetSelectedRowValue(SelRow, "AVD_NR", tdbg))
+            OvrDepID = Data.DBResultToInt(GetSelectedRowValue(SelRow, "OVER_AVD_FOR_SORTING", tdbg))
         Else
             SelRow = -1
         End If
         Me.Cursor = Cursors.WaitCursor
         FullRefreshDeps()
-        If Not SelRow = -1 Then SelectDepRecordRow(DepID, OvrDepID, tdbgActive)
+        If Not SelRow = -1 Then SelectDepRecordRow(DepID, OvrDepID, tdbg)
         Me.Cursor = Cursors.Default
         '
     End Sub

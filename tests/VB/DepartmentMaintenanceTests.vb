@@ -53,7 +53,7 @@ Public Class DepartmentMaintenanceTests
     End Sub
 
     ''' <summary>Runs the handler on the next modal window (a dialog or message box) once it is shown.</summary>
-    Private Shared Sub OnModal(ByVal handler As Action(Of Form))
+    Private Shared Function OnModal(ByVal handler As Action(Of Form)) As Timer
         Dim poll As New Timer With {.Interval = 100}
         AddHandler poll.Tick, Sub()
                                   For Each f As Form In Application.OpenForms
@@ -65,7 +65,8 @@ Public Class DepartmentMaintenanceTests
                                   Next
                               End Sub
         poll.Start()
-    End Sub
+        Return poll
+    End Function
 
     Private Shared Function Ids(ByVal grid As C1TrueDBGrid) As List(Of Integer)
         Dim view As DataView = CType(grid.DataSource, DataView)
@@ -136,16 +137,22 @@ Public Class DepartmentMaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub NewDepartment_SuggestsNextNumbers_AndInserts()
+    Public Sub NewDepartment_SuggestsNextNumbers_Inserts_AndShowsOneEndingLaterAmongTheActive()
         Dim form As Form = Open()
         Dim suggested As Integer = CInt(Exec("SELECT MAX(DEP_ID) + 1 FROM DEPARTMENTS"))
+        Dim notShown As Timer = Nothing
         OnModal(Sub(dialog)
                     Assert.Equal(suggested.ToString, Find(Of TextBox)(dialog, "txtAvd_nr").Text)
                     Find(Of TextBox)(dialog, "txtNavn").Text = "T New"
                     Find(Of TextBox)(dialog, "txtKlokkeAvd").Text = ""
+                    Find(Of CheckBox)(dialog, "chkSlutNull").Checked = False
+                    Find(Of DateTimePicker)(dialog, "dtpSlutt").Value = Date.Today.AddMonths(1)
+                    notShown = OnModal(Sub(box) box.DialogResult = DialogResult.OK)
                     Find(Of Button)(dialog, "btnOK").PerformClick()
                 End Sub)
         Click(form, "tsActive", "tsbtnActiveNew")
+        notShown.Stop()
+        Assert.Equal(0, Find(Of TabControl)(form, "tcDepartments").SelectedIndex)
         Assert.Equal("T New", Exec("SELECT NAME FROM DEPARTMENTS WHERE DEP_ID = @p0", suggested))
         Assert.Contains(suggested, Ids(Find(Of C1TrueDBGrid)(form, "tdbgActive")))
         form.Close()
@@ -168,7 +175,7 @@ Public Class DepartmentMaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub Deactivate_OnlyAfterYes_AndRestore()
+    Public Sub Deactivate_OnlyAfterYes_FromToolbarOrContextMenu_AndRestore()
         Dim form As Form = Open()
         Dim active As C1TrueDBGrid = Find(Of C1TrueDBGrid)(form, "tdbgActive")
         SelectRow(active, 9502)
@@ -176,7 +183,7 @@ Public Class DepartmentMaintenanceTests
         Click(form, "tsActive", "tsbtnActiveDelete")
         Assert.Equal(DBNull.Value, EndDate(9502))
         OnModal(Sub(box) box.DialogResult = DialogResult.Yes)
-        Click(form, "tsActive", "tsbtnActiveDelete")
+        CType(form.GetType().GetProperty("tsiDelete", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(form, Nothing), ToolStripItem).PerformClick()
         Assert.Equal(Date.Today, EndDate(9502))
         Dim inactive As C1TrueDBGrid = Find(Of C1TrueDBGrid)(form, "tdbgInactive")
         Assert.Contains(9502, Ids(inactive))
@@ -188,11 +195,16 @@ Public Class DepartmentMaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub Refresh_ShowsDepartmentsAddedElsewhere()
+    Public Sub Refresh_ShowsDepartmentsAddedElsewhere_OnEitherTab()
         Dim form As Form = Open()
         Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME, FIRMA_NR, AVDELING) VALUES (9504, 'T Other', 1, 9504)")
         Click(form, "tsActive", "tsbtnActiveRefresh")
         Assert.Contains(9504, Ids(Find(Of C1TrueDBGrid)(form, "tdbgActive")))
+        Exec("INSERT INTO DEPARTMENTS (DEP_ID, NAME, END_DATE, FIRMA_NR, AVDELING) VALUES (9505, 'T Ended', '2020-01-01', 1, 9505)")
+        Find(Of TabControl)(form, "tcDepartments").SelectedIndex = 1
+        Click(form, "tsInactive", "tsbtnRefreshInactive")
+        Assert.Contains(9505, Ids(Find(Of C1TrueDBGrid)(form, "tdbgInactive")))
+        Assert.Equal(1, Find(Of TabControl)(form, "tcDepartments").SelectedIndex)
         form.Close()
     End Sub
 
