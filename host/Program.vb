@@ -16,6 +16,7 @@ Module Program
             End Try
         Next
         Dim comObject As Object = CreateObject(args(0))
+        AddHandler Application.Idle, Sub() If Application.OpenForms.Count = 0 Then Application.ExitThread()
         Dim i As Integer = 1
         Do While i < args.Length
             Dim method As String = args(i)
@@ -29,11 +30,8 @@ Module Program
             i += 1
             Dim result As Object = CallByName(comObject, method, CallType.Method, callArgs.ToArray())
             If result IsNot Nothing Then Console.WriteLine(result)
-            ' Message loop while the method has left a modeless window open.
-            Do While Application.OpenForms.Count > 0
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
+            ' Message loop while the method has left a modeless window open; it ends when the last one closes.
+            If Application.OpenForms.Count > 0 Then Application.Run()
         Loop
         Return 0
     End Function
