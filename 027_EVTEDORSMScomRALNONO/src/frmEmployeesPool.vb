@@ -604,11 +604,12 @@ Public Class frmEmployeesPool
             weekCount = SetupQuaryData.GetWeekRange
             startWithNextWeek = SetupQuaryData.GetIsStartingNextWeek
 
-            ' The old channel is released before the new URL is stored and checked, so CheckRemote
-            ' registers a fresh channel.
+            ' The old channel and proxy are released before the new URL is stored and checked, so
+            ' CheckRemote registers a fresh channel and tests the new address.
             If DataControl.GetRemObjURL <> SetupQuaryData.RemObjURL Then
                 ' Получаем URL в форме и добавляем его в таблицу USER_SETTINGS
                 ReleaseChannel()
+                SMSsender = Nothing
                 RemObjURL = SetupQuaryData.RemObjURL
                 DataControl.StoreRemObjURL(RemObjURL)
                 CheckRemote()

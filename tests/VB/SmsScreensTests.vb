@@ -153,6 +153,32 @@ Public Class SmsScreensTests
         Assert.Contains("06.01.15-1200:2000", texts("2002"))
     End Sub
 
+    ''' <summary>The picker opens on an unreachable sender; the address changed in Settings is checked and used.</summary>
+    <Fact>
+    Public Sub SendsToTheSenderAddressChangedInSettings()
+        Dim dc As clsDataControl = Manager("tcp://127.0.0.1:1/SMSsender.rem")
+        GroupWith(dc, "Address team", 2001)
+        Dim before As Integer = SentLines().Length, warned As String = Nothing
+        WhenShown(Of frmMessage)(Sub(m)
+                                     warned = m.Text
+                                     m.Close()
+                                 End Sub)
+        Dim result As String = Send(SMSFormMode.INFO, dc, "Address team", Sub(f)
+                                                                              WhenShown(Of frmSMSsendingSettings)(Sub(s)
+                                                                                                                      Ctl(Of TextBox)(s, "txtRemotingURL").Text = Fx.Url
+                                                                                                                      Ctl(Of Button)(s, "btnSave").PerformClick()
+                                                                                                                  End Sub)
+                                                                              f.HandleSettingsClick()
+                                                                              WhenShown(Of frmInfoSMS)(Sub(d)
+                                                                                                           Ctl(Of TextBox)(d, "txtText").Text = "New address"
+                                                                                                           Ctl(Of Button)(d, "btnOK").PerformClick()
+                                                                                                       End Sub)
+                                                                          End Sub)
+        Assert.Equal(Msgs.GetString("msg_RemoteCheckFailCaption"), warned)
+        Assert.Equal(Msgs.GetString("msg_SuccessCaption"), result)
+        Assert.Equal({"2001", "New address"}, SentLines().Skip(before).Select(Function(l) l.Split(ControlChars.Tab)).Select(Function(c) c(3) & "|" & c(8)).Single().Split("|"c))
+    End Sub
+
     <Fact>
     Public Sub RefusesAPeriodThatEndsBeforeItStarts()
         Dim dc As clsDataControl = Manager(Fx.Url)
@@ -240,6 +266,7 @@ Public Class SmsScreensTests
                                                                             Ctl(Of TextBox)(s, "txtRemotingURL").Text = Fx.Url & "?2"
                                                                             Ctl(Of Button)(s, "btnSave").PerformClick()
                                                                         End Sub)
+                                    WhenShown(Of frmMessage)(Sub(m) m.Close()) ' the changed address is checked and warned of
                                     Ctl(Of ToolStripMenuItem)(f, "SettingsToolStripMenuItem").PerformClick()
                                     WhenShown(Of frmAbout)(Sub(a)
                                                                about = Ctl(Of Label)(a, "LabelVersion").Text
