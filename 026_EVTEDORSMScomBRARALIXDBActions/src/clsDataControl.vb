@@ -1457,8 +1457,8 @@ Public Class clsDataControl
         For Each CurrSchedule In AllSchedules
             tmpReceiver = New clsSMSwithReceivers
             SMSHeader = ""
-            ScheduleSMS_ShowName()
-            tmpReceiver.SMS = AssembleMessage(CurrSchedule.SCHEDULE, SchBegin, SchEnd)
+            If ScheduleSMS_ShowName() Then SMSHeader = pManagerInfo.FirstName & " " & pManagerInfo.SecondName & Environment.NewLine
+            tmpReceiver.SMS = SMSHeader & AssembleMessage(CurrSchedule.SCHEDULE, SchBegin, SchEnd)
             Dim Employee As Integer
             For Each Employee In CurrSchedule.RECEIVERS
                 tmpReceiver.Receivers.Add(Employee)

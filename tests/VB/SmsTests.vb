@@ -129,6 +129,7 @@ Public Class SmsDataTests
     <Fact>
     Public Sub BuildsScheduleMessagesForTheirReceivers()
         Dim dc As clsDataControl = Manager(7)
+        dc.Store_ScheduleSMS_ShowName(False)
         dc.CreateGroup("Schedule test")
         Dim grp As Integer = CInt(dc.RefreshTable(TableTypes.Groups).Select("GROUP_NAME = 'Schedule test'")(0)("GROUP_ID"))
         dc.AddEmployeesToGroup(grp, New Integer() {2001, 2002, 2003})
@@ -151,6 +152,8 @@ Public Class SmsDataTests
         Assert.Equal({2001, 2002}, shared1.Receivers.ToArray())
         Assert.Equal(New Date(2015, 1, 5).ToString("dddd").Substring(0, 3) & " 05.01.15-0800:1600(30)Assembly" & Environment.NewLine & _
                      New Date(2015, 1, 6).ToString("dddd").Substring(0, 3) & " 06.01.15-free", shared1.SMS)
+        dc.Store_ScheduleSMS_ShowName(True)
+        Assert.Equal("Anne Moe" & Environment.NewLine & shared1.SMS, dc.CreateSchMessage(New Date(2015, 1, 5), New Date(2015, 1, 6)).SMSes.First(Function(m) m.Receivers.Contains(2001)).SMS)
         dc.DeleteGroup(grp)
     End Sub
 
