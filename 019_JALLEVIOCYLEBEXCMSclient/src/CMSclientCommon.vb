@@ -42,11 +42,15 @@ Public Class CMSclientCommon
         Return CommonProcedures.DataTableToQueryList(ds.Tables(0))
     End Function
 
+    ''' <summary>
+    ''' Runs the list's query for the table, its placeholders filled as the CMS fills them.
+    ''' </summary>
     Private Shared Function RunListQuery(ByVal queries As QueryToTable(), ByVal table As TableNames) As DataTable
         Dim dt As DataTable = Nothing
+        Dim settings As AppSettings = frmUpdateCMS.m_AppSettings
         For Each q As QueryToTable In queries
             If q.TableName = table Then
-                POKdb.ExecuteQuery(q.Query, dt, table.ToString, frmUpdateCMS.m_AppSettings.ConnectionString)
+                POKdb.ExecuteQuery(CommonProcedures.FillQueryWithDepartments(q.Query, table, settings.sDepartmentsIds, settings.SchedulesWeekRange, settings.WinCEterminalType, settings.sTerminalsIds), dt, table.ToString, settings.ConnectionString)
                 Return dt
             End If
         Next

@@ -1174,7 +1174,7 @@ Public Class frmSendData
             Dim sColumn As String = Nothing
 
             Select Case CType(CMSStat(j + 0), String)
-                Case TableNames.CLIENT_REGISTRATION_DATA.ToString
+                Case TableNames.CLIENT_REGISTRATION_DATA.ToString, TableNames.Employees.ToString
                     sColumn = "0"
 
                 Case TableNames.HOUR_CODE_DATA.ToString
@@ -1183,7 +1183,7 @@ Public Class frmSendData
                 Case TableNames.SCHEDULE_DATA.ToString
                     sColumn = "2"
 
-                Case TableNames.CONTR_ORG_DATA.ToString
+                Case TableNames.CONTR_ORG_DATA.ToString, TableNames.Departments.ToString
                     sColumn = "3"
 
                 Case TableNames.CLOCKINGS.ToString
@@ -1798,10 +1798,10 @@ Public Class frmSendData
             For i As Integer = 0 To selectedTables.Length - 1
 
                 Select Case selectedTables(i)
-                    Case CustomDataTypes.TableNames.CLIENT_REGISTRATION_DATA : sSystemColumnValue = "000"
+                    Case CustomDataTypes.TableNames.CLIENT_REGISTRATION_DATA, CustomDataTypes.TableNames.Employees : sSystemColumnValue = "000"
                     Case CustomDataTypes.TableNames.HOUR_CODE_DATA : sSystemColumnValue = "100"
                     Case CustomDataTypes.TableNames.SCHEDULE_DATA : sSystemColumnValue = "200"
-                    Case CustomDataTypes.TableNames.CONTR_ORG_DATA : sSystemColumnValue = "300"
+                    Case CustomDataTypes.TableNames.CONTR_ORG_DATA, CustomDataTypes.TableNames.Departments : sSystemColumnValue = "300"
                     Case CustomDataTypes.TableNames.CLOCKINGS : sSystemColumnValue = "400"
                     Case CustomDataTypes.TableNames.CLIENT_POSITION_DATA : sSystemColumnValue = "500"
                 End Select

@@ -274,6 +274,7 @@ Public Class CommonProcedures
   End Function
 
   Public Shared Function DataTableToTerminals(ByVal dt As DataTable, ByVal sAllowedDepartments As String) As CustomDataTypes.Terminals()
+    dt = DepartmentRows(dt)
     Dim depColumn As String
     Dim terminalList As List(Of CustomDataTypes.Terminals) = ExtractTerminals(dt, sAllowedDepartments)
     depColumn = "DepartmentId"
@@ -282,6 +283,27 @@ Public Class CommonProcedures
       AssignDepartments(dt, terminalList, sAllowedDepartments)
     End If
     Return terminalList.ToArray
+  End Function
+
+  ''' <summary>
+  ''' The table as it is, unless its DepartmentId is text, a terminal's departments in one row as
+  ''' TerminalsToDataTable writes them ("3,7"): then a copy with one row per terminal and department
+  ''' (Integer), and a null one for a terminal with none, as the code above reads them.
+  ''' </summary>
+  Private Shared Function DepartmentRows(ByVal dt As DataTable) As DataTable
+    Dim depColumn As String = "DepartmentId"
+    If Not dt.Columns.Contains(depColumn) OrElse dt.Columns(depColumn).DataType IsNot GetType(String) Then Return dt
+    Dim depRows As DataTable = dt.Clone()
+    depRows.Columns(depColumn).DataType = GetType(Integer)
+    For Each row As DataRow In dt.Rows
+      For Each depId As String In row(depColumn).ToString.Split(","c)
+        Dim values() As Object = row.ItemArray
+        values(dt.Columns.IndexOf(depColumn)) = If(depId.Trim = "", Nothing, depId)
+        depRows.Rows.Add(values)
+      Next
+    Next
+    depRows.AcceptChanges()
+    Return depRows
   End Function
 
   Private Shared Function ExtractTerminals(ByVal dt As DataTable, ByVal AllowedDepList As String) As List(Of CustomDataTypes.Terminals)
