@@ -5,8 +5,9 @@
 //   ("MD5" when the hash does not match).
 // - CMS request 0x72 [request type][CMS port 2 BE][user id 4][client IPv4 4][client port 2]: answered
 //   "OK"; 0x63 (send clockings) uploads clockings.xml (a DataTable written by whoever stands for the
-//   employees clocking) to the CMS at its port as frame 0x55 [the 10 info bytes][32 hex MD5][XML];
-//   0x40 (delete clockings) deletes clockings.xml.
+//   employees clocking; an empty one when there is none) to the CMS at its port as frame 0x55
+//   [the 10 info bytes][32 hex MD5][XML] and, once the CMS answers "OK", moves it aside to handed_on/
+//   (a clocking is handed on once); 0x40 (delete clockings) deletes clockings.xml.
 using System;
 using System.Data;
 using System.IO;
@@ -51,6 +52,7 @@ namespace JALLEVIO.Stubs.Terminal
                 if (frame.Length == 0) return;
                 string reply = "OK";
                 byte[] upload = null;
+                bool handsOnFile = false;
                 IPAddress cms = ((IPEndPoint)client.Client.RemoteEndPoint).Address;
                 int cmsPort = 0;
                 switch (frame[0])
@@ -68,9 +70,11 @@ namespace JALLEVIO.Stubs.Terminal
                         string clockings = Path.Combine(folder, "clockings.xml");
                         Console.WriteLine(folder + ": request 0x" + frame[1].ToString("X2") + ", reply port " + cmsPort);
                         if (frame[1] == 0x40) File.Delete(clockings);
-                        else if (frame[1] == 0x63 && File.Exists(clockings))
+                        else if (frame[1] == 0x63)
                         {
-                            var data = File.ReadAllBytes(clockings);
+                            // With none held, an empty table: the CMS then confirms no clockings.
+                            handsOnFile = File.Exists(clockings);
+                            var data = handsOnFile ? File.ReadAllBytes(clockings) : EmptyClockings();
                             upload = new byte[] { 0x55 }.Concat(frame.Skip(4).Take(10)).Concat(Encoding.ASCII.GetBytes(Hash(data))).Concat(data).ToArray();
                         }
                         break;
@@ -87,7 +91,11 @@ namespace JALLEVIO.Stubs.Terminal
                     cmsClient.GetStream().Write(upload, 0, upload.Length);
                     var buffer = new byte[16];
                     int n = cmsClient.GetStream().Read(buffer, 0, buffer.Length);
-                    Console.WriteLine(folder + ": clockings uploaded, CMS answered " + Encoding.ASCII.GetString(buffer, 0, n));
+                    string cmsAnswer = Encoding.ASCII.GetString(buffer, 0, n);
+                    Console.WriteLine(folder + ": clockings uploaded, CMS answered " + cmsAnswer);
+                    if (cmsAnswer != "OK" || !handsOnFile) return;
+                    string handedOn = Directory.CreateDirectory(Path.Combine(folder, "handed_on")).FullName;
+                    File.Move(Path.Combine(folder, "clockings.xml"), Path.Combine(handedOn, DateTime.Now.ToString("yyyyMMddHHmmssfff") + ".xml"));
                 }
             }
         }
@@ -108,6 +116,19 @@ namespace JALLEVIO.Stubs.Terminal
                 idle = 0;
             }
             return all.ToArray();
+        }
+
+        static byte[] EmptyClockings()
+        {
+            var table = new DataTable("Clockings");
+            table.Columns.Add("EmployeeId", typeof(int));
+            table.Columns.Add("sDate", typeof(string));
+            table.Columns.Add("TimeClocked", typeof(decimal));
+            table.Columns.Add("ClockingCode", typeof(int));
+            table.Columns.Add("Type", typeof(int));
+            var xml = new MemoryStream();
+            table.WriteXml(xml, XmlWriteMode.WriteSchema);
+            return xml.ToArray();
         }
 
         static string Hash(byte[] data)

@@ -58,8 +58,9 @@ Public Class CMSclientTests
     End Function
 
     <Fact>
-    Public Sub SendDataTakesTheTickedTablesToTheTerminalAndListsThemPerTerminal()
+    Public Sub SendDataTakesTheTickedTablesOfTheDepartmentsToTheTerminalAndListsThemPerTerminal()
         Assert.True(Started)
+        Exec("INSERT INTO EMPLOYEES (EMPLOYEE_ID, DEP_ID, LAST_NAME, FIRST_NAME) VALUES (@p0, @p1, @p2, @p3)", 1002, 12, "Berg", "Ola")
         Dim rows As New List(Of String)
         Dim sent As Boolean = False
         Dim deadline As Date = Now.AddSeconds(90)
@@ -87,15 +88,16 @@ Public Class CMSclientTests
         updater.ShowPrg()
         StartCMSUpdate.SetSelectedLanguage()
         updater.SetPrgText()
-        Assert.Equal("", updater.GetParameters(ConnStr, "", "41", 78))
+        Assert.Equal("", updater.GetParameters(ConnStr, "11", "41", 78))
         driver.Start()
         Assert.Equal("", updater.frmShow())
         updater.ReleaseLog()
 
         Assert.Equal({"Entrance|127.0.0.1:22421|Employees|Sent|", "Entrance|127.0.0.1:22421|Departments|Sent|"}, rows)
+        ' Department 11's employees only, as the query list's department clause gives them.
         Dim received As New DataTable
-        received.ReadXml(IO.Path.Combine(TerminalFolder, "CLIENT_REGISTRATION_DATA.xml"))
-        Assert.Equal(1001, CInt(received.Rows(0)("EMPLOYEE_ID")))
+        received.ReadXml(IO.Path.Combine(TerminalFolder, "Employees.xml"))
+        Assert.Equal({1001}, received.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("EMPLOYEE_ID"))))
     End Sub
 
     <Fact>
