@@ -666,9 +666,9 @@ SendEvent:
 
 
     ''' <summary>
-    ''' Order of work: open the data facade, collect and convert all tables, set up channels, then
-    ''' send. Database failures therefore end the session before any network work. The session's
-    ''' week count replaces the constructor value.
+    ''' Order of work: open the data facade, set up channels, then for each web clock of the run
+    ''' collect and convert its tables and send them. The session's week count replaces the
+    ''' constructor value.
     ''' </summary>
     Private Sub RunTerminalUpdate_SysX(ByVal UpdateArg As clsRemoteUpdateParams)
         Dim iErrorCode As Int32 = 0
@@ -706,28 +706,6 @@ SendEvent:
             Exit Sub
         End If
 
-        Dim nIndex As Int32 = 0
-        'Collect and transform all data for Terminal on index nIndex
-        Dim Terminal As CustomDataTypes.TerminalWeb = UpdateArg.WebClocks(nIndex)
-        Me.LogProgress_FillTerminalTables(Terminal, UpdateArg.Tables)
-        Try
-            Container = Me.GetContainerList(Terminal, UpdateArg, di)
-            Me.LogProgress_FillTerminalTablesFinish(Terminal, UpdateArg.Tables)
-        Catch ta As Threading.ThreadAbortException
-            OnAbortAttemtpt()
-            Exit Sub
-        Catch ex As Exception
-            HandleClientExceptionGlobal(ex)
-
-            Exit Sub
-        End Try
-
-        'Abort() if required.
-        If Me.TerminateThread = 1 Then
-            OnAbortAttemtpt()
-            Exit Sub
-        End If
-
         'Initialize channels
         If Me.InitChannels(iErrorCode, sErrorMessage, sErrorLocation) = False Then
             'Exception occured
@@ -743,16 +721,37 @@ SendEvent:
         End If
         Me.LogProgress_SendInitChannelSuccess()
 
-        Try
-            Me.UpdateWebTerminal(Container, Terminal.Name, UpdateArg.RemoteURI, iErrorCode, sErrorMessage, sErrorLocation)
-        Catch tae As Threading.ThreadAbortException
-            OnAbortAttemtpt()
-            Exit Sub
-        Catch ex As Exception
-            HandleClientExceptionGlobal(ex)
-            Exit Sub
-        End Try
+        'Collect and transform all data for each web clock of the run, and send it
+        For Each Terminal As CustomDataTypes.TerminalWeb In UpdateArg.WebClocks
+            Me.LogProgress_FillTerminalTables(Terminal, UpdateArg.Tables)
+            Try
+                Container = Me.GetContainerList(Terminal, UpdateArg, di)
+                Me.LogProgress_FillTerminalTablesFinish(Terminal, UpdateArg.Tables)
+            Catch ta As Threading.ThreadAbortException
+                OnAbortAttemtpt()
+                Exit Sub
+            Catch ex As Exception
+                HandleClientExceptionGlobal(ex)
 
+                Exit Sub
+            End Try
+
+            'Abort() if required.
+            If Me.TerminateThread = 1 Then
+                OnAbortAttemtpt()
+                Exit Sub
+            End If
+
+            Try
+                Me.UpdateWebTerminal(Container, Terminal.Name, UpdateArg.RemoteURI, iErrorCode, sErrorMessage, sErrorLocation)
+            Catch tae As Threading.ThreadAbortException
+                OnAbortAttemtpt()
+                Exit Sub
+            Catch ex As Exception
+                HandleClientExceptionGlobal(ex)
+                Exit Sub
+            End Try
+        Next
 
         RaiseEvent ProgressValueChanged(iProgressValue)
 
@@ -777,6 +776,24 @@ SendEvent:
         Dim Containers() As clsUpdateContainer = Me.TableQueueToContainerList(qTables, WebClock.sLicense)
 
         Return Containers
+    End Function
+
+    ''' <summary>
+    ''' The tables that a SysX table request to the CMS names (019's header: tables, codedConStr,
+    ''' timeBankFrom, timeBankTo), read from the request's database for one clock terminal and its
+    ''' departments ("3,7"; empty = all), in the order GetTablesByNames queues them.
+    ''' </summary>
+    Public Function GetRequestTables(ByVal dsRequest As Data.DataSet, ByVal iTermID As Int32, ByVal sDeps As String) As Data.DataTable()
+        Dim TableArray() As CustomDataTypes.TableNames = Nothing
+        Dim ti As JALLEVIO.BRARALIX.TerminalFacade.TerminalInterface = Nothing
+        Dim sTimeBankFrom As String = Nothing, sTimeBankTo As String = Nothing
+        Dim iErrorCode As Int32, sErrorMessage As String = Nothing, sErrorLocation As String = Nothing
+        If Not InitUpdateVariables(TableArray, ti, sTimeBankFrom, sTimeBankTo, dsRequest, iErrorCode, sErrorMessage, sErrorLocation) Then
+            Throw New InvalidOperationException(sErrorMessage)
+        End If
+        Dim qTables As Queue = GetTablesByNames(TableArray, iTermID, DepartmentsStringToiList(sDeps), ti, sTimeBankFrom, sTimeBankTo)
+        If qTables Is Nothing Then Return New Data.DataTable() {}
+        Return qTables.ToArray().Select(Function(t) SysXDataTypeToDataTable(CType(t, Data.DataTable))).ToArray()
     End Function
 
     Private Function InitUpdateVariables(ByRef TableArray() As CustomDataTypes.TableNames, _

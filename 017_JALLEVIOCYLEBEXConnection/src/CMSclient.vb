@@ -81,9 +81,17 @@ Public Class CMSclient
         Select Case dsServados(0).Rows(0).Item("msgType")
             Case ((CustomDataTypes.MessageType.All_Data_Request).ToString)
                 ' Handles the CMS table request
-                Dim dstrueq(dsServados(2).Rows.Count - 1) As CustomDataTypes.QueryToTable
-                dstrueq = CommonProcedures.DataTableToQueryList(dsServados(2))
-                strSummary &= cms.SendTables(myTerminals, dstrueq)  ' Send the CMS table UPDATE to the BRARALIX 
+                Dim dstrueq() As CustomDataTypes.QueryToTable
+                Dim sysXTables()() As DataTable = Nothing
+                If dsServados.Length > 2 Then
+                    dstrueq = CommonProcedures.DataTableToQueryList(dsServados(2))
+                Else ' SysX names its tables: they come from its database, as the web clocks get them (007)
+                    Dim tableSource As New JALLEVIO.CRegWeb.Remoting.SyncClient.clsSyncClient(m_settings.SchedulesWeekRange)
+                    sysXTables = myTerminals.Select(Function(t) tableSource.GetRequestTables(RequestDs, t.TerminalId, t.sDepIDs)).ToArray()
+                    dstrueq = If(sysXTables.Length = 0, New CustomDataTypes.QueryToTable() {}, sysXTables(0).Select(Function(t) New CustomDataTypes.QueryToTable With { _
+                        .TableName = CType([Enum].Parse(GetType(CustomDataTypes.TableNames), t.TableName), CustomDataTypes.TableNames), .TableCaption = t.TableName}).ToArray())
+                End If
+                strSummary &= cms.SendTables(myTerminals, dstrueq, sysXTables)  ' Send the CMS table UPDATE to the BRARALIX 
                 bSendResult = True
 
             Case ((CustomDataTypes.MessageType.Data_Request).ToString)

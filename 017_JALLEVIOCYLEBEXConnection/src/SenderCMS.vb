@@ -454,7 +454,7 @@ Public Class SenderCMS
     ''' terminals after SendingPause until each is sent, has no data, or is past MaxRetryCount.
     ''' </summary>
     Private Function DataFromPOKtoTerminal(ByVal table As CustomDataTypes.QueryToTable, ByVal terminals As CustomDataTypes.Terminals(), _
-                                   ByVal CurrentSettings As CustomDataTypes.AppSettings) As Object
+                                   ByVal CurrentSettings As CustomDataTypes.AppSettings, Optional ByVal builtTables As DataTable() = Nothing) As Object
 
 
         LogsWriteLine("viaTCP.DataFromPOKtoTerminal STARTED")
@@ -464,8 +464,9 @@ Public Class SenderCMS
         Dim terminalTables(terminals.Length - 1) As DataTable
         Dim query As String = Nothing
 
-        'first let's "fill" query with departments
-        For index As Integer = 0 To terminals.GetUpperBound(0)
+        'first let's "fill" query with departments (a SysX request hands the terminals' tables built)
+        If builtTables IsNot Nothing Then terminalTables = builtTables
+        For index As Integer = 0 To If(builtTables Is Nothing, terminals.GetUpperBound(0), -1)
             Try
                 ' The query is rebuilt per terminal from that terminal's department IDs, the week
                 ' range, the terminal type and its Id, so each terminal can get a different table.
@@ -602,7 +603,12 @@ Public Class SenderCMS
 
     End Function
 
-    Public Function SendTables(ByVal checkedTerminals As CustomDataTypes.Terminals(), ByVal checkedTables As CustomDataTypes.QueryToTable()) As String
+    ''' <summary>
+    ''' sysXTables: for a SysX request, each terminal's tables (in the order of checkedTables) instead
+    ''' of the queries.
+    ''' </summary>
+    Public Function SendTables(ByVal checkedTerminals As CustomDataTypes.Terminals(), ByVal checkedTables As CustomDataTypes.QueryToTable(), _
+                               Optional ByVal sysXTables As DataTable()() = Nothing) As String
         Dim res As String = Nothing
         Dim sRes As String = Nothing
         OutputForUser("Sending " & (checkedTables.GetUpperBound(0) + 1).ToString & " table(s) to " & (checkedTerminals.GetUpperBound(0) + 1).ToString & " terminal(s).")
@@ -612,7 +618,8 @@ Public Class SenderCMS
             res = res & sRes & vbCrLf
             ' Each table's log and summary is appended, so the result holds one report per table
             ' in order.
-            res = res & DataFromPOKtoTerminal(checkedTables(table), checkedTerminals, CMSclient.m_settings)
+            res = res & DataFromPOKtoTerminal(checkedTables(table), checkedTerminals, CMSclient.m_settings, _
+                                              If(sysXTables Is Nothing, Nothing, sysXTables.Select(Function(t) t(table)).ToArray()))
             For index As Integer = 0 To checkedTerminals.GetUpperBound(0)
                 SendingReport.Add(checkedTerminals(index).TerminalEndPoint.ToString & "|" & checkedTerminals(index).Name & "|" & checkedTables(table).TableName.ToString & "~" & _
                                   If(checkedTerminals(index).IsNoDataToSend, "No data~No such data in data base", If(checkedTerminals(index).GetSendingTimes = 0, "NO~Failed to get data from data base", _
