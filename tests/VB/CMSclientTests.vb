@@ -6,13 +6,17 @@ Imports JALLEVIO.CYLEBEX.CMSclient
 ''' <summary>
 ''' The CMS client (019) started as 022's CMS class starts it, against the CMS service (017's start) on
 ''' its own database jallevio_cms019 and port 22380, and the terminal stand-in at KLOKKER 41 (22421) and 42 (22422),
-''' both on 127.0.0.1 (INN files both under the terminal of that address, 41).
+''' both on 127.0.0.1 (INN files both under the terminal of that address, 41); for the SysX calls also the
+''' same terminals in TERMINALS (41 with departments 11 and 12, 42 with none: all) and web clocks 4901 and
+''' 4902 at the CRegWeb stand-in (port 22480). A desktop always has a named culture: nb-NO here.
 ''' </summary>
 Public Class CMSclientTests
     Private Shared ReadOnly Db As New TestDb("jallevio_cms019")
     Private Shared ReadOnly ConnStr As String = Db.ConnStr
     Private Shared ReadOnly UserPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019") & "/"
     Private Shared ReadOnly TerminalFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_terminal")
+    Private Shared ReadOnly WebFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_cregweb")
+    Private Const RemoteUri As String = "http://127.0.0.1:22480/WebClock.rem"
     Private Shared ReadOnly Started As Boolean = StartService()
 
     Private Shared Function StartService() As Boolean
@@ -25,6 +29,22 @@ Public Class CMSclientTests
         For Each folder As String In {TerminalFolder, TerminalFolder & "42"}
             If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
         Next
+        ' The process's culture, as LANG=nb_NO.UTF-8 gives it (Mono's remoting puts a caller's UI culture back to it).
+        GetType(Globalization.CultureInfo).GetField("default_current_culture", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, New Globalization.CultureInfo("nb-NO"))
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("nb-NO")
+        Globalization.CultureInfo.DefaultThreadCurrentUICulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        Threading.Thread.CurrentThread.CurrentUICulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        Exec("UPDATE TERMINALS SET ADDRESS = REPLACE(ADDRESS, @p0, @p1)", ":124", ":2242")
+        Exec("INSERT INTO TERMINALS (ID, NAME, ADDRESS, TYPE, WEB_LICENSE_KEY) VALUES (4901, 'Web A', '', 4, 'LIC-4901'), (4902, 'Web B', '', 4, 'LIC-4902')")
+        Exec("INSERT INTO TERMINAL_DEPS (TERMINAL_ID, DEP_ID) VALUES (41, 11), (41, 12), (4901, 11), (4902, 11), (4902, 12)")
+        Exec("INSERT INTO EMPLOYEE_CONTACTS (EMPLOYEE_ID, VALUE) VALUES (1001, '+4790000001')")
+        If IO.Directory.Exists(WebFolder) Then IO.Directory.Delete(WebFolder, True)
+        IO.Directory.CreateDirectory(WebFolder)
+        Dim webStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(TestDb.Bin, "CRegWebStandIn.exe") & """ 22480 """ & WebFolder & """") With {.UseShellExecute = False}
+        webStart.EnvironmentVariables("LANG") = "nb_NO.UTF-8"
+        Dim web As Process = Process.Start(webStart)
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() web.Kill()
         JALLEVIO.Stubs.Terminal.Program.Start(TerminalFolder, 22421)
         JALLEVIO.Stubs.Terminal.Program.Start(TerminalFolder & "42", 22422)
         If IO.Directory.Exists(UserPath) Then IO.Directory.Delete(UserPath, True)
@@ -151,5 +171,64 @@ Public Class CMSclientTests
         End Using
         Assert.Equal(5, CInt(Exec("SELECT COUNT(*) FROM INN WHERE BRUKER_ID = @p0 AND KLOKKE_ID = @p1", 78, 41)))
         Assert.Contains("has asked for clockings", IO.File.ReadAllText(UserPath & "cmslog\CollectClockings.log"))
+    End Sub
+
+    ''' <summary>The key column of the rows of the table a stand-in keeps in the folder.</summary>
+    Private Shared Function Ids(ByVal folder As String, ByVal table As String, Optional ByVal key As String = "Id") As String()
+        Dim dt As New DataTable
+        dt.ReadXml(IO.Path.Combine(folder, table & ".xml"))
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) r(key).ToString()).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub SysXSendTakesTheNamedTablesToEveryTerminalAndWebClock()
+        Assert.True(Started)
+        Using f As New frmSendData("127.0.0.1:22380", RemoteUri, ConnStr, {JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Departments,
+                                   JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Employees}, {41, 42}, {4901, 4902}, 1, 60, 1, Date.Today, Date.Today)
+            f.Show()
+            Dim grid As DataGridView = Find(Of DataGridView)(f, "grdReport")
+            Assert.True(WaitFor(Function() IO.File.Exists(IO.Path.Combine(TerminalFolder & "42", "ContactDetails.xml")) AndAlso grid.Rows.Cast(Of DataGridViewRow).
+                                    Where(Function(r) CStr(r.Cells("IP").Value) = RemoteUri).Count(Function(r) CStr(r.Cells("Status").Value) = "Sent") = 4, 90))
+            f.Close()
+        End Using
+        Assert.Equal({"11", "12"}, Ids(TerminalFolder, "Departments"))
+        Assert.Contains("20", Ids(TerminalFolder & "42", "Departments"))
+        Assert.Equal({"11"}, Ids(IO.Path.Combine(WebFolder, "LIC-4901"), "Departments"))
+        Assert.Equal({"11", "12"}, Ids(IO.Path.Combine(WebFolder, "LIC-4902"), "Departments"))
+        For Each folder As String In {TerminalFolder, TerminalFolder & "42", IO.Path.Combine(WebFolder, "LIC-4901"), IO.Path.Combine(WebFolder, "LIC-4902")}
+            Assert.Equal({"1001"}, Ids(folder, "Employees"))
+            Assert.Equal({"1001"}, Ids(folder, "ContactDetails", "EMPLOYEE_ID"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SysXCollectStoresTheClockingsOfEveryTerminalAndWebClockOnce()
+        Assert.True(Started)
+        Dim clockings As New DataTable("Clockings")
+        clockings.Columns.Add("EmployeeId", GetType(Integer))
+        clockings.Columns.Add("sDate", GetType(String))
+        clockings.Columns.Add("TimeClocked", GetType(Decimal))
+        clockings.Columns.Add("ClockingCode", GetType(Integer))
+        clockings.Columns.Add("Type", GetType(Integer))
+        clockings.Rows.Add(1001, "2026-11-16", 7.5D, 1, 1)
+        clockings.WriteXml(IO.Path.Combine(TerminalFolder, "clockings.xml"), XmlWriteMode.WriteSchema)
+        clockings.WriteXml(IO.Path.Combine(TerminalFolder & "42", "clockings.xml"), XmlWriteMode.WriteSchema)
+        For Each clock As Integer In {4901, 4902}
+            Dim web As New JALLEVIO.BRARALIX.TerminalFacade.Data.Clockings
+            web.Rows.Add(1, 1001, 11, 0, New Date(2026, 11, 16 + clock - 4901).ToString("d"), False, 8.5D, False, JALLEVIO.BRARALIX.TerminalFacade.Data.ClockingCodes.ClockIn)
+            IO.Directory.CreateDirectory(IO.Path.Combine(WebFolder, "LIC-" & clock))
+            web.WriteXml(IO.Path.Combine(WebFolder, "LIC-" & clock, "Clockings.xml"), XmlWriteMode.WriteSchema)
+        Next
+
+        Using f As New frmSendData("127.0.0.1:22380", RemoteUri, ConnStr, {41, 42}, {4901, 4902}, 1, 79, 60, 1)
+            f.Show()
+            Dim grid As DataGridView = Find(Of DataGridView)(f, "grdReport")
+            Dim progress As Label = Find(Of Label)(f, "lblProgressCreg")
+            Assert.True(WaitFor(Function() progress.Text = "Terminals: 2, received: 2" AndAlso
+                                    grid.Rows.Cast(Of DataGridViewRow).Count(Function(r) CStr(r.Cells("Status").Value) = "1 clockings") >= 2, 60))
+            f.Close()
+        End Using
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM INN WHERE BRUKER_ID = @p0", 79)))
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM REGISTRATIONS WHERE EMPLOYEE_ID = 1001 AND TIME IN (@p0, @p1)", New Date(2026, 11, 16, 8, 30, 0), New Date(2026, 11, 17, 8, 30, 0))))
     End Sub
 End Class
