@@ -156,7 +156,7 @@ Public Class ProceduresTests
 
         Dim status As SysXcommon.TerminalsStatus() = Nothing
         Dim dt As DataTable = SysXcommon.CreateTerminalsDt(ConnStr, {9401, 9403}, status)
-        Assert.Equal({"9401 Door 127.0.0.1:1237 3", "9401 Door 127.0.0.1:1237 7"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray)
+        Assert.Equal({"9401 Door 127.0.0.1:1237 3,7"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)).ToArray)
         Assert.Equal("Door", status(0).Name)
         Assert.Null(SysXcommon.CreateTerminalsDt(ConnStr, "9401,x"))
 
