@@ -58,7 +58,7 @@ Public Class SysXcommon
         tab.Columns.Add("Id", GetType(Integer))
         tab.Columns.Add("Name", GetType(String))
         tab.Columns.Add("IPEndPoint", GetType(String))
-        tab.Columns.Add("DepartmentId", GetType(Integer))
+        tab.Columns.Add("DepartmentId", GetType(String))
 
         Dim termint As New TerminalInterface(conStr)
         Dim allTerms As DataRow() = termint.GetTerminalsNoCMS()
@@ -70,6 +70,7 @@ Public Class SysXcommon
         ' Requested IDs with no matching terminal leave default entries (TerminalId 0, Nothing
         ' strings) at the end.
         ReDim selectedTerms(terminalIDs.Length - 1)
+        Dim forTerminal As Integer
         For forLoop1 As Integer = 0 To allTerms.Length - 1
 
             termsStr(0) = allTerms(forLoop1).Item("ID")
@@ -83,16 +84,25 @@ Public Class SysXcommon
                 selectedTerms(selectedTermsCount).Name = CStr(termsStr(1))
                 selectedTerms(selectedTermsCount).address = CStr(termsStr(2))
                 selectedTermsCount += 1
+                Dim strBuilder As System.Text.StringBuilder
                 Dim drDeps() As DataRow = depTab.Select("TERMINAL_ID = " & CStr(termsStr(0)))
-                ' One row a department, the form CommonProcedures.DataTableToTerminals reads; a terminal
-                ' with no departments gets one row without a department (all departments).
-                termsStr(3) = DBNull.Value
-                If drDeps.Length = 0 Then tab.Rows.Add(termsStr)
-                For Each drDep As DataRow In drDeps
-                    termsStr(3) = drDep.Item("DEP_ID")
-                    ' termsStr is reused for every row; Rows.Add copies its values into the new row.
-                    tab.Rows.Add(termsStr)
-                Next
+                If IsNothing(drDeps) OrElse drDeps.Length < 1 Then
+                    termsStr(3) = ""
+                Else
+                    strBuilder = New System.Text.StringBuilder
+                    For forTerminal = 0 To drDeps.Length - 1
+                        If strBuilder.Length > 0 Then
+                            strBuilder.Append("," & drDeps(forTerminal).Item("DEP_ID").ToString)
+                        Else
+                            strBuilder.Append(drDeps(forTerminal).Item("DEP_ID"))
+                        End If
+                    Next
+                    ' Department IDs joined in depTab order, for example "3,7". The cell is ""
+                    ' when the terminal has no departments.
+                    termsStr(3) = strBuilder.ToString
+                End If
+                ' termsStr is reused for every row; Rows.Add copies its values into the new row.
+                tab.Rows.Add(termsStr)
             End If
         Next
         Return tab
