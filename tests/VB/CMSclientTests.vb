@@ -8,7 +8,7 @@ Imports JALLEVIO.CYLEBEX.CMSclient
 ''' its own database jallevio_cms019 and port 22380, and the terminal stand-in at KLOKKER 41 (22421) and 42 (22422),
 ''' both on 127.0.0.1 (INN files both under the terminal of that address, 41); for the SysX calls also the
 ''' same terminals in TERMINALS (41 with departments 11 and 12, 42 with none: all) and web clocks 4901 and
-''' 4902 at the CRegWeb stand-in (port 22480). A desktop always has a named culture: nb-NO here.
+''' 4902 at the CRegWeb stand-in (port 22480). Run, as the program is, under a named culture (LANG=nb_NO.UTF-8).
 ''' </summary>
 Public Class CMSclientTests
     Private Shared ReadOnly Db As New TestDb("jallevio_cms019")
@@ -29,12 +29,6 @@ Public Class CMSclientTests
         For Each folder As String In {TerminalFolder, TerminalFolder & "42"}
             If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
         Next
-        ' The process's culture, as LANG=nb_NO.UTF-8 gives it (Mono's remoting puts a caller's UI culture back to it).
-        GetType(Globalization.CultureInfo).GetField("default_current_culture", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, New Globalization.CultureInfo("nb-NO"))
-        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("nb-NO")
-        Globalization.CultureInfo.DefaultThreadCurrentUICulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
-        Threading.Thread.CurrentThread.CurrentUICulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
         Exec("UPDATE TERMINALS SET ADDRESS = REPLACE(ADDRESS, @p0, @p1)", ":124", ":2242")
         Exec("INSERT INTO TERMINALS (ID, NAME, ADDRESS, TYPE, WEB_LICENSE_KEY) VALUES (4901, 'Web A', '', 4, 'LIC-4901'), (4902, 'Web B', '', 4, 'LIC-4902')")
         Exec("INSERT INTO TERMINAL_DEPS (TERMINAL_ID, DEP_ID) VALUES (41, 11), (41, 12), (4901, 11), (4902, 11), (4902, 12)")
@@ -99,7 +93,7 @@ Public Class CMSclientTests
                                     ElseIf main IsNot Nothing AndAlso Not sent Then
                                         sent = True
                                         main.BeginInvoke(New Action(AddressOf Find(Of Button)(main, "btnSend").PerformClick))
-                                    ElseIf main IsNot Nothing Then
+                                    ElseIf main IsNot Nothing AndAlso (rows.Count > 0 OrElse Now > deadline) Then ' the send window has come and gone
                                         driver.Stop()
                                         main.Close()
                                     End If
