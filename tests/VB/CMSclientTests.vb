@@ -12,12 +12,12 @@ Imports JALLEVIO.CYLEBEX.CMSclient
 ''' </summary>
 Public Class CMSclientTests
     Private Shared ReadOnly Db As New TestDb("jallevio_cms019")
-    Private Shared ReadOnly ConnStr As String = Db.ConnStr
+    Friend Shared ReadOnly ConnStr As String = Db.ConnStr
     Private Shared ReadOnly UserPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019") & "/"
-    Private Shared ReadOnly TerminalFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_terminal")
-    Private Shared ReadOnly WebFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_cregweb")
-    Private Const RemoteUri As String = "http://127.0.0.1:22480/WebClock.rem"
-    Private Shared ReadOnly Started As Boolean = StartService()
+    Friend Shared ReadOnly TerminalFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_terminal")
+    Friend Shared ReadOnly WebFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "cms019_cregweb")
+    Friend Const RemoteUri As String = "http://127.0.0.1:22480/WebClock.rem"
+    Friend Shared ReadOnly Started As Boolean = StartService()
 
     Private Shared Function StartService() As Boolean
         Exec("UPDATE KLOKKER SET COM_PARAMETERE = REPLACE(REPLACE(COM_PARAMETERE, @p0, @p1), @p2, @p3)", ":124", ":2242", ":1237", ":22380")
@@ -47,18 +47,18 @@ Public Class CMSclientTests
         Return True
     End Function
 
-    Private Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
+    Friend Shared Function Exec(ByVal sql As String, ByVal ParamArray values As Object()) As Object
         Return Db.Exec(sql, values)
     End Function
 
-    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+    Friend Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
         Return CType(form.Controls.Find(name, True)(0), T)
     End Function
 
     ''' <summary>
     ''' Pumps messages until done() holds or the seconds are up.
     ''' </summary>
-    Private Shared Function WaitFor(ByVal done As Func(Of Boolean), ByVal seconds As Integer) As Boolean
+    Friend Shared Function WaitFor(ByVal done As Func(Of Boolean), ByVal seconds As Integer) As Boolean
         Dim until As Date = Now.AddSeconds(seconds)
         While Not done() AndAlso Now < until
             Application.DoEvents()
@@ -138,21 +138,25 @@ Public Class CMSclientTests
         Assert.DoesNotContain("after close", log)
     End Sub
 
-    <Fact>
-    Public Sub CollectClockingsShowsTheCountPerTerminalAndStoresThem()
-        Assert.True(Started)
+    ''' <summary>The clockings a terminal stand-in holds (EmployeeId, sDate, TimeClocked, ClockingCode, Type).</summary>
+    Friend Shared Sub WriteClockings(ByVal folder As String, ByVal ParamArray rows As Object()())
         Dim clockings As New DataTable("Clockings")
         clockings.Columns.Add("EmployeeId", GetType(Integer))
         clockings.Columns.Add("sDate", GetType(String))
         clockings.Columns.Add("TimeClocked", GetType(Decimal))
         clockings.Columns.Add("ClockingCode", GetType(Integer))
         clockings.Columns.Add("Type", GetType(Integer))
-        clockings.Rows.Add(1001, "2026-12-14", 7.5D, 1, 1)
-        clockings.Rows.Add(1001, "2026-12-14", 15.75D, 2, 2)
-        clockings.Rows.Add(1001, "2026-12-15", 7.25D, 1, 1)
-        clockings.WriteXml(IO.Path.Combine(TerminalFolder, "clockings.xml"), XmlWriteMode.WriteSchema)
-        clockings.Rows.RemoveAt(2)
-        clockings.WriteXml(IO.Path.Combine(TerminalFolder & "42", "clockings.xml"), XmlWriteMode.WriteSchema)
+        For Each row As Object() In rows
+            clockings.Rows.Add(row)
+        Next
+        clockings.WriteXml(IO.Path.Combine(folder, "clockings.xml"), XmlWriteMode.WriteSchema)
+    End Sub
+
+    <Fact>
+    Public Sub CollectClockingsShowsTheCountPerTerminalAndStoresThem()
+        Assert.True(Started)
+        WriteClockings(TerminalFolder, {1001, "2026-12-14", 7.5D, 1, 1}, {1001, "2026-12-14", 15.75D, 2, 2}, {1001, "2026-12-15", 7.25D, 1, 1})
+        WriteClockings(TerminalFolder & "42", {1001, "2026-12-14", 7.5D, 1, 1}, {1001, "2026-12-14", 15.75D, 2, 2})
 
         StartCMSUpdate.SetSelectedLanguage(UserPath, True)
         Using gt As New frmSendData(ConnStr, "41,42", 78, UserPath)
@@ -168,7 +172,13 @@ Public Class CMSclientTests
         Assert.Equal(5, CInt(Exec("SELECT COUNT(*) FROM INN WHERE BRUKER_ID = @p0 AND KLOKKE_ID = @p1", 78, 41)))
         Assert.Contains("has asked for clockings", IO.File.ReadAllText(UserPath & "cmslog\CollectClockings.log"))
     End Sub
+End Class
 
+''' <summary>
+''' SysX's calls of 019's frmSendData (its constructors), on CMSclientTests' service, terminals and web clocks, in a
+''' runner process of their own (.ci/run), so that the web threads they start meet no other window.
+''' </summary>
+Public Class CMSclientSysXTests
     ''' <summary>The key column of the rows of the table a stand-in keeps in the folder.</summary>
     Private Shared Function Ids(ByVal folder As String, ByVal table As String, Optional ByVal key As String = "Id") As String()
         Dim dt As New DataTable
@@ -178,20 +188,20 @@ Public Class CMSclientTests
 
     <Fact>
     Public Sub SysXSendTakesTheNamedTablesToEveryTerminalAndWebClock()
-        Assert.True(Started)
-        Using f As New frmSendData("127.0.0.1:22380", RemoteUri, ConnStr, {JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Departments,
+        Assert.True(CMSclientTests.Started)
+        Using f As New frmSendData("127.0.0.1:22380", CMSclientTests.RemoteUri, CMSclientTests.ConnStr, {JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Departments,
                                    JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Employees}, {41, 42}, {4901, 4902}, 1, 60, 1, Date.Today, Date.Today)
             f.Show()
-            Dim grid As DataGridView = Find(Of DataGridView)(f, "grdReport")
-            Assert.True(WaitFor(Function() IO.File.Exists(IO.Path.Combine(TerminalFolder & "42", "ContactDetails.xml")) AndAlso grid.Rows.Cast(Of DataGridViewRow).
-                                    Where(Function(r) CStr(r.Cells("IP").Value) = RemoteUri).Count(Function(r) CStr(r.Cells("Status").Value) = "Sent") = 4, 90))
+            Dim grid As DataGridView = CMSclientTests.Find(Of DataGridView)(f, "grdReport")
+            Assert.True(CMSclientTests.WaitFor(Function() IO.File.Exists(IO.Path.Combine(CMSclientTests.TerminalFolder & "42", "ContactDetails.xml")) AndAlso grid.Rows.Cast(Of DataGridViewRow).
+                                    Where(Function(r) CStr(r.Cells("IP").Value) = CMSclientTests.RemoteUri).Count(Function(r) CStr(r.Cells("Status").Value) = "Sent") = 4, 90))
             f.Close()
         End Using
-        Assert.Equal({"11", "12"}, Ids(TerminalFolder, "Departments"))
-        Assert.Contains("20", Ids(TerminalFolder & "42", "Departments"))
-        Assert.Equal({"11"}, Ids(IO.Path.Combine(WebFolder, "LIC-4901"), "Departments"))
-        Assert.Equal({"11", "12"}, Ids(IO.Path.Combine(WebFolder, "LIC-4902"), "Departments"))
-        For Each folder As String In {TerminalFolder, TerminalFolder & "42", IO.Path.Combine(WebFolder, "LIC-4901"), IO.Path.Combine(WebFolder, "LIC-4902")}
+        Assert.Equal({"11", "12"}, Ids(CMSclientTests.TerminalFolder, "Departments"))
+        Assert.Contains("20", Ids(CMSclientTests.TerminalFolder & "42", "Departments"))
+        Assert.Equal({"11"}, Ids(IO.Path.Combine(CMSclientTests.WebFolder, "LIC-4901"), "Departments"))
+        Assert.Equal({"11", "12"}, Ids(IO.Path.Combine(CMSclientTests.WebFolder, "LIC-4902"), "Departments"))
+        For Each folder As String In {CMSclientTests.TerminalFolder, CMSclientTests.TerminalFolder & "42", IO.Path.Combine(CMSclientTests.WebFolder, "LIC-4901"), IO.Path.Combine(CMSclientTests.WebFolder, "LIC-4902")}
             Assert.Equal({"1001"}, Ids(folder, "Employees"))
             Assert.Equal({"1001"}, Ids(folder, "ContactDetails", "EMPLOYEE_ID"))
         Next
@@ -199,32 +209,25 @@ Public Class CMSclientTests
 
     <Fact>
     Public Sub SysXCollectStoresTheClockingsOfEveryTerminalAndWebClockOnce()
-        Assert.True(Started)
-        Dim clockings As New DataTable("Clockings")
-        clockings.Columns.Add("EmployeeId", GetType(Integer))
-        clockings.Columns.Add("sDate", GetType(String))
-        clockings.Columns.Add("TimeClocked", GetType(Decimal))
-        clockings.Columns.Add("ClockingCode", GetType(Integer))
-        clockings.Columns.Add("Type", GetType(Integer))
-        clockings.Rows.Add(1001, "2026-11-16", 7.5D, 1, 1)
-        clockings.WriteXml(IO.Path.Combine(TerminalFolder, "clockings.xml"), XmlWriteMode.WriteSchema)
-        clockings.WriteXml(IO.Path.Combine(TerminalFolder & "42", "clockings.xml"), XmlWriteMode.WriteSchema)
+        Assert.True(CMSclientTests.Started)
+        CMSclientTests.WriteClockings(CMSclientTests.TerminalFolder, {1001, "2026-11-16", 7.5D, 1, 1})
+        CMSclientTests.WriteClockings(CMSclientTests.TerminalFolder & "42", {1001, "2026-11-16", 7.5D, 1, 1})
         For Each clock As Integer In {4901, 4902}
             Dim web As New JALLEVIO.BRARALIX.TerminalFacade.Data.Clockings
             web.Rows.Add(1, 1001, 11, 0, New Date(2026, 11, 16 + clock - 4901).ToString("d"), False, 8.5D, False, JALLEVIO.BRARALIX.TerminalFacade.Data.ClockingCodes.ClockIn)
-            IO.Directory.CreateDirectory(IO.Path.Combine(WebFolder, "LIC-" & clock))
-            web.WriteXml(IO.Path.Combine(WebFolder, "LIC-" & clock, "Clockings.xml"), XmlWriteMode.WriteSchema)
+            IO.Directory.CreateDirectory(IO.Path.Combine(CMSclientTests.WebFolder, "LIC-" & clock))
+            web.WriteXml(IO.Path.Combine(CMSclientTests.WebFolder, "LIC-" & clock, "Clockings.xml"), XmlWriteMode.WriteSchema)
         Next
 
-        Using f As New frmSendData("127.0.0.1:22380", RemoteUri, ConnStr, {41, 42}, {4901, 4902}, 1, 79, 60, 1)
+        Using f As New frmSendData("127.0.0.1:22380", CMSclientTests.RemoteUri, CMSclientTests.ConnStr, {41, 42}, {4901, 4902}, 1, 79, 60, 1)
             f.Show()
-            Dim grid As DataGridView = Find(Of DataGridView)(f, "grdReport")
-            Dim progress As Label = Find(Of Label)(f, "lblProgressCreg")
-            Assert.True(WaitFor(Function() progress.Text = "Terminals: 2, received: 2" AndAlso
+            Dim grid As DataGridView = CMSclientTests.Find(Of DataGridView)(f, "grdReport")
+            Dim progress As Label = CMSclientTests.Find(Of Label)(f, "lblProgressCreg")
+            Assert.True(CMSclientTests.WaitFor(Function() progress.Text = "Terminals: 2, received: 2" AndAlso
                                     grid.Rows.Cast(Of DataGridViewRow).Count(Function(r) CStr(r.Cells("Status").Value) = "1 clockings") >= 2, 60))
             f.Close()
         End Using
-        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM INN WHERE BRUKER_ID = @p0", 79)))
-        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM REGISTRATIONS WHERE EMPLOYEE_ID = 1001 AND TIME IN (@p0, @p1)", New Date(2026, 11, 16, 8, 30, 0), New Date(2026, 11, 17, 8, 30, 0))))
+        Assert.Equal(2, CInt(CMSclientTests.Exec("SELECT COUNT(*) FROM INN WHERE BRUKER_ID = @p0", 79)))
+        Assert.Equal(2, CInt(CMSclientTests.Exec("SELECT COUNT(*) FROM REGISTRATIONS WHERE EMPLOYEE_ID = 1001 AND TIME IN (@p0, @p1)", New Date(2026, 11, 16, 8, 30, 0), New Date(2026, 11, 17, 8, 30, 0))))
     End Sub
 End Class
