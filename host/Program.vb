@@ -16,7 +16,6 @@ Module Program
             End Try
         Next
         Dim comObject As Object = CreateObject(args(0))
-        AddHandler Application.Idle, Sub() If Application.OpenForms.Count = 0 Then Application.ExitThread()
         Dim i As Integer = 1
         Do While i < args.Length
             Dim method As String = args(i)
@@ -31,9 +30,17 @@ Module Program
             Dim result As Object = CallByName(comObject, method, CallType.Method, callArgs.ToArray())
             If result IsNot Nothing Then Console.WriteLine(result)
             ' Message loop while the method has left a modeless window open; it ends when the last one closes.
-            If Application.OpenForms.Count > 0 Then Application.Run()
+            If Application.OpenForms.Count > 0 Then
+                AddHandler Application.Idle, AddressOf EndWhenNoWindowIsOpen
+                Application.Run()
+                RemoveHandler Application.Idle, AddressOf EndWhenNoWindowIsOpen
+            End If
         Loop
         Return 0
     End Function
+
+    Private Sub EndWhenNoWindowIsOpen(ByVal sender As Object, ByVal e As EventArgs)
+        If Application.OpenForms.Count = 0 Then Application.ExitThread()
+    End Sub
 
 End Module
