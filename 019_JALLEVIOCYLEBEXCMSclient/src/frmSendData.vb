@@ -1040,9 +1040,10 @@ Public Class frmSendData
 
                         'Check if table complete
                         Dim allCompleted As Boolean = True
-                        ' The run is complete once no row's system code still has '0' (waiting) as
-                        ' its second character.
-                        For r As Integer = 0 To grdReport.RowCount - 1
+                        ' The run is complete once no terminal row's system code still has '0'
+                        ' (waiting) as its second character. The terminals' rows come first; the web
+                        ' rows are the web task's, which AllTasksAreFinished waits for.
+                        For r As Integer = 0 To selectedTermIDs.Length * selectedTables.Length - 1
                             Dim iItemSum As Object = grdReport.Rows.Item(r).Cells(DGVSENDING_COLNAME_SYSCOLUMN).Value
                             If iItemSum(1) = "0" Then
 
@@ -1180,7 +1181,7 @@ Public Class frmSendData
                 Case TableNames.HOUR_CODE_DATA.ToString
                     sColumn = "1"
 
-                Case TableNames.SCHEDULE_DATA.ToString
+                Case TableNames.SCHEDULE_DATA.ToString, TableNames.Schedules.ToString
                     sColumn = "2"
 
                 Case TableNames.CONTR_ORG_DATA.ToString, TableNames.Departments.ToString
@@ -1191,6 +1192,12 @@ Public Class frmSendData
 
                 Case TableNames.CLIENT_POSITION_DATA.ToString
                     sColumn = "5"
+
+                Case TableNames.Messages.ToString
+                    sColumn = "6"
+
+                Case TableNames.TimeBanks.ToString
+                    sColumn = "7"
             End Select
 
             Select Case CType(CMSStat(j + 1), String)
@@ -1800,10 +1807,12 @@ Public Class frmSendData
                 Select Case selectedTables(i)
                     Case CustomDataTypes.TableNames.CLIENT_REGISTRATION_DATA, CustomDataTypes.TableNames.Employees : sSystemColumnValue = "000"
                     Case CustomDataTypes.TableNames.HOUR_CODE_DATA : sSystemColumnValue = "100"
-                    Case CustomDataTypes.TableNames.SCHEDULE_DATA : sSystemColumnValue = "200"
+                    Case CustomDataTypes.TableNames.SCHEDULE_DATA, CustomDataTypes.TableNames.Schedules : sSystemColumnValue = "200"
                     Case CustomDataTypes.TableNames.CONTR_ORG_DATA, CustomDataTypes.TableNames.Departments : sSystemColumnValue = "300"
                     Case CustomDataTypes.TableNames.CLOCKINGS : sSystemColumnValue = "400"
                     Case CustomDataTypes.TableNames.CLIENT_POSITION_DATA : sSystemColumnValue = "500"
+                    Case CustomDataTypes.TableNames.Messages : sSystemColumnValue = "600"
+                    Case CustomDataTypes.TableNames.TimeBanks : sSystemColumnValue = "700"
                 End Select
 
                 ' selectedCregStatuses must line up index for index with selectedTermIDs.
@@ -1842,12 +1851,14 @@ Public Class frmSendData
             For i As Integer = 0 To selectedTables.Length - 1
 
                 Select Case selectedTables(i)
-                    Case CustomDataTypes.TableNames.CLIENT_REGISTRATION_DATA : sSystemColumnValue = "000"
+                    Case CustomDataTypes.TableNames.CLIENT_REGISTRATION_DATA, CustomDataTypes.TableNames.Employees : sSystemColumnValue = "000"
                     Case CustomDataTypes.TableNames.HOUR_CODE_DATA : sSystemColumnValue = "100"
-                    Case CustomDataTypes.TableNames.SCHEDULE_DATA : sSystemColumnValue = "200"
-                    Case CustomDataTypes.TableNames.CONTR_ORG_DATA : sSystemColumnValue = "300"
+                    Case CustomDataTypes.TableNames.SCHEDULE_DATA, CustomDataTypes.TableNames.Schedules : sSystemColumnValue = "200"
+                    Case CustomDataTypes.TableNames.CONTR_ORG_DATA, CustomDataTypes.TableNames.Departments : sSystemColumnValue = "300"
                     Case CustomDataTypes.TableNames.CLOCKINGS : sSystemColumnValue = "400"
                     Case CustomDataTypes.TableNames.CLIENT_POSITION_DATA : sSystemColumnValue = "500"
+                    Case CustomDataTypes.TableNames.Messages : sSystemColumnValue = "600"
+                    Case CustomDataTypes.TableNames.TimeBanks : sSystemColumnValue = "700"
                 End Select
 
                 Dim sTerminalName As String = selectedWebClocks(t).Name

@@ -2,6 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Windows.Forms
 Imports Xunit
 Imports JALLEVIO.CYLEBEX.CMSclient
+Imports JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes
 
 ''' <summary>
 ''' The CMS client (019) started as 022's CMS class starts it, against the CMS service (017's start) on
@@ -189,14 +190,24 @@ Public Class CMSclientSysXTests
     <Fact>
     Public Sub SysXSendTakesTheNamedTablesToEveryTerminalAndWebClock()
         Assert.True(CMSclientTests.Started)
-        Using f As New frmSendData("127.0.0.1:22380", CMSclientTests.RemoteUri, CMSclientTests.ConnStr, {JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Departments,
-                                   JALLEVIO.CYLEBEX.Enums_Structures.CustomDataTypes.TableNames.Employees}, {41, 42}, {4901, 4902}, 1, 60, 1, Date.Today, Date.Today)
+        CMSclientTests.Exec("INSERT INTO Msgs (MsgText, Type) VALUES (@p0, @p1)", "Welcome", 100)
+        Dim terminalRows As String() = Nothing
+        Using f As New frmSendData("127.0.0.1:22380", CMSclientTests.RemoteUri, CMSclientTests.ConnStr, {TableNames.Departments, TableNames.Employees,
+                                   TableNames.Messages, TableNames.Schedules, TableNames.TimeBanks}, {41, 42}, {4901, 4902}, 1, 60, 1, Date.Today, Date.Today)
             f.Show()
             Dim grid As DataGridView = CMSclientTests.Find(Of DataGridView)(f, "grdReport")
-            Assert.True(CMSclientTests.WaitFor(Function() IO.File.Exists(IO.Path.Combine(CMSclientTests.TerminalFolder & "42", "ContactDetails.xml")) AndAlso grid.Rows.Cast(Of DataGridViewRow).
-                                    Where(Function(r) CStr(r.Cells("IP").Value) = CMSclientTests.RemoteUri).Count(Function(r) CStr(r.Cells("Status").Value) = "Sent") = 4, 90))
+            Dim notice As Label = CMSclientTests.Find(Of Label)(f, "lblWaitNotification")
+            ' The window ends on the terminals' reports, long before its timeout, once the web clocks' rows are done too.
+            Assert.True(CMSclientTests.WaitFor(Function() notice.Text = "All reports were received from the CMS." AndAlso
+                                    grid.Rows.Cast(Of DataGridViewRow).All(Function(r) CStr(r.Cells("Status").Value) <> "Waiting"), 60))
+            terminalRows = grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) CStr(r.Cells("IP").Value) <> CMSclientTests.RemoteUri).
+                                    Select(Function(r) CStr(r.Cells("TerminalName").Value & "|" & r.Cells("Table").Value & "|" & r.Cells("Status").Value)).ToArray()
             f.Close()
         End Using
+        For Each terminal As String In {"Entrance", "Canteen"}
+            Assert.Equal({"Departments|Sent", "Employees|Sent", "Messages|Sent", "Schedules|No data", "Time banks|Sent"},
+                         terminalRows.Where(Function(r) r.StartsWith(terminal & "|")).Select(Function(r) r.Substring(terminal.Length + 1)).ToArray())
+        Next
         Assert.Equal({"11", "12"}, Ids(CMSclientTests.TerminalFolder, "Departments"))
         Assert.Contains("20", Ids(CMSclientTests.TerminalFolder & "42", "Departments"))
         Assert.Equal({"11"}, Ids(IO.Path.Combine(CMSclientTests.WebFolder, "LIC-4901"), "Departments"))
