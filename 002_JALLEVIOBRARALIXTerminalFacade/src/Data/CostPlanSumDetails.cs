@@ -162,14 +162,15 @@ namespace JALLEVIO.BRARALIX.TerminalFacade.Data
         /// </summary>
         internal DataRow FindAddRow(DateTime date, string accountDesc) 
         {
-            string filter = "{0} = '{1}' AND {2} = '{3}'";
+            string filter = "{0} >= '{1}' AND {0} < '{4}' AND {2} = '{3}'";
             // Single quotes are doubled so descriptions containing an apostrophe do not break the
             // filter expression.
             string escapedAccountDesc = accountDesc == null ? null : accountDesc.Replace("'", "''");
             DataRow[] rows = Select(
                 String.Format(filter, 
                     DATE_FIELD, date.ToString("yyyy-MM-dd"), 
-                    ACCOUNT_DESC_FIELD, escapedAccountDesc));
+                    ACCOUNT_DESC_FIELD, escapedAccountDesc,
+                    date.AddDays(1).ToString("yyyy-MM-dd")));
             DataRow result;
             // When several rows match, the first one is used.
             if (rows == null || rows.Length == 0) 
