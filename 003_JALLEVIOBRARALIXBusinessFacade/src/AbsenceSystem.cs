@@ -1006,7 +1006,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			if (absenceRow["MANUAL_DAY_COUNT"] != System.DBNull.Value)
 				return absenceRow["MANUAL_DAY_COUNT"];
 			else
-				return CountRuleAbsenceDays(absenceRow, dayDefRule, countryCode, holidays);
+				return CountRuleAbsenceDays(absenceRow, System.DateTime.MinValue, toDate, dayDefRule, countryCode, holidays);
 		}
 
 		/// <summary>
