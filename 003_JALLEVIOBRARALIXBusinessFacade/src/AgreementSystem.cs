@@ -103,9 +103,9 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
         /// <returns>Agreement Hours.</returns>
         public double CountWorkAgreementHours(JALLEVIO.BRARALIX.Common.Data.Agreements agreements, JALLEVIO.BRARALIX.Common.Data.AgreementDetails agreementDetails, DateTime startDate)
         {
-            // The end is startDate plus one calendar month, and both ends are inclusive in the
-            // count. Example: Jan 31 gives Feb 28 or 29.
-            DateTime endDate = startDate.AddMonths(1);
+            // The end is the day before startDate plus one calendar month, as both ends are
+            // inclusive in the count. Example: Jan 1 gives Jan 31.
+            DateTime endDate = startDate.AddMonths(1).AddDays(-1);
             return CountWorkAgreementHours(agreements, agreementDetails, startDate, endDate);
         }
 
@@ -378,12 +378,12 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                 return;
             }
 
-            // A later block extends whichever side leaves the smaller gap. Example: the day is
-            // 08:00-12:00 and the block is 13:00-17:00. The gap after is 1h and the gap before is
-            // -9h, so -9 < 1 and the start is updated instead.
+            // A later block extends the side it lies beyond, where its gap is the larger one.
+            // Example: the day is 08:00-12:00 and the block is 13:00-17:00. The gap after is 1h
+            // and the gap before is -9h, so 1 > -9 and the end is updated.
             TimeSpan deltaAfter = startTime - currentDayEnd;
             TimeSpan deltaBefore = currentDayStart - endTime;
-            if (deltaAfter < deltaBefore)
+            if (deltaAfter > deltaBefore)
             {
                 // Update end.
                 dayEnd[dayOfWeekInt] = endTime;
