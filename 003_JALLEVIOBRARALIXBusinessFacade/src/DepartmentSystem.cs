@@ -313,7 +313,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				int parentDepID = (int) parentDepRow["DEP_ID"];
 				
 				// vlozi jako prvni rodice
-				returnDepartments.Rows.Add(parentDepRow.ItemArray); 
+				if (returnDepartments.Rows.Find(parentDepID) == null)
+					returnDepartments.Rows.Add(parentDepRow.ItemArray); 
 
 				foreach (DataRow depRow in departments.Rows) 
 				{
