@@ -77,9 +77,16 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		public Employees GetDepartmentPlanEmployees(int departmentID, DateTime startDate, DateTime endDate, bool checkRegPlan, bool useCash, bool saveToCash)
 		{
 			object o;
-			// A cache hit is looked up by department ID alone, so startDate, endDate and
-			// checkRegPlan are ignored and the list cached from an earlier call is returned.
-			if(useCash && MemCash.Fetch("DepartmentPlanEmployees", departmentID, out o))
+			// A cache hit is looked up by department ID and used only when startDate, endDate and
+			// checkRegPlan match those of the call that cached the list.
+			string planKey = startDate.Ticks + "|" + endDate.Ticks + "|" + checkRegPlan;
+			bool sameParams;
+			lock(planEmployeesCashKeys)
+			{
+				string cachedKey;
+				sameParams = planEmployeesCashKeys.TryGetValue(departmentID, out cachedKey) && cachedKey == planKey;
+			}
+			if(useCash && sameParams && MemCash.Fetch("DepartmentPlanEmployees", departmentID, out o))
 			{
 				return (Employees)o;
 			}
@@ -90,6 +97,10 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			if(saveToCash)
 			{
 				MemCash.Cash("DepartmentPlanEmployees", departmentID, employees);
+				lock(planEmployeesCashKeys)
+				{
+					planEmployeesCashKeys[departmentID] = planKey;
+				}
 			}
 			return employees;
 		}
@@ -100,6 +111,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
         /// of its own.
         /// </summary>
         private static Hashtable cashedImages = new Hashtable();
+
+        private static Dictionary<int, string> planEmployeesCashKeys = new Dictionary<int, string>();
 
         public Image GetEmployeeImage(int employeeID, bool cashed)
         {
