@@ -650,7 +650,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                 // The closing tag is written inline without indentation.
                 int tagLevel = level;
                 appendXMlTag(xmlTag, ref builder, false, ref tagLevel, false); 
-				builder.Append(valueString);
+				builder.Append(System.Security.SecurityElement.Escape(valueString));
 				builder.AppendFormat("</{0}>", xmlTag);
 				builder.AppendLine();
 			}
