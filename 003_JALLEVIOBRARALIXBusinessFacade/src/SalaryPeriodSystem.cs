@@ -82,9 +82,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 				// Update set rows
 				Hashtable inserted_rows_table = salaryPeriodSets.GetNewRowTable();
 				
-				// This call gets no transaction, so set changes are written outside the one that
-				// is rolled back on failure.
-				setData.UpdateSalaryPeriodSets(salaryPeriodSets);
+				// This call runs in the same transaction, so set changes are rolled back on failure.
+				setData.UpdateSalaryPeriodSets(salaryPeriodSets, transaction);
 
 				// Update salary periods
 				salaryPeriods.UpdateSalaryPeriodSetIDs(inserted_rows_table);
