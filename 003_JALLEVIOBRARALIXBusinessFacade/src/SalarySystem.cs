@@ -805,7 +805,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 					TimeStringCol planTimeStringCol = new TimeStringCol(planned);
 					if (planTimeStringCol.IsValid)
 					{
-						if (absenceTime != null)
+						if (absenceTime != null && absenceTime.Length > TimeSpan.Zero)
 						{
 							// With absences, the break is placed just before the first absence,
 							// with the same length as the registered break.
