@@ -205,7 +205,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		}
 
 		/// <summary>
-		/// A plain integer yields one counter with size 1 and an empty time. Otherwise
+		/// A plain integer yields one counter with that size and an empty time. Otherwise
 		/// comma-separated groups are either a time (size 1) or "size(time)".
 		/// </summary>
 		private IList<RoleCounter> getRoleCountersList(int roleID, string planned)
@@ -213,7 +213,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		    IList<RoleCounter> res = new List<RoleCounter>();
             int size;
             if (int.TryParse(planned, out size))
-                res.Add(new RoleCounter(roleID, 1, new TimeStringCol(string.Empty)));
+                res.Add(new RoleCounter(roleID, size, new TimeStringCol(string.Empty)));
             else
             {
                 string[] roleGroups = planned.Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
