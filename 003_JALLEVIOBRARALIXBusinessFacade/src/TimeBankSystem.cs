@@ -802,8 +802,8 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                         DataRow row1 = timeBankTable.FindRow(employeeID, date);
                         if (row1 == null)
                             row1 = timeBankTable.AddNewRow(employeeID, date);
-                        row1["MINUTES"] = hoursToTimebank * 60;
-                        row1["MORE_TIME_MIN"] = moreTimeHoursToTimebank * 60;
+                        row1["MINUTES"] = calculatedHours[index] * 60;
+                        row1["MORE_TIME_MIN"] = calculatedOtHours[index] * 60;
                     }
 
                     if (DateCalculated != null)
@@ -891,10 +891,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
                 plan = (Plan)extraReadPlans[employeeID];
             else
             {
-                DateTime start = date;
+                DateTime start = date > planNoHolidays.EndDate ? planNoHolidays.EndDate.AddDays(1) : date;
                 // The extra plan is read from the requested date up to the day before the loaded
-                // plan. For a date after the loaded plan this range ends before it starts.
-                DateTime end = planNoHolidays.StartDate.AddDays(-1);
+                // plan. For a date after the loaded plan it is read from the day after that plan
+                // up to the requested date.
+                DateTime end = date > planNoHolidays.EndDate ? date : planNoHolidays.StartDate.AddDays(-1);
                 if (readExtraPlan(employeeID, start, end, out plan))
                 {
                     if (extraReadPlans == null)
