@@ -194,8 +194,7 @@ namespace JALLEVIO.BRARALIX.DataAccess
 			SqlCommand cmd = new SqlCommand(string.Format("SELECT DISTINCT({0}) FROM {1} WHERE NOT {0} IS NULL", "NAME", "DEP_INSTALLS"), this.conn);
 
 			// If two names differ only in case or surrounding blanks, such as "Pump" and "pump ",
-			// they share one key. Adding the second throws ArgumentException, because
-			// Hashtable.Add rejects duplicate keys.
+			// they share one key, and only the first spelling read is kept.
 			Hashtable installNames = new Hashtable();
 
 			try 
@@ -207,7 +206,8 @@ namespace JALLEVIO.BRARALIX.DataAccess
 				{
 					// The query excludes NULL names, so GetString does not meet a DBNull.
 					string name = reader.GetString(0);
-					installNames.Add(name.ToLower().Trim(), name);
+					if (!installNames.ContainsKey(name.ToLower().Trim()))
+						installNames.Add(name.ToLower().Trim(), name);
 				}
 			} 
 			catch 
