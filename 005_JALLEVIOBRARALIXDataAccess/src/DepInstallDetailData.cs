@@ -166,9 +166,11 @@ namespace JALLEVIO.BRARALIX.DataAccess
             while (reader.Read())
             {
                string name = reader.GetString(0);
-               // If two distinct stored names normalize to the same key, Add throws and the method
-               // returns no result.
-               names.Add(name.ToLower().Trim(), name);
+               // If two distinct stored names normalize to the same key, the first one read is
+               // kept.
+               string key = name.ToLower().Trim();
+               if (!names.ContainsKey(key))
+                  names.Add(key, name);
             }
          }
          finally
