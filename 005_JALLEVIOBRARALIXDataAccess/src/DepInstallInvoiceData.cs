@@ -183,9 +183,9 @@ namespace JALLEVIO.BRARALIX.DataAccess
             {
                string status = reader.GetString(0);
                // DISTINCT compares statuses by the column collation. Two stored values that differ
-               // only in case or edge spaces can still give the same key, and Hashtable.Add then
-               // throws on the duplicate.
-               statuses.Add(status.ToLower().Trim(), status);
+               // only in case or edge spaces can still give the same key, and the later value then
+               // replaces the earlier one.
+               statuses[status.ToLower().Trim()] = status;
             }
          }
          finally
