@@ -195,9 +195,11 @@ namespace JALLEVIO.BRARALIX.DataAccess
 					String s = dr.GetString( 0 );
 					// The key is the lower-cased, trimmed type and the value keeps the stored
 					// spelling. Two types differing only by case or outer spaces, for example
-					// "Site" and "site ", give the same key, and Hashtable.Add then throws on the
-					// second.
-					hash.Add( s.ToLower().Trim(), s );
+					// "Site" and "site ", give the same key, and only the first one read is
+					// kept.
+					String key = s.ToLower().Trim();
+					if( !hash.ContainsKey( key ) )
+						hash.Add( key, s );
 				}
 			}
 			finally
