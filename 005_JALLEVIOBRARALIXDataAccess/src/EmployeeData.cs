@@ -520,18 +520,23 @@ namespace JALLEVIO.BRARALIX.DataAccess
 		}
 
 		public void UpdateEmployeeImage(int employeeID, Image employeeImage, SqlTransaction trans) {
-			// Unlike the memo update, this always uses the instance connection. A transaction
-			// passed in only sets the command's Transaction property.
-			SqlCommand updateCmd = getEmpImgUpdateCommand(conn, trans);
+			// As in the memo update, a transaction passed in supplies its own connection, which
+			// belongs to the caller and stays open.
+			SqlConnection sqlConnection = (trans == null) ? conn : trans.Connection;
+			SqlCommand updateCmd = getEmpImgUpdateCommand(sqlConnection, trans);
 			updateCmd.Parameters[EMPLOYEE_ID_PARAM].Value = employeeID;
 			// Update the picture if picture exists
 			updateCmd.Parameters[EMPLOYEE_IMG_PARAM].Value = DataHelper.ImageToBytes(employeeImage, System.DBNull.Value);									
 			
 			try {
-				conn.Open();				
+				if (trans == null) {
+					sqlConnection.Open();
+				}
 				updateCmd.ExecuteNonQuery();				
 			} finally {
-				conn.Close();
+				if (trans == null) {
+					sqlConnection.Close();
+				}
 			}
 		}
 
