@@ -720,7 +720,13 @@ namespace JALLEVIO.BRARALIX.DataAccess
             // The check is made per row, so when nobody listens the update stops at the first
             // written row.
             if (RowUpdatedEventHandler != null)
-                RowUpdatedEventHandler(this, e.Row);
+            {
+                // A batched update reports all of its rows in one event, so each row is passed on.
+                DataRow[] rows = new DataRow[e.RowCount];
+                e.CopyToRows(rows);
+                foreach (DataRow row in rows)
+                    RowUpdatedEventHandler(this, row);
+            }
             else
                 throw new ApplicationException("Event RowUpdated must be handled when notifyUpdates is true");
         }
