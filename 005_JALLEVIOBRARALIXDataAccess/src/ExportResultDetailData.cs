@@ -319,6 +319,13 @@ namespace JALLEVIO.BRARALIX.DataAccess
 				dataAdapter.DeleteCommand.UpdatedRowSource = UpdateRowSource.None;
 				dataAdapter.UpdateBatchSize = 0;
 			}
+			else
+			{
+				dataAdapter.InsertCommand.UpdatedRowSource = UpdateRowSource.Both;
+				dataAdapter.UpdateCommand.UpdatedRowSource = UpdateRowSource.Both;
+				dataAdapter.DeleteCommand.UpdatedRowSource = UpdateRowSource.Both;
+				dataAdapter.UpdateBatchSize = 1;
+			}
 
 			DataHelper.UpdateSafely(dataAdapter, exportResultDetails);
 		}
@@ -341,6 +348,13 @@ namespace JALLEVIO.BRARALIX.DataAccess
 				dataAdapter.UpdateCommand.UpdatedRowSource = UpdateRowSource.None;
 				dataAdapter.DeleteCommand.UpdatedRowSource = UpdateRowSource.None;
 				dataAdapter.UpdateBatchSize = 0;
+			}
+			else
+			{
+				dataAdapter.InsertCommand.UpdatedRowSource = UpdateRowSource.Both;
+				dataAdapter.UpdateCommand.UpdatedRowSource = UpdateRowSource.Both;
+				dataAdapter.DeleteCommand.UpdatedRowSource = UpdateRowSource.Both;
+				dataAdapter.UpdateBatchSize = 1;
 			}
 
 			DataHelper.UpdateSafely(dataAdapter, exportResultStatDetails);
