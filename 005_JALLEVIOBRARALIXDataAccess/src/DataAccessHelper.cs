@@ -1,6 +1,9 @@
 using System;
+using System.Collections.Generic;
+using System.Data;
 using System.Globalization;
 using System.Data.SqlClient;
+using System.Text;
 
 namespace JALLEVIO.BRARALIX.DataAccess 
 {
@@ -23,6 +26,43 @@ namespace JALLEVIO.BRARALIX.DataAccess
 			// and set its value to null
 			parameter.Value = null;  // Sql paramterers accept null values, DBNulls will also work
       	}
+
+		/// <summary>
+		/// Splits a comma-separated id list that is longer than size into lists that fit, as a
+		/// parameter of that size would cut it. A list that fits is returned unchanged.
+		/// </summary>
+		public static IList<string> SplitIDList(string ids, int size)
+		{
+			if (ids == null  ||  ids.Length <= size) return new string[] { ids };
+
+			List<string> parts = new List<string>();
+			StringBuilder part = new StringBuilder();
+			foreach (string id in ids.Split(','))
+			{
+				if (part.Length > 0  &&  part.Length + 1 + id.Trim().Length > size)
+				{
+					parts.Add(part.ToString());
+					part.Length = 0;
+				}
+				if (part.Length > 0) part.Append(",");
+				part.Append(id.Trim());
+			}
+			parts.Add(part.ToString());
+			return parts;
+		}
+
+		/// <summary>
+		/// Fills the table once for each part of the id list that fits the id parameter of the
+		/// adapter's select command. The other parameters must be set before the call.
+		/// </summary>
+		public static void FillByIDList(SqlDataAdapter dataAdapter, string idsParam, string ids, DataTable table)
+		{
+			foreach (string part in SplitIDList(ids, dataAdapter.SelectCommand.Parameters[idsParam].Size))
+			{
+				dataAdapter.SelectCommand.Parameters[idsParam].Value = part;
+				dataAdapter.Fill(table);
+			}
+		}
 
 		/// <summary> 
 		/// Determines whether the supplied string can be converted into a number.

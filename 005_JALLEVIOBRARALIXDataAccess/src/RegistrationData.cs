@@ -303,12 +303,10 @@ namespace JALLEVIO.BRARALIX.DataAccess
 			if (employeeIDs == null  ||  employeeIDs.Length == 0) return registrations;
 			
 			dataAdapter.SelectCommand = getMultipleEmplSelectCommand(conn);
-			// The value is already a string; ToString returns it unchanged.
-			dataAdapter.SelectCommand.Parameters[EMPLOYEE_IDS_PARAM].Value = employeeIDs.ToString();
 			dataAdapter.SelectCommand.Parameters[START_DATE_PARAM].Value = startDate;
 			dataAdapter.SelectCommand.Parameters[END_DATE_PARAM].Value = endDate;
 			
-			dataAdapter.Fill(registrations);
+			DataAccessHelper.FillByIDList(dataAdapter, EMPLOYEE_IDS_PARAM, employeeIDs, registrations);
 			
 			return registrations;
 		}
@@ -351,11 +349,10 @@ namespace JALLEVIO.BRARALIX.DataAccess
 			if (employeeIDs == null  ||  employeeIDs.Length == 0) return registrations;
 
 			dataAdapter.SelectCommand = getMultipleEmplSelectBkpCommand(conn);
-			dataAdapter.SelectCommand.Parameters[EMPLOYEE_IDS_PARAM].Value = employeeIDs.ToString();
 			dataAdapter.SelectCommand.Parameters[START_DATE_PARAM].Value = startDate;
 			dataAdapter.SelectCommand.Parameters[END_DATE_PARAM].Value = endDate;
 			
-			dataAdapter.Fill(registrations);
+			DataAccessHelper.FillByIDList(dataAdapter, EMPLOYEE_IDS_PARAM, employeeIDs, registrations);
 
 			return registrations;
 		}
