@@ -2403,8 +2403,8 @@ namespace JALLEVIO.BRARALIX.Common
 
 		internal static string GetLocalMonthDayString(int month, int day)
 		{
-            // A short date pattern ending in "d" puts the day last, so month comes first.
-            if(CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower().EndsWith("d"))
+            // Month comes first when the short date pattern has the month before the day.
+            if(CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower().IndexOf('m') < CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower().IndexOf('d'))
             {
                 return string.Format("{0:00}{1}{2:00}", month, CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator, day);
             }
