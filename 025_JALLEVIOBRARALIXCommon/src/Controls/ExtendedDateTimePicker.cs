@@ -131,6 +131,7 @@ namespace JALLEVIO.BRARALIX.Common.Controls
                 {
                     components.Dispose();
                 }
+                calendarForm.Dispose();
             }
             base.Dispose(disposing);
         }
