@@ -72,9 +72,11 @@ namespace JALLEVIO.BRARALIX.Common.Controls
 					throw new ApplicationException(Resources.GetString("WrongValue"));
 				}
 
-				// The end date limits are not recomputed here. The new length applies the next
-				// time the start date changes.
+				// The end date limits are recomputed here from the current start with the new length.
 				maxPeriodLengthInMonths = value;
+				innerChange = true;
+				dtpEndDate.MaxDate = dtpStartDate.Value.AddMonths(this.maxPeriodLengthInMonths);
+				innerChange = false;
 			}
 		}
 
