@@ -278,7 +278,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 				int		periodDuration;
 				int		i;
 
-				for (i = 1; i < parts.Length; i++)
+				for (i = 1; i < parts.Length && this.isValid; i++)
 				{
 					periodPart = parts[i];
 					int index = periodPart.IndexOf('>');
