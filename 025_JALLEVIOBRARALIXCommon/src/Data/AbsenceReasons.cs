@@ -159,7 +159,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		public static string GetNonSystemRowFilter()
 		{
 			// Rows with no SYSTEM value count as non-system, the same as an explicit false.
-			return string.Format("{0} Is Null OR {0} = 0", SYSTEM_FIELD);
+			return string.Format("{0} Is Null OR {0} = false", SYSTEM_FIELD);
 		}
 		#endregion
 
