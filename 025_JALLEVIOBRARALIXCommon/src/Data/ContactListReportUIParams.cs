@@ -166,8 +166,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
       {
         fields.Add(f);
       }
-      // The unselected fields follow in allFieldsInSortedOrder, which is empty by default, so with
-      // default values only the selected fields are returned.
+      // The unselected fields follow in the order of allFieldsInSortedOrder, which by default
+      // holds all ContactListFields names.
       foreach (string f in allFieldsInSortedOrder)
       {
         if (!fieldTable.ContainsKey(f))
@@ -249,7 +249,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
         ContactListFields.Position.ToString(), ContactListFields.Phone.ToString(), ContactListFields.Email.ToString() });
 
       // All fields, by default sorted in the specified order
-      allFieldsInSortedOrder = new List<string>();
+      allFieldsInSortedOrder = new List<string>(Enum.GetNames(typeof(ContactListFields)));
 
       // Selected fields for sorting are as follows:
       selectedSortFields = new List<string>(new string[] { ContactListFields.FirstName.ToString(), ContactListFields.LastName.ToString() });
