@@ -822,7 +822,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		public static void WriteXmlDate(DataRow row, string fieldName, ref XmlWriter xmlWriter)
 		{
 			if (row[fieldName] != DBNull.Value)
-				xmlWriter.WriteAttributeString(fieldName, ((DateTime) row[fieldName]).ToString("yyyy-MM-dd"));
+				xmlWriter.WriteAttributeString(fieldName, ((DateTime) row[fieldName]).ToString("yyyy-MM-dd", System.Globalization.DateTimeFormatInfo.InvariantInfo));
 		}
 
 		public static void WriteXmlBool(DataRow row, string fieldName, ref XmlWriter xmlWriter)
