@@ -100,6 +100,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 
 			foreach (DataRow childRow in Rows)
 			{
+				if (childRow.RowState != DataRowState.Deleted)
 				{
 					DateTime birthDate = DataHelper.ToDateTime(childRow[EmployeeChildren.BIRTH_DATE_FIELD]);
 
