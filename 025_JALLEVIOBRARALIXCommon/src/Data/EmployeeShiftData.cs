@@ -114,11 +114,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		//=================================================================		
 		public int CompareTo(EmployeeShiftData other)
 		{
-			// Without a sort key this object always sorts first, whatever the other object holds.
-			if (SortKey != null)
-				return SortKey.CompareTo(other.SortKey);
-
-			return -1;
+			// Objects without a sort key sort before those that have one.
+			return string.Compare(SortKey, other.SortKey);
 		}
 	}
 
