@@ -145,7 +145,10 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			foreach (DataRow row in this.Rows)
 			{
-				UpdateIntTexts(row, countryCode);
+				if (row.RowState != DataRowState.Deleted)
+				{
+					UpdateIntTexts(row, countryCode);
+				}
 			}			
 		}
 
