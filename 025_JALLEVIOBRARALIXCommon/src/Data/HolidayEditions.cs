@@ -175,6 +175,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			{
 				// Save current row state
 				DataRowState orgRowState=editionRow.RowState;
+				if (orgRowState==DataRowState.Deleted)
+					continue;
 				// Update text
 				editionRow[EDITION_TEXT_FIELD]=GetEditionText(editionRow);
 				// If row wasn't changed, we reset it to no changes
