@@ -107,7 +107,10 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			foreach (DataRow row in Rows)
 			{
-				UpdateIntTexts(row, countryCode);
+				if (row.RowState != DataRowState.Deleted)
+				{
+					UpdateIntTexts(row, countryCode);
+				}
 			}
 		}
 
@@ -120,7 +123,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			// sets the names according to the holiday/running cultures
 			string intName, intFullName;
 			// When the holiday belongs to the running country the native name is used, otherwise
-			// the English name; a null English name would fail the string cast.
+			// the English name, or the native name when the English name is null.
 			if (holidayCountryCode == countryCode)
 			{
 				// country cultures - use the basic fields
@@ -133,7 +136,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			else
 			{
 				// not the country culture - use the english name
-				intName = (string)holidayRow[NAME_EN_FIELD];
+				intName = (holidayRow[NAME_EN_FIELD] as string) ?? (string)holidayRow[NAME_FIELD];
 				intFullName = string.Format("{0}{1}",
 					(holidayCountryCode != null) ? holidayCountryCode + " : " : string.Empty,
 					intName);
@@ -164,11 +167,11 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			{
 				// fixed date
 				DateTime now = DateTime.Today;
-				// A month and day that do not exist this year, such as the 29th of February in a
-				// non-leap year, throw here.
+				// A day past the end of the month this year, such as the 29th of February in a
+				// non-leap year, is moved to the last day of that month.
 				return new DateTime(now.Year,
 					(byte)holidayRow[MONTH_FIELD],
-					(byte)holidayRow[DAY_FIELD]);
+					Math.Min((byte)holidayRow[DAY_FIELD], DateTime.DaysInMonth(now.Year, (byte)holidayRow[MONTH_FIELD])));
 			}
 			else if (holidayType == HolidayType.Period)
 			{
