@@ -767,7 +767,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		/// </summary>
 		public void CutAndEat(PayPeriod payPeriod2)
 		{
-			if (this.RemoveIntersections(ref payPeriod2) && payPeriod2.GetPeriodLength() > TimeSpan.Zero)
+			if (this.RemoveIntersections(ref payPeriod2) && payPeriod2.GetPeriodLength() != TimeSpan.Zero)
 			{
 				TimeStringCol thisPayPeriodTime = TimeStringCol.FromTimeStringList(this.timePeriods);
 				TimeStringCol payPeriodTime2 = TimeStringCol.FromTimeStringList(payPeriod2.timePeriods);
