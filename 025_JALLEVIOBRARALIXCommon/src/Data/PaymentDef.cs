@@ -222,13 +222,12 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		internal bool IsParamValueOK(object value, out double diff)
 		{
 			diff = -1;
-			if(value == DBNull.Value)
+			if(value == null || value == DBNull.Value)
 			{
 				return false;
 			}
  
-			// Throws if value is null or not a boxed Int32, e.g. the null placeholders put in by
-			// GetTariffReqParams.
+			// Throws if value is not a boxed Int32.
 			int intValue = (int)value;
 			// diff is worked out before the test so callers can rank matches by closeness, e.g.
 			// value 62 against 60 gives 2.
