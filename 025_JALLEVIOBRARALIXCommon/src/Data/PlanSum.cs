@@ -99,10 +99,10 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			employeeRecord.EmployeeID = (int)planSumRow[EMPLOYEE_ID_FIELD];
 			employeeRecord.TableNr = DataHelper.ToInt(planSumRow[TABLE_NR_FIELD], 0);
-			// These direct casts throw if the value is DBNull; COUNTRY_CODE allows nulls in this
-			// table.
+			// The name column rejects nulls and is cast directly; COUNTRY_CODE allows nulls in this
+			// table, and a null there gives a null country code.
 			employeeRecord.EmployeeName = (string)planSumRow[EMPLOYEE_NAME_FIELD];
-			employeeRecord.CountryCode = (string)planSumRow[COUNTRY_CODE_FIELD];
+			employeeRecord.CountryCode = DataHelper.ToString(planSumRow[COUNTRY_CODE_FIELD]);
 			// A missing position becomes -1 and a missing table number becomes 0.
 			employeeRecord.PositionID = DataHelper.ToInt(planSumRow[POSITION_ID_FIELD], -1);
 			employeeRecord.Position = DataHelper.ToString(planSumRow[POSITION_FIELD]);
