@@ -51,9 +51,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
         {
             this.code = (RegCodes)DataHelper.ToEnum(regRow[Registrations.CODE_FIELD], typeof(RegCodes), null);
             this.time = ((DateTime)regRow[Registrations.TIME_FIELD]).TimeOfDay;
-			// Casts REG_TIME directly, so a row with DBNull there throws even though the column
-			// allows null.
-			this.regTime = (DateTime)regRow[Registrations.REG_TIME_FIELD];
+			// REG_TIME allows null, so a row with DBNull there gets DateTime.MinValue.
+			this.regTime = DataHelper.ToDateTime(regRow[Registrations.REG_TIME_FIELD]);
 			this.fromWeb = DataHelper.ToBool(regRow[Registrations.FROM_WEB_FIELD], false);
             this.registeredBy = DataHelper.ToString(regRow[Registrations.REG_BY_FIELD]);
         }
@@ -230,6 +229,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 					{
 						wrongRegistrations = true;
 						currentRecordCode = RegCodes.In;
+						addRegTime(ref firstIN, lastOUT, ref workTimes);
 						firstIN = currentRecordTime;
 					}
 					else if (currentRecordCode == RegCodes.BreakOut)
