@@ -300,7 +300,7 @@ namespace JALLEVIO.BRARALIX.Common.Data {
     }
 
     public static IList<TariffDef> GetTariffs(DataRow ruleDefRow) {
-      string paramsString = DataHelper.ToString(ruleDefRow[PARAMETERS_FIELD]);
+      string paramsString = DataHelper.ToString(ruleDefRow[PARAMETERS_FIELD], string.Empty);
       return splitTariffString(paramsString);
     }
 
@@ -344,7 +344,7 @@ namespace JALLEVIO.BRARALIX.Common.Data {
       else {
         RuleTypes ruleType = GetRuleType(ruleDefRow);
         if (ruleType == RuleTypes.UT || ruleType == RuleTypes.OT) {
-          paramsString = DataHelper.ToString(ruleDefRow[PARAMETERS_FIELD]);
+          paramsString = DataHelper.ToString(ruleDefRow[PARAMETERS_FIELD], string.Empty);
           if (paramsString.Contains("%"))
             return GetTariffs(ruleDefRow);
         }
@@ -383,6 +383,8 @@ namespace JALLEVIO.BRARALIX.Common.Data {
           else
             prevDef = tariffDef;
         }
+        if (prevDef != null)
+          return prevDef;
         return new TariffDef();
       }
       else
@@ -537,7 +539,7 @@ namespace JALLEVIO.BRARALIX.Common.Data {
         double hours;
         if (paramStr != null && paramStr.Length > 1 &&
             double.TryParse(paramStr.Substring(1), NumberStyles.Any, NumberFormatInfo.InvariantInfo, out hours)) {
-          string areaStr = DataHelper.ToString(weekRuleRow[AREA_FIELD]);
+          string areaStr = DataHelper.ToString(weekRuleRow[AREA_FIELD], string.Empty);
           string[] areaFields = areaStr.Split(',');
           bool payExcess = false;
           double payExcessAfter = 0;
