@@ -90,6 +90,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			// For absence salary accounts the stored name is the id of an absence reason.
 			if (accountType == SalaryAccountTypes.Salary && payPeriodType == PayPeriodTypes.Absence && int.TryParse(payPeriodName, out absenceAccountId))
 				payPeriodName = absenceReasons.GetAbsenceReasonFullName(absenceAccountId);
+			if (payPeriodName != null && payPeriodName.Length > 0)
+				paramDesc = string.Format("{0} ({1})", paramDesc, payPeriodName);
 			
 			string dayDef = GetDayDefString(account);
 			if (dayDef != null)
