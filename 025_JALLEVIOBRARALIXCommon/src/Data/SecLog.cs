@@ -126,6 +126,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
                 else
                     row[IP_FIELD] = computerIP;
             }
+            else
+                row[IP_FIELD] = string.Empty;
 
             // Description
             row[DESCRIPTION_FIELD] = actions;
