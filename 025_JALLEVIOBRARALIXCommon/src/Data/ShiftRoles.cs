@@ -195,7 +195,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			
 			foreach( DataRow row in Rows)
 			{
-				if( row[TIMESTRING_MARK_FIELD] != DBNull.Value )
+				if( row.RowState != DataRowState.Deleted && row[TIMESTRING_MARK_FIELD] != DBNull.Value )
 				{
 					string mark = (string)row[TIMESTRING_MARK_FIELD];
 					string role = (string)row[NAME_FIELD];
