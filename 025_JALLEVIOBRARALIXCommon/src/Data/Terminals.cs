@@ -189,6 +189,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 			foreach (DataRow terminalRow in this.Rows)
 			{
 				if ((terminalRow != exceptRow) &&
+					(terminalRow.RowState != DataRowState.Deleted) &&
 					(! Terminals.IsCMSRow(terminalRow)))
 				{
 					string strRepTerminalIDs = DataHelper.ToString(
@@ -297,6 +298,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 						// Skip if this terminal and also skip if this is the CMS, since
 						// the '*' should only include terminals
 						if ((otherTerminalRow != terminalRow) &&
+							(otherTerminalRow.RowState != DataRowState.Deleted) &&
 							(! Terminals.IsCMSRow(otherTerminalRow)))
 						{
 							int terminalID = (int) otherTerminalRow[Terminals.ID_FIELD];
