@@ -56,11 +56,11 @@ namespace JALLEVIO.BRARALIX.Common
       e.Graphics.DrawString(printString, font, Brushes.Black, e.MarginBounds, StringFormat.GenericTypographic);
 
       // Dropping the drawn characters leaves the rest for the next page; if nothing fits
-      // (charsFitted of 0), the same text is tried again on every page.
+      // (charsFitted of 0), no further pages are requested.
       printString = printString.Substring(charsFitted);
 
       // If there's more text to print, print more
-      e.HasMorePages = (printString.Length > 0);
+      e.HasMorePages = (printString.Length > 0 && charsFitted > 0);
     }
   }
 }
