@@ -564,7 +564,7 @@ namespace JALLEVIO.BRARALIX.Common
             }
             else
             {
-                breakTime = breakToAdd;
+                breakTime += breakToAdd;
             }
             InsertAutoBreaks(originalBrakes);
         }
