@@ -690,6 +690,7 @@ namespace JALLEVIO.BRARALIX.Common {
 
 				ts.MoveBack(tsMove);
 			}
+			resetCalculatedValues();
 		}
 
 
