@@ -51,6 +51,14 @@ public class BusinessFacadeTests
         Assert.Equal(15.5, rest[(int)DayOfWeek.Monday]);
         Assert.Equal(63.5, maxRest);
 
+        // A morning and an afternoon block on the same days: the rest runs from the afternoon's end.
+        AgreementDetails split = new AgreementDetails();
+        AddWeek(split, 1, "0800-1200", "0800-1200");
+        split.Rows[0][AgreementDetails.DEP_ID_FIELD] = 2;
+        AddWeek(split, 1, "1300-1700", "1300-1700");
+        system.CountWorkAgreementWeekHours(new List<DataRow> { split.Rows[0], split.Rows[1] }, out dayHours, out breaks, out rest, out maxRest);
+        Assert.Equal(15, rest[(int)DayOfWeek.Monday]);
+
         Assert.Equal(36, system.CountWorkAgreementWeekHourAvg(agreements, details, new DateTime(2024, 3, 1), false));
         Assert.Equal(0, system.CountWorkAgreementWeekHourAvg(agreements, details, new DateTime(2023, 3, 1), false));
     }
