@@ -195,6 +195,10 @@ public class PlanningDataTests : IDisposable
         system.UpdateAbsences(absences);
         DataRow sum = system.GetEmployeeAbsenceReasonSum(3003, new DateTime(2024, 7, 5), new DateTime(2024, 7, 31)).Rows.Cast<DataRow>().Single();
         Assert.Equal(new object[] { 50, 8, 1 }, new[] { sum["ID"], sum["DAY_COUNT"], sum["ABSENCE_COUNT"] });
+        // An absence with no end yet counts its days up to the date given for it.
+        DataRow open = Add(absences, "EMPLOYEE_ID", 3003, "REASON_ID", 50, "DATE_FROM", new DateTime(2024, 8, 1));
+        system.UpdateAbsenceDayHourCount(open, system.GetAbsenceReasons(), new DateTime(2024, 8, 7), "NO");
+        Assert.Equal(7, open["DAY_COUNT"]);
 
         AbsenceAlarms alarms = system.GetAbsenceAlarms();
         Add(alarms, "ABSENCE_ID", absence["ID"], "DEF_ID", system.GetAbsenceAlarmDefs().Rows[0]["ID"], "HANDLED_BY", "anne", "NOTE", "ok");
