@@ -209,6 +209,12 @@ public class ExportDataTests : IDisposable
         string xml = system.BuildAsciiFile(7, files.GetExportFiles(), files.GetExportFileDetails(), results, details, out display, out isXml, out root);
         Assert.True(isXml);
         Assert.Contains("<Account>" + Environment.NewLine + "               <Nr>100</Nr>" + Environment.NewLine + "               <Hours>7.5</Hours>", xml);
+        // An account text with an ampersand still gives a well-formed file.
+        ExportFileDetails fields = files.GetExportFileDetails();
+        fields.Rows.Cast<DataRow>().Single(r => "Nr".Equals(r["XML_TAG"]))["FIELD_NAME"] = "ACCOUNT_DESC";
+        details.Rows[0]["ACCOUNT_DESC"] = "Evening & night";
+        xml = system.BuildAsciiFile(7, files.GetExportFiles(), fields, results, details, out display, out isXml, out root);
+        Assert.Equal("Evening & night", XDocument.Parse(xml).Descendants("Nr").Single().Value);
         string name;
         Assert.True(ExportSystem.BuildAsciiFileName("salary_<yyyy>_<mm>_<d>.txt", new DateTime(2024, 3, 31), "March", "March 2024", "March 2024", "E41", "Shop", out name));
         Assert.Equal("salary_2024_03_E41.txt", name);
