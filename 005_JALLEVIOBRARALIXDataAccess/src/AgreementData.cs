@@ -173,9 +173,8 @@ namespace JALLEVIO.BRARALIX.DataAccess
 		public Agreements GetAgreements(string employeeIDs)
 		{
 			dataAdapter.SelectCommand = getMultipleEmplSelectCommand(conn);
-			dataAdapter.SelectCommand.Parameters[EMPLOYEE_IDS_PARAM].Value = employeeIDs;
 			Agreements agreements = new Agreements();
-			dataAdapter.Fill(agreements);
+			DataAccessHelper.FillByIDList(dataAdapter, EMPLOYEE_IDS_PARAM, employeeIDs, agreements);
 			return agreements;
 		}
 

@@ -162,7 +162,7 @@ namespace JALLEVIO.BRARALIX.DataAccess
 				this.selectMultipleCommand = new SqlCommand("[GetAgreementDetailsMultipleEmpl]");
 				this.selectMultipleCommand.CommandType = CommandType.StoredProcedure;
 				// Employee ids are passed as a single comma-separated string of at most 4000
-				// characters, for example "12,45,78"; longer lists are cut off.
+				// characters, for example "12,45,78"; longer lists are sent in parts.
 				SqlParameter employeeIdParam = this.selectMultipleCommand.Parameters.Add(EMPLOYEE_IDS_PARAM, SqlDbType.NVarChar, 4000);
 			}
 			else
@@ -194,11 +194,10 @@ namespace JALLEVIO.BRARALIX.DataAccess
 		public AgreementDetails GetAgreementDetails(string employeeIDs)
 		{
 			this.dataAdapter.SelectCommand = this.getMultipleEmplSelectCommand(this.conn);
-			// The string is passed to the procedure unchanged; splitting and parsing happen in the
-			// stored procedure.
-			this.dataAdapter.SelectCommand.Parameters[AgreementDetailData.EMPLOYEE_IDS_PARAM].Value = employeeIDs;
+			// Splitting and parsing happen in the stored procedure; a list longer than the
+			// parameter is sent in parts.
 			AgreementDetails agreementdetails = new AgreementDetails();
-			this.dataAdapter.Fill(agreementdetails);
+			DataAccessHelper.FillByIDList(this.dataAdapter, AgreementDetailData.EMPLOYEE_IDS_PARAM, employeeIDs, agreementdetails);
 			return agreementdetails;
 		} //GetAgreementDetails
 

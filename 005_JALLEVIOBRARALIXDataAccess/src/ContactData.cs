@@ -187,10 +187,9 @@ namespace JALLEVIO.BRARALIX.DataAccess
 		public Contacts GetEmployeeContacts(string employeeIDs)
 		{
 			dataAdapter.SelectCommand = getMultipleEmplSelectCommand( conn );
-			dataAdapter.SelectCommand.Parameters[ EMPLOYEE_IDS_PARAM ].Value = employeeIDs;
 
 			Contacts dt = new Contacts();
-			dataAdapter.Fill( dt );
+			DataAccessHelper.FillByIDList( dataAdapter, EMPLOYEE_IDS_PARAM, employeeIDs, dt );
 
 			return dt;
 		}

@@ -568,28 +568,33 @@ namespace JALLEVIO.BRARALIX.DataAccess
                 return employeesDates;
             
             SqlCommand command= getMultipleSelectExportedEmployeeDatesCommand(conn);
-            command.Parameters[EMPLOYEE_IDS_PARAM].Value = employeeIDs;
             command.Parameters[START_DATE_PARAM].Value = startDate;
             command.Parameters[END_DATE_PARAM].Value = endDate;
 
             try
             {
                 conn.Open();
-                SqlDataReader rdr = command.ExecuteReader();
-
-                while (rdr.Read())
+                // A list longer than the parameter is read in parts.
+                foreach (string ids in DataAccessHelper.SplitIDList(employeeIDs, command.Parameters[EMPLOYEE_IDS_PARAM].Size))
                 {
-                    DateTime date = rdr.GetDateTime(0);
-                    Int32 employeeID = rdr.GetInt32(1);
+                    command.Parameters[EMPLOYEE_IDS_PARAM].Value = ids;
+                    SqlDataReader rdr = command.ExecuteReader();
 
-                    // An employee's inner table is created on the first date seen for it.
-                    // Employees with no exported dates are absent from the result rather than
-                    // mapped to an empty table.
-                    if (!employeesDates.ContainsKey(employeeID))
-                        employeesDates.Add(employeeID, new Hashtable());
+                    while (rdr.Read())
+                    {
+                        DateTime date = rdr.GetDateTime(0);
+                        Int32 employeeID = rdr.GetInt32(1);
 
-                    // Add throws on a duplicate date for the same employee.
-                    employeesDates[employeeID].Add(date, null);
+                        // An employee's inner table is created on the first date seen for it.
+                        // Employees with no exported dates are absent from the result rather than
+                        // mapped to an empty table.
+                        if (!employeesDates.ContainsKey(employeeID))
+                            employeesDates.Add(employeeID, new Hashtable());
+
+                        // Add throws on a duplicate date for the same employee.
+                        employeesDates[employeeID].Add(date, null);
+                    }
+                    rdr.Close();
                 }
 
                 return employeesDates;

@@ -228,11 +228,9 @@ namespace JALLEVIO.BRARALIX.DataAccess
             if (employeeIDListBuilder.Length > 0)
             {
                 dataAdapter.SelectCommand = getMultipleEmplSelectCommand(conn);
-                // A very long list can exceed the 4000 character parameter size.
-                dataAdapter.SelectCommand.Parameters[EMPLOYEE_IDS_PARAM].Value = employeeIDListBuilder.ToString();
                 dataAdapter.SelectCommand.Parameters[START_DATE_PARAM].Value = startDate;
                 dataAdapter.SelectCommand.Parameters[END_DATE_PARAM].Value = endDate;
-                dataAdapter.Fill(plandetails);
+                DataAccessHelper.FillByIDList(dataAdapter, EMPLOYEE_IDS_PARAM, employeeIDListBuilder.ToString(), plandetails);
             }
 			return plandetails;
 		}

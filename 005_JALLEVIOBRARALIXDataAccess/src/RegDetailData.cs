@@ -84,7 +84,7 @@ namespace JALLEVIO.BRARALIX.DataAccess
                 selectMultipleCommand = new SqlCommand("[GetRegDetailsMultipleEmpl]");
                 selectMultipleCommand.CommandType = CommandType.StoredProcedure;
                 // The employee IDs go as one comma-separated string, limited to 4000 characters,
-                // so a very long list is cut off at that size.
+                // so a very long list is sent in parts of that size.
                 selectMultipleCommand.Parameters.Add(EMPLOYEE_IDS_PARAM, SqlDbType.NVarChar,4000);
                 selectMultipleCommand.Parameters.Add(START_DATE_PARAM, SqlDbType.DateTime, 8);
                 selectMultipleCommand.Parameters.Add(END_DATE_PARAM, SqlDbType.DateTime, 8);
@@ -232,10 +232,9 @@ namespace JALLEVIO.BRARALIX.DataAccess
             if (sb != null && sb.Length > 0)
             {
                 dataAdapter.SelectCommand = getMultipleEmplSelectCommand(conn);
-                dataAdapter.SelectCommand.Parameters[EMPLOYEE_IDS_PARAM].Value = sb.ToString();
                 dataAdapter.SelectCommand.Parameters[START_DATE_PARAM].Value = startDate;
                 dataAdapter.SelectCommand.Parameters[END_DATE_PARAM].Value = endDate;
-                dataAdapter.Fill(registrations);
+                DataAccessHelper.FillByIDList(dataAdapter, EMPLOYEE_IDS_PARAM, sb.ToString(), registrations);
             }
             return registrations;
         }

@@ -247,11 +247,9 @@ namespace JALLEVIO.BRARALIX.DataAccess
 		{
 			dataAdapter.SelectCommand = getSelectMultipleEmplCommand(conn);
 
-			dataAdapter.SelectCommand.Parameters[EMPLOYEE_IDS_PARAM].Value = employeeIDs;
-
 			Salaries daten = new Salaries();
 
-			dataAdapter.Fill(daten);
+			DataAccessHelper.FillByIDList(dataAdapter, EMPLOYEE_IDS_PARAM, employeeIDs, daten);
 
 			return daten;
 		}
