@@ -369,7 +369,11 @@ namespace JALLEVIO.BRARALIX.DataAccess
 		{
 			if (RowUpdated != null)
 			{
-                RowUpdated(this, e.Row);
+				// A batched update reports all of its rows in one event, so each row is passed on.
+				DataRow[] rows = new DataRow[e.RowCount];
+				e.CopyToRows(rows);
+				foreach (DataRow row in rows)
+					RowUpdated(this, row);
 			}
 			else
 			{
