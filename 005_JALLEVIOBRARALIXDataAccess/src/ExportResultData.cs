@@ -712,6 +712,13 @@ namespace JALLEVIO.BRARALIX.DataAccess
                 // Use batch updating for better performance. 
                 dataAdapter.UpdateBatchSize = 0;
             }
+            else
+            {
+                dataAdapter.InsertCommand.UpdatedRowSource = UpdateRowSource.Both;
+                dataAdapter.UpdateCommand.UpdatedRowSource = UpdateRowSource.Both;
+                dataAdapter.DeleteCommand.UpdatedRowSource = UpdateRowSource.Both;
+                dataAdapter.UpdateBatchSize = 1;
+            }
 
             // Update the database table, including the identity column. 
             DataHelper.UpdateSafely(dataAdapter, exportResults);
