@@ -129,6 +129,9 @@ public class EmployeeDataTests
         Assert.Equal(new[] { 4001, 4003, 4003 }, Ids(regPlan.GetEmployeeListRegistrations(employees, day, day.AddDays(1)), "EMPLOYEE_ID"));
         Assert.Equal(new[] { 4001, 4003, 4003, 4003 }, Ids(regPlan.GetDepRegistrations(42, day, day.AddDays(8)), "EMPLOYEE_ID"));
         Assert.Empty(regPlan.GetEmployeeListRegistrations(new List<DataRow> { employees.Rows.Find(4002) }, day, day.AddDays(1)).Rows);
+        // Several hundred employees listed before these give more ids than one parameter holds.
+        List<DataRow> many = Enumerable.Range(5000, 800).Select(id => { DataRow row = employees.NewRow(); row["EMPLOYEE_ID"] = id; return row; }).Concat(employees.Rows.Cast<DataRow>()).ToList();
+        Assert.Equal(new[] { 4001, 4003, 4003 }, Ids(regPlan.GetEmployeeListRegistrations(many, day, day.AddDays(1)), "EMPLOYEE_ID"));
     }
 
     [Fact]
