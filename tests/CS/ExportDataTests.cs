@@ -184,6 +184,10 @@ public class ExportDataTests : IDisposable
         Add(details, "INSTALL_ID", install["INSTALL_ID"], "NAME", "IP", "VALUE", "127.0.0.1");
         Add(log, "INSTALL_ID", install["INSTALL_ID"], "NOTE", "Set up", "USER", "lead", "DATE", new DateTime(2024, 3, 1));
         Add(invoices, "INSTALL_ID", install["INSTALL_ID"], "DATE", new DateTime(2024, 3, 2), "AMOUNT", 990m, "STATUS", "Paid");
+        // The same type, name and status typed again with a leading space
+        Add(licenses, "INSTALL_ID", install["INSTALL_ID"], "LICENSE_KEY", "K-2", "TYPE", " terminal");
+        Add(details, "INSTALL_ID", install["INSTALL_ID"], "NAME", " IP", "VALUE", "10.0.0.1");
+        Add(invoices, "INSTALL_ID", install["INSTALL_ID"], "DATE", new DateTime(2024, 4, 2), "AMOUNT", 990m, "STATUS", " paid");
         system.UpdateDepInstalls(installs, licenses, details, log, invoices);
         int installID = (int)system.GetDepInstalls(41).Rows.Cast<DataRow>().Single()["INSTALL_ID"];
         Assert.Equal(installID, (int)system.GetDepInstallLicenses(41).Rows[0]["INSTALL_ID"]);
@@ -192,6 +196,8 @@ public class ExportDataTests : IDisposable
         Assert.Equal(990m, (decimal)system.GetDepInstallInvoices(41).Rows[0]["AMOUNT"]);
         Assert.Empty(system.GetDepInstalls(42).Rows);
         Assert.True(system.FindDistinctLicenseTypes().ContainsKey("terminal"));
+        Assert.True(system.FindDistinctDetailNames().ContainsKey("ip"));
+        Assert.True(system.FindDistinctInvoiceStatuses().ContainsKey("paid"));
     }
 
     [Fact]
