@@ -277,11 +277,11 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			if (holidayType == "F" || holidayType == "P")
 			{
 				// MONTH and DAY must make a valid date in the given year, otherwise the DateTime
-				// constructor throws; a 29 February fixed holiday throws in years that are not
-				// leap years.
+				// constructor throws; a 29 February fixed holiday is left out in years that are
+				// not leap years.
 				int month = (byte)holidayRow["MONTH", rowVersion];
 				int day = (byte)holidayRow["DAY", rowVersion];
-				if (holidayType == "F")
+				if (holidayType == "F" && day <= DateTime.DaysInMonth(year, month))
 				{
 					DateTime holidayDate = new DateTime(year, month, day);
 					addPeriodRows(holidayDate, holidayRow, rowVersion, ref holidaysInPeriod);
