@@ -334,7 +334,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			string countryCode = (string)holidayRow["COUNTRY_CODE", rowVersion];
 			TimeSpan fromTime = DataHelper.ToTime(holidayRow["FROM_TIME", rowVersion], TimeSpan.Zero);
 			string holidayName = (string)holidayRow["NAME", rowVersion];
-			string holidayNameEn = (string)holidayRow["NAME_EN", rowVersion];
+			object holidayNameEn = holidayRow["NAME_EN", rowVersion];
 			int dayCount = (byte)holidayRow["DAY_COUNT", rowVersion];
 			bool moveToWorkday = (bool)holidayRow["MOVE_TO_WORKDAY", rowVersion];
 			// Days outside the edition's valid period are skipped one by one, so a holiday
