@@ -228,7 +228,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			foreach(DataRow absenceReasonRow in this.Rows)
 			{
-				UpdateIntTexts(absenceReasonRow, countryCode);
+				if(absenceReasonRow.RowState != DataRowState.Deleted)
+					UpdateIntTexts(absenceReasonRow, countryCode);
 			}
 		}
 
@@ -287,7 +288,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			foreach(DataRow absenceReasonRow in this.Rows)
 			{
-				UpdateIntTexts(absenceReasonRow, countryCode);
+				if(absenceReasonRow.RowState != DataRowState.Deleted)
+					UpdateIntTexts(absenceReasonRow, countryCode);
 			}
 		}
 
