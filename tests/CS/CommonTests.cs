@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Xml;
@@ -214,6 +215,21 @@ namespace JALLEVIO.Tests
             Assert.Null(select.SelectedItems);
             Assert.True(select.Visible);
             select.Close();
+        }
+
+        // ---- holidays ----
+
+        [Fact]
+        public void HolidayTextsAreRefreshedAfterAnEditionIsCopiedOver()
+        {
+            Holidays holidays = new Holidays();
+            foreach (int edition in new[] { 1, 2 })
+                holidays.Rows.Add(null, edition, "NO", "Grunnlovsdag", "Constitution Day", null, null, null, "F", null, (byte)5, (byte)17, (byte)1);
+            holidays.AcceptChanges();
+            // The rows of edition 2 are deleted, not removed, until the changes are saved.
+            holidays.CopyEdition(1, 2);
+            holidays.UpdateIntTexts("NO");
+            Assert.Equal("NO : Grunnlovsdag", holidays.GetEditionRows(2).Single()[Holidays.INT_FULL_NAME_FIELD]);
         }
 
         // ---- reports ----
