@@ -100,6 +100,23 @@ public class PlanningDataTests : IDisposable
             holidays.Rows.Cast<DataRow>().Select(r => string.Format("{0:yyyy-MM-dd} {1}", r["DATE"], r["NAME_EN"])).OrderBy(s => s)));
     }
 
+    [Fact]
+    public void PeriodHolidaysTakeAHolidayWithoutEnglishNameOnTheLeapDay()
+    {
+        Exec("INSERT INTO HOLIDAYS (EDITION_ID, COUNTRY_CODE, NAME, NAME_EN, TYPE, MONTH, DAY, DAY_COUNT, MOVE_TO_WORKDAY) VALUES (1, 'SE', 'Skottdagen', NULL, 'F', 2, 29, 1, 0)");
+        try
+        {
+            TerminalInterface terminal = Terminal();
+            Assert.Equal("2024-02-29 Skottdagen", string.Join(", ", terminal.GeneratePeriodHolidays(new DateTime(2024, 2, 1), new DateTime(2024, 2, 29)).Rows.Cast<DataRow>()
+                .Select(r => string.Format("{0:yyyy-MM-dd} {1}", r["DATE"], r["NAME"]))));
+            Assert.Empty(terminal.GeneratePeriodHolidays(new DateTime(2025, 2, 1), new DateTime(2025, 2, 28)).Rows);
+        }
+        finally
+        {
+            Exec("DELETE FROM HOLIDAYS WHERE NAME = 'Skottdagen'");
+        }
+    }
+
     static DataRow Add(DataTable table, params object[] nameValues)
     {
         DataRow row = table.NewRow();
