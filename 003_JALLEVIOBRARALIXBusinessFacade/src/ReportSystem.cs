@@ -1142,7 +1142,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 
                     empCount++;
                     int employeeID = (int)empRow["EMPLOYEE_ID"];
-                    string countryCode = (string)empRow["COUNTRY_CODE"];
+                    string countryCode = DataHelper.ToString(empRow["COUNTRY_CODE"]);
 
                     // Pick the common country code of all employees or leave it
                     //
