@@ -74,6 +74,23 @@ namespace JALLEVIO.Tests
             Assert.Equal(TimeSpan.FromHours(2), col.TimeStrings[1].BreakTime);
         }
 
+        // ---- registrations and pay rules ----
+
+        [Fact]
+        public void StrayBreakInAfterAnOutStartsTheNextWorkPeriod()
+        {
+            DateTime day = new DateTime(2024, 6, 3);
+            Registrations regs = new Registrations();
+            regs.AddNewRow(1, 1, day.AddHours(8), RegCodes.In);
+            regs.AddNewRow(1, 1, day.AddHours(12), RegCodes.Out);
+            regs.AddNewRow(1, 1, day.AddHours(13), RegCodes.BreakIn);
+            regs.AddNewRow(1, 1, day.AddHours(17), RegCodes.Out);
+            // A punch stored without its registration time is read too.
+            regs.Rows[0][Registrations.REG_TIME_FIELD] = DBNull.Value;
+            Assert.Equal("0800-1200, 1300-1700", regs.GetRegisteredValue(1, 1, day, null, out bool wrong));
+            Assert.True(wrong);
+        }
+
         // ---- configuration and texts ----
 
         [Fact]
