@@ -91,6 +91,21 @@ namespace JALLEVIO.Tests
             Assert.True(wrong);
         }
 
+        [Fact]
+        public void TimeBankTariffHoldsPastItsLastStartHour()
+        {
+            RuleDefs defs = new RuleDefs();
+            DataRow row = defs.NewRow();
+            row[RuleDefs.EDITION_ID_FIELD] = 1;
+            row[RuleDefs.TYPE_FIELD] = "OT";
+            row[RuleDefs.PARAMETERS_FIELD] = "50%,100%(>18)";
+            row[RuleDefs.TIMEBANK_TARIFF_FIELD] = "25%";
+            // The evening band of the pay tariffs keeps the time-bank tariff that starts at hour 0.
+            PayPeriod period = new PayPeriod("1800-2000", row, 18);
+            Assert.Equal(1.0, period.Tariff);
+            Assert.Equal(0.25, period.TimeBankTariff);
+        }
+
         // ---- configuration and texts ----
 
         [Fact]
