@@ -94,4 +94,11 @@ public class BusinessFacadeTests
         Assert.Empty(ot);
         Assert.Empty(plan);
     }
+
+    [Fact]
+    public void AdjustBreaksAddsTheMissingPlannedBreak()
+    {
+        // The 15 minutes registered grow by the 30 minutes that the plan asks for beyond them.
+        Assert.Equal(TimeSpan.FromMinutes(45), new TimeStringCol(new RegPlanSystem().AdjustBreaks("0800-1600:045", "0800-1600:015")).BreakLength);
+    }
 }
