@@ -183,6 +183,9 @@ public class OrgDataTests
         system.GiveAccessToDepartment("anne", "BRARALIX", 20);
         Assert.Equal(new[] { 20, 21 }, Ids(system.GetAccessibleDepartments("anne", "BRARALIX", system.GetDepartments()), "DEP_ID"));
         Assert.Empty(system.GetAccessibleDepartments("anne", "OTHER", system.GetDepartments()).Rows);
+        // Given the child as well, the login still sees each department once.
+        system.GiveAccessToDepartment("anne", "BRARALIX", 21);
+        Assert.Equal(new[] { 20, 21 }, Ids(system.GetAccessibleDepartments("anne", "BRARALIX", system.GetDepartments()), "DEP_ID"));
     }
 
     [Fact]
