@@ -305,7 +305,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
                 // every ancestor on the path must be loaded.
                 DataRow departmentRow = this.Rows.Find( departmentID );
 
-                int parentDepID = (int)Common.Data.DataHelper.ToInt( departmentRow[PARENT_DEP_ID_FIELD], -1 );
+                int parentDepID = Common.Data.DataHelper.ToInt( departmentRow[PARENT_DEP_ID_FIELD], -1 );
 
                 if ( parentDepID == 0 )
                 {

@@ -121,7 +121,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
         {
             ValidRuleTypes ruleType = GetRuleType( rule );
 
-            string ruleTypeName = (string)DataHelper.ToString( rule[TYPE_FIELD] );
+            string ruleTypeName = DataHelper.ToString( rule[TYPE_FIELD] );
 
             // get local name of rule
             string ruleName = Resources.GetString( ruleTypeName );
@@ -136,13 +136,13 @@ namespace JALLEVIO.BRARALIX.Common.Data
             if ( rule[AREA_FIELD] != DBNull.Value )
             {
                 return string.Format( "{0} ({1}) = {2}", ruleTypeName, 
-                    (string)DataHelper.ToString( rule[AREA_FIELD] ),
-                    (string)DataHelper.ToString( rule[PARAMETERS_FIELD] ) );
+                    DataHelper.ToString( rule[AREA_FIELD] ),
+                    DataHelper.ToString( rule[PARAMETERS_FIELD] ) );
             }
             else
             {
                 return string.Format( "{0} = {1}", ruleTypeName, 
-                    (string)DataHelper.ToString( rule[PARAMETERS_FIELD] ) );
+                    DataHelper.ToString( rule[PARAMETERS_FIELD] ) );
             }
         }
 
