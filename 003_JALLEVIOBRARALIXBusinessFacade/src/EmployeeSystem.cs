@@ -77,16 +77,10 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 		public Employees GetDepartmentPlanEmployees(int departmentID, DateTime startDate, DateTime endDate, bool checkRegPlan, bool useCash, bool saveToCash)
 		{
 			object o;
-			// A cache hit is looked up by department ID and used only when startDate, endDate and
-			// checkRegPlan match those of the call that cached the list.
-			string planKey = startDate.Ticks + "|" + endDate.Ticks + "|" + checkRegPlan;
-			bool sameParams;
-			lock(planEmployeesCashKeys)
-			{
-				string cachedKey;
-				sameParams = planEmployeesCashKeys.TryGetValue(departmentID, out cachedKey) && cachedKey == planKey;
-			}
-			if(useCash && sameParams && MemCash.Fetch("DepartmentPlanEmployees", departmentID, out o))
+			// The list is cached under the department ID with startDate, endDate and checkRegPlan,
+			// so a call with other dates or another plan check reads its own list.
+			string cashKey = departmentID + "|" + startDate.Ticks + "|" + endDate.Ticks + "|" + checkRegPlan;
+			if(useCash && MemCash.Fetch("DepartmentPlanEmployees", cashKey, out o))
 			{
 				return (Employees)o;
 			}
@@ -96,11 +90,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			employees.AcceptChanges();
 			if(saveToCash)
 			{
-				MemCash.Cash("DepartmentPlanEmployees", departmentID, employees);
-				lock(planEmployeesCashKeys)
-				{
-					planEmployeesCashKeys[departmentID] = planKey;
-				}
+				MemCash.Cash("DepartmentPlanEmployees", cashKey, employees);
 			}
 			return employees;
 		}
@@ -111,8 +101,6 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
         /// of its own.
         /// </summary>
         private static Hashtable cashedImages = new Hashtable();
-
-        private static Dictionary<int, string> planEmployeesCashKeys = new Dictionary<int, string>();
 
         public Image GetEmployeeImage(int employeeID, bool cashed)
         {
