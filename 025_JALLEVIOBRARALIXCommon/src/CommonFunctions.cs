@@ -2404,7 +2404,8 @@ namespace JALLEVIO.BRARALIX.Common
 		internal static string GetLocalMonthDayString(int month, int day)
 		{
             // Month comes first when the short date pattern has the month before the day.
-            if(CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower().IndexOf('m') < CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower().IndexOf('d'))
+            string datePattern = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower();
+            if(datePattern.IndexOf('m') < datePattern.IndexOf('d'))
             {
                 return string.Format("{0:00}{1}{2:00}", month, CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator, day);
             }
