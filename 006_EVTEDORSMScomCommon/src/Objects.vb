@@ -183,7 +183,7 @@ Public Structure ViewOptions
     Public Sub New(ByVal GroupID As Integer, ByVal DepID As Integer, ByVal FreeOnly As Boolean)
         CurrentGroup = GroupID
         CurrentDepartment = DepID
-        ShowFreeOnly = True
+        ShowFreeOnly = FreeOnly
     End Sub
 
     ''' <summary>
