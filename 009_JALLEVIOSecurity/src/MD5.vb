@@ -36,6 +36,8 @@ Public Class MD5
         Catch ex As System.Exception
             '异常处理
             sOutput = Nothing
+        Finally
+            If bytStream IsNot Nothing Then bytStream.Close()
         End Try
 
         Return sOutput
