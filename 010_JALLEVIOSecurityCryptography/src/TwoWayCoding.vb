@@ -27,6 +27,7 @@ Public Class TwoWayCoding
         If (passwd < 1) Then Return Nothing
 
         If length > 0 And input.Length > length Then input = input.Substring(0, length)
+        If Not TextForCodingIsValid(input) Then Return Nothing
 
         Dim checkSumResult As Integer
 
@@ -246,14 +247,16 @@ Public Class TwoWayCoding
     End Function
     Public Shared Function Encode(ByVal text As String, ByVal passwd As Integer, ByVal fileName As String) As Boolean
         Try
-            Dim encodedTextFile As New System.IO.FileStream(fileName, IO.FileMode.Create)
-            Dim encodedTextWriter As New System.IO.StreamWriter(encodedTextFile)
+            Using encodedTextFile As New System.IO.FileStream(fileName, IO.FileMode.Create)
+                Using encodedTextWriter As New System.IO.StreamWriter(encodedTextFile)
 
-            encodedTextWriter.Write(Encode(text, passwd))
+                    encodedTextWriter.Write(Encode(text, passwd))
 
 
-            encodedTextWriter.Close()
-            encodedTextFile.Close()
+                    encodedTextWriter.Close()
+                    encodedTextFile.Close()
+                End Using
+            End Using
         Catch ex As Exception
             Return False
         End Try
