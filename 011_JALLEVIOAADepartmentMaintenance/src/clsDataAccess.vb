@@ -444,9 +444,9 @@ Public Class clsDataAccess
 
         ' The finally block closes the connection that is opened here, whether a row is found
         ' or not.
-        cmd.Connection.Open()
-        dr = cmd.ExecuteReader
         Try
+            cmd.Connection.Open()
+            dr = cmd.ExecuteReader
             If dr.Read Then
                 Dep.AVD_NR = CInt(dr.Item("AVD_NR"))
                 Dep.FIRMA_NR = CInt(dr.Item("FIRMA_NR"))
@@ -972,7 +972,7 @@ Public Class clsDataAccess
 
         Dim dRows() As DataRow = dtTaken.Select(SelectStr)
 
-        Return dRows.Length = 1
+        Return dRows.Length > 0
     End Function
 
     ''' <summary>
@@ -1024,7 +1024,8 @@ Public Class clsDataAccess
         RangeItems = StrRange.Split("-"c)
 
         sMin = RangeItems(0)
-        sMax = RangeItems(1)
+        sMax = ""
+        If RangeItems.Length > 1 Then sMax = RangeItems(1)
 
         If Not Integer.TryParse(sMin, MinKlokke) Then
             MinKlokke = 0
