@@ -180,12 +180,12 @@ Public Class frmDepartment
                 txtAvd_nr.Focus()
                 Exit Sub
             End If
-            If txtNummer.Text.Length > 0 Then
+            If txtNummer.Text.Length = 0 Then
                 If DataAccess.FieldIsUnique("AVDELING", Val, Cur) Then
                     txtNummer.Text = txtAvd_nr.Text
                 End If
             End If
-            If txtKlokkeAvd.Text.Length > 0 Then
+            If txtKlokkeAvd.Text.Length = 0 Then
                 If DataAccess.CheckKlokke(Val, Cur) Then
                     txtKlokkeAvd.Text = txtAvd_nr.Text
                 End If
@@ -226,7 +226,7 @@ Public Class frmDepartment
         If txtKlokkeAvd.Text.Length = 0 Then Exit Sub
         ' The ID is parsed first because, for an edited record, it is passed to CheckKlokke
         ' alongside the clock value.
-        If Not Integer.TryParse(txtAvd_nr.Text, iVal) Then
+        If Not NewRecord AndAlso Not Integer.TryParse(txtAvd_nr.Text, iVal) Then
             MessageBox.Show(My.Resources.Dialogs.msgShouldHaveNumeric)
             txtAvd_nr.Focus()
             Exit Sub
