@@ -72,7 +72,7 @@ Public Class frmPickColor
 
     End Sub
 
-    Private Sub dgvColors_CellFormatting(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs)
+    Private Sub dgvColors_CellFormatting(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) Handles dgvColors.CellFormatting
 
         If e.ColumnIndex > 0 Then
             Exit Sub
@@ -80,7 +80,7 @@ Public Class frmPickColor
 
         Dim braralixColorValue As Integer = CInt(dgvColors.Rows(e.RowIndex).Cells(e.ColumnIndex).Value)
 
-        Dim netColorValue As Color = Color.FromArgb(braralixColorValue)
+        Dim netColorValue As Color = Color.FromArgb(BRARALIX.BRARALIXColorToNetColor(braralixColorValue))
 
         e.CellStyle.BackColor = netColorValue
 
