@@ -296,21 +296,21 @@ Public Class Data
         Dim MaxIPVal As Integer = 255
         Dim Val As Integer = 0
 
-        If Integer.TryParse(IP1, Val) = False OrElse Val > MaxIPVal Then
+        If Integer.TryParse(IP1, Val) = False OrElse Val < 0 OrElse Val > MaxIPVal Then
             Return False
         End If
-        If Integer.TryParse(IP2, Val) = False OrElse Val > MaxIPVal Then
+        If Integer.TryParse(IP2, Val) = False OrElse Val < 0 OrElse Val > MaxIPVal Then
             Return False
         End If
-        If Integer.TryParse(IP3, Val) = False OrElse Val > MaxIPVal Then
+        If Integer.TryParse(IP3, Val) = False OrElse Val < 0 OrElse Val > MaxIPVal Then
             Return False
         End If
-        If Integer.TryParse(IP4, Val) = False OrElse Val > MaxIPVal Then
+        If Integer.TryParse(IP4, Val) = False OrElse Val < 0 OrElse Val > MaxIPVal Then
             Return False
         End If
         If Port.Length > 0 Then
             If Integer.TryParse(Port, Val) = False _
-                AndAlso Val <= MaxIPVal Then
+                OrElse IpIntIsValid(Val) = False Then
                 Return False
             End If
         End If
@@ -546,7 +546,7 @@ Public Class Data
         End If
     End Function
     Public Shared Function GetAsciiCharArray() As Char()
-        Dim count As Integer = 25
+        Dim count As Integer = 26
         Dim Result(count - 1) As Char
         Dim cBIndex As Integer = 65 ' "A"
         Dim iTemp As Integer
@@ -738,8 +738,8 @@ Public Class Data
         Next
     End Sub
     ''' <summary>
-    ''' True when x1 or x2 lies within y1..y2, bounds included. When y1 &gt; y2 the result is
-    ''' always False.
+    ''' True when x1 or x2 lies within y1..y2, or y1 lies within x1..x2, bounds included. When
+    ''' y1 &gt; y2 only y1 lying within x1..x2 can give True.
     ''' </summary>
     Public Shared Function Intersects(Of T As IComparable)( _
                             ByVal x1 As T, _
@@ -748,7 +748,8 @@ Public Class Data
                             ByVal y2 As T) As Boolean
         Dim x1IntersectsY As Boolean = (y1.CompareTo(x1) <= 0 AndAlso x1.CompareTo(y2) <= 0)
         Dim x2IntersectsY As Boolean = (y1.CompareTo(x2) <= 0 AndAlso x2.CompareTo(y2) <= 0)
-        Return (x1IntersectsY OrElse x2IntersectsY)
+        Dim y1IntersectsX As Boolean = (x1.CompareTo(y1) <= 0 AndAlso y1.CompareTo(x2) <= 0)
+        Return (x1IntersectsY OrElse x2IntersectsY OrElse y1IntersectsX)
     End Function
     ''' <summary>
     ''' Values are widened to Long. For an enum with no members, Min stays Long.MaxValue and Max
