@@ -16,7 +16,7 @@ Public Class Dates
     Public Const DATE_SQL_FORMAT As String = "yyyy-MM-dd HH:mm:ss"
 
     Public Shared Function DateToSqlString(ByVal InputDate As Date) As String
-        Return InputDate.ToString(DATE_SQL_FORMAT)
+        Return InputDate.ToString(DATE_SQL_FORMAT, CultureInfo.InvariantCulture)
     End Function
 
     Public Shared Function CheckMonthDay(ByVal iYear As Integer, ByVal iMonth As Integer, _
@@ -213,10 +213,11 @@ Public Class Dates
         'full week of year. 
         If WeekOfYearFirst = FirstWeekOfYear.FirstFullWeek _
             OrElse WeekOfYearFirst = FirstWeekOfYear.FirstFourDays Then
-            ' Under these rules week 1 begins on the first DayOfWeekFirst on or after 1 January.
-            ' If 1 January is that day, its own week is week 1 (offset -1); otherwise the
-            ' following week is week 1 (offset 0).
-            If iSomeDayOfWeek = 1 Then
+            ' Under FirstFullWeek week 1 begins on the first DayOfWeekFirst on or after 1 January;
+            ' under FirstFourDays 1 January's own week is week 1 when at least four of its days
+            ' fall in the year. In those cases the offset is -1; otherwise the following week is
+            ' week 1 (offset 0).
+            If iSomeDayOfWeek = 1 OrElse (WeekOfYearFirst = FirstWeekOfYear.FirstFourDays AndAlso iSomeDayOfWeek <= 4) Then
                 iWeekOfYearOffset = -1
             Else
                 iWeekOfYearOffset = 0
@@ -294,10 +295,10 @@ Public Class Dates
         Dim iEndWeek As Integer = DatePart(DateInterval.WeekOfYear, InEndDate.Date, DayOfWeekFirst, WeekOfYearFirst)
 
         ' A start in week 1 maps to 1 January, so the result never reaches into the previous year.
-        If iStartWeek = iFirstWeek Then
+        If iStartWeek = iFirstWeek OrElse Not IsYearBudgetDateValid(InStartDate.Date, DayOfWeekFirst, WeekOfYearFirst) Then
             OutStartDate = FirstDay
         Else
-            Dim iStartDayOfWeek As Integer = ConvertFirstDayOfWeekToInt(DayOfWeekFirst)
+            Dim iStartDayOfWeek As Integer = 1
             OutStartDate = GetDateFromWeek(iYear, iStartWeek, iStartDayOfWeek, DayOfWeekFirst, WeekOfYearFirst)
         End If
 
@@ -306,7 +307,7 @@ Public Class Dates
             OutEndDate = LastDay
         Else
             Dim DayOfWeekLast As FirstDayOfWeek = GetLastDayOfWeek(DayOfWeekFirst)
-            Dim iEndDayOfWeek As Integer = ConvertFirstDayOfWeekToInt(DayOfWeekLast)
+            Dim iEndDayOfWeek As Integer = 7
             OutEndDate = GetDateFromWeek(iYear, iEndWeek, iEndDayOfWeek, DayOfWeekFirst, WeekOfYearFirst)
         End If
     End Sub
@@ -347,8 +348,8 @@ Public Class Dates
             'This is a number before which week begins.
             iFirstWeekDayNumber = 1
 
-            ' Under FirstFullWeek and FirstFourDays, GetDateFromWeek puts week 1 on or after 1
-            ' January, so only Jan1 needs the clipping above.
+            ' Under FirstFullWeek GetDateFromWeek puts week 1 on or after 1 January; under
+            ' FirstFourDays week 1 may begin in late December of the previous year.
             OutStartDate = GetDateFromWeek(iYear, iWeekNumber, iFirstWeekDayNumber, DayOfWeekFirst, WeekOfYearFirst)
         End If
 
@@ -570,10 +571,12 @@ Public Class Dates
         Dim dateSummer As Date = GetSummertTimeSwitchTime(DateCurrent.Year)
         Dim dateWinter As Date = GetWinterTimeSwitchTime(DateCurrent.Year)
         ' The instant of the March switch counts as winter and the instant of the October switch
-        ' as summer; both switches come from DateCurrent's year.
+        ' as summer; after the October switch the next March switch is taken from the following year.
         bIsSummer = dateSummer < DateCurrent AndAlso DateCurrent <= dateWinter
         If bIsSummer Then
             Return dateWinter
+        ElseIf DateCurrent > dateWinter Then
+            Return GetSummertTimeSwitchTime(DateCurrent.Year + 1)
         Else
             Return dateSummer
         End If
