@@ -12,7 +12,7 @@ Public Class StructureConversion
 
 		Dim buffer As IntPtr = Marshal.AllocHGlobal(infoSize)
 		Try
-			Marshal.StructureToPtr(Struct, buffer, true)
+			Marshal.StructureToPtr(Struct, buffer, false)
 			Marshal.Copy(buffer, res, 0, infoSize)
 			Return res
 		Catch ex As Exception
