@@ -135,12 +135,12 @@ Public Class TableFilters
         If Args.Length Mod 2 <> 0 Then Return False
 
         Dim iPairsCount As Integer = Args.Length / 2
-        Dim i, j As Integer
+        Dim i As Integer
         Dim ObjValue As Object
 
         i = 0
         While i <= Args.Length - 1
-            ObjValue = Args(j)
+            ObjValue = Args(i)
             If Not Data.TypesEqual(ObjValue, GetType(String)) Then Return False
             i += 2
         End While
