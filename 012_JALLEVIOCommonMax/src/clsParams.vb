@@ -7,11 +7,12 @@ Public Class clsParams
 
     Public Shared Sub AddAutoExecArg(ByVal fileArgs As String, ByVal ArgString As String)
 
-        Dim swAppend As New StreamWriter(fileArgs, True)
+        Using swAppend As New StreamWriter(fileArgs, True)
 
-        ' Each call appends one quoted line, so the file grows until it is read and deleted.
-        swAppend.WriteLine(QuoteArgs(ArgString, True))
-        swAppend.Close()
+            ' Each call appends one quoted line, so the file grows until it is read and deleted.
+            swAppend.WriteLine(QuoteArgs(ArgString, True))
+            swAppend.Close()
+        End Using
 
     End Sub
 
@@ -53,9 +54,9 @@ Public Class clsParams
     Private Shared Function QuoteArgs(ByVal ArgString As String, _
     ByVal AddQuotes As Boolean) As String
 
-        ' ArgString must not be empty. Only a string enclosed at both ends counts as quoted, and
+        ' An empty ArgString counts as unquoted. Only a string enclosed at both ends counts as quoted, and
         ' quotes inside it are left alone.
-        If ArgString.Chars(0) = """" AndAlso _
+        If ArgString.Length > 0 AndAlso ArgString.Chars(0) = """" AndAlso _
         ArgString.Chars(ArgString.Length - 1) = """" Then
             If AddQuotes Then
                 Return ArgString
@@ -149,7 +150,7 @@ Public Class clsParams
     End Function
 
     Private Shared Function ReadAutoExecParam(ByVal fileArgs As String) As String()
-        Dim Params() As String = Nothing
+        Dim Params() As String = New String() {}
         Dim j As Integer
         Dim sr As StreamReader
 
