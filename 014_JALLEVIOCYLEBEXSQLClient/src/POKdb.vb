@@ -235,7 +235,7 @@ Public Class POKdb
             sqlCON.Open()
             sqlCMD.Parameters.Clear()
             ' paramValues and paramTypes must be at least as long as paramNames. A shorter array
-            ' throws, which is swallowed and gives Nothing.
+            ' throws, and the exception reaches the caller.
             For i As Integer = 0 To paramNames.Length - 1
                 paramer = FillSqlParameter(paramTypes(i), paramNames(i), paramValues(i))
                 If IsNothing(paramer) Then
@@ -246,8 +246,8 @@ Public Class POKdb
                 sqlCMD.Parameters.Add(paramer)
             Next
             rdr = sqlCMD.ExecuteReader()
-            ' result stays Nothing on no row, DBNull or any error, so callers cannot tell "not
-            ' found" from a failed query.
+            ' result stays Nothing on no row or DBNull. A failed query throws to the caller, so
+            ' "not found" can be told from a failed query.
             If rdr.Read Then
                 For i As Integer = 0 To paramNames.Length - 1
                     If rdr(0) IsNot DBNull.Value Then
@@ -258,6 +258,7 @@ Public Class POKdb
                 Next
             End If
         Catch ex As Exception
+            Throw
         Finally
             'releases resources
             If Not IsNothing(rdr) AndAlso Not rdr.IsClosed Then
@@ -298,6 +299,8 @@ Public Class POKdb
         Dim sText As String = ""
         Dim sErr As String = ""
         ErrorText = String.Empty
+        Dim comm As SqlCommand = Nothing
+        Dim con As SqlConnection = Nothing
 
         Try
             sErr = "DataBaseSynch.UpdateTableInBRARALIX / Started"
@@ -315,8 +318,8 @@ Public Class POKdb
 
             Dim RecNr As Byte = 0
 
-            Dim comm As New SqlCommand
-            Dim con As New SqlConnection(SQLConnectionString)
+            comm = New SqlCommand
+            con = New SqlConnection(SQLConnectionString)
             comm.Connection = con
 
             Try
@@ -418,6 +421,8 @@ ABC:            'The skipped rows will give false error!!
             sText &= sErr
             ErrorText = ex.Message
             iClockings = -1
+            If Not comm Is Nothing Then comm.Dispose()
+            If Not con Is Nothing Then con.Dispose()
 
             Return sText
         End Try
