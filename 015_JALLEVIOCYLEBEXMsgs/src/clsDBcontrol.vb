@@ -338,6 +338,8 @@ Public Class clsDBcontrol
             Return String.Empty
         Catch ex As Exception
             Return ex.Message
+        Finally
+            DBConnection.Close()
         End Try
 
     End Function
