@@ -339,7 +339,7 @@ Public Class clsMsg
         cmd.Parameters.Add("@Type", SqlDbType.Int).Value = CInt(Me.Type)
 
         If Not cmd.ExecuteScalar Is Nothing Then
-            Return CInt(Convert.ToBoolean(cmd.ExecuteScalar))
+            Return Convert.ToInt32(cmd.ExecuteScalar)
         Else
             Return -1
         End If
@@ -365,26 +365,30 @@ Public Class clsMsg
             Connection.Open()
         End If
 
-        Dim Return1 As Integer = CheckMessage(Connection)
+        Try
+            Dim Return1 As Integer = CheckMessage(Connection)
 
-        If Return1 = 0 Then
-            If Add = True Then
-                ' The insert procedure's scalar result becomes the new RecordID.
-                Me.RecordID = Convert.ToInt32(GetInsertCommand(Connection).ExecuteScalar)
-            Else
-                ' An update of a record that is no longer in Msgs returns 5 instead of running.
-                If MsgExists(Connection) = True Then
-                    GetUpdateCommand(Connection).ExecuteNonQuery()
+            If Return1 = 0 Then
+                If Add = True Then
+                    ' The insert procedure's scalar result becomes the new RecordID.
+                    Me.RecordID = Convert.ToInt32(GetInsertCommand(Connection).ExecuteScalar)
                 Else
-                    Return 5
+                    ' An update of a record that is no longer in Msgs returns 5 instead of running.
+                    If MsgExists(Connection) = True Then
+                        GetUpdateCommand(Connection).ExecuteNonQuery()
+                    Else
+                        Return 5
+                    End If
                 End If
+                Connection.Close()
+                Return 0
+            Else
+                Connection.Close()
+                Return Return1
             End If
+        Finally
             Connection.Close()
-            Return 0
-        Else
-            Connection.Close()
-            Return Return1
-        End If
+        End Try
     End Function
 #End Region
 
