@@ -91,7 +91,7 @@ Public Class TimeAndDecimal
 			' Minutes become a fraction of an hour, e.g. "0845" gives 8 + 45/60 = 8.75.
 			decMinutes /= 60
 			If boolNegative = True Then
-				Return -CType(sHour, Decimal) + decMinutes
+				Return -(CType(sHour, Decimal) + decMinutes)
 			End If
 
 			Return CType(sHour, Decimal) + decMinutes
@@ -113,7 +113,7 @@ Public Class TimeAndDecimal
 			decMinutes = CType(sMinutes, Decimal)
 			decMinutes /= 60
 			If boolNegative = True Then
-				Return -CType(sHour, Decimal) + decMinutes
+				Return -(CType(sHour, Decimal) + decMinutes)
 			Else
 				Return CType(sHour, Decimal) + decMinutes
 			End If
@@ -184,7 +184,7 @@ Public Class TimeAndDecimal
 			fltMinutes = CType(CType(sMinutes, Decimal), Single)
 			fltMinutes = fltMinutes / CType(60, Single)
 			If boolNegative = True Then
-				Return -CType(sHour, Single) + fltMinutes
+				Return -(CType(sHour, Single) + fltMinutes)
 			Else
 				Return CType(sHour, Single) + fltMinutes
 			End If
@@ -204,7 +204,7 @@ Public Class TimeAndDecimal
 			fltMinutes = CType(sMinutes, Single)
 			fltMinutes = fltMinutes / CType(60, Single)
 			If boolNegative = True Then
-				Return -CType(sHour, Single) + fltMinutes
+				Return -(CType(sHour, Single) + fltMinutes)
 			Else
 				Return CType(sHour, Single) + fltMinutes
 			End If
@@ -470,14 +470,13 @@ LetsCalculateTheTime:
 			End If
 
 			' DayOfWeek runs from Sunday = 0 to Saturday = 6. With Monday as first day, Sunday
-			' becomes 7 so it closes the week that began the Monday before: -7 + 1 moves back six
-			' days.
+			' becomes 7 so it closes the week that began the Monday before, six days back.
 			Dim dayIndex As Byte = CByte(datDay.DayOfWeek)
 			If dayIndex = 0 And firstdayOfWeek = DayOfWeek.Monday Then
 				dayIndex = 7
 			End If
 			' For example, Wednesday (3) with Sunday (0) as first day moves back three days.
-			Dim startOfWeek As Date = datDay.AddDays(-dayIndex + firstdayOfWeek)
+			Dim startOfWeek As Date = datDay.AddDays(-((dayIndex - firstdayOfWeek + 7) Mod 7))
 			Return startOfWeek
 		Catch ex As Exception
 			Return Date.MinValue
