@@ -176,11 +176,16 @@ Public Class Sender
         Dim result As Boolean
         ' The endpoint path is taken only when SetData received an EndPoint, which must then be an
         ' IPEndPoint for this cast.
-        If IsNothing(m_msg.hostEndPoint) Then
-            result = SendMessage(m_msg.myMessage, m_msg.sHostIP, m_msg.hostPort, m_msg.msgType)
-        Else
-            result = SendMessage(m_msg.myMessage, CType(m_msg.hostEndPoint, System.Net.IPEndPoint), m_msg.msgType)
-        End If
+        Try
+            If IsNothing(m_msg.hostEndPoint) Then
+                result = SendMessage(m_msg.myMessage, m_msg.sHostIP, m_msg.hostPort, m_msg.msgType)
+            Else
+                result = SendMessage(m_msg.myMessage, CType(m_msg.hostEndPoint, System.Net.IPEndPoint), m_msg.msgType)
+            End If
+        Catch ex As Exception
+            Trace.WriteLine("@SendMsg / Sending ERROR: " & ex.Message)
+            result = False
+        End Try
         Try
             ' Invoke runs the callback on the window's thread and blocks until it returns; a
             ' failure there, such as a missing window, is only traced.
@@ -256,51 +261,58 @@ Public Class Sender
                 .Connect(endPoint)
             Catch ex As Exception
                 Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message not sent to client " & endPoint.ToString)
+                .Close()
                 Return False
             End Try
 
-            ' The whole converted message is written in a single call before waiting for the
-            ' reply.
-            .GetStream.Write(myMessageAsArray, 0, myMessageAsArray.Length)
+            Try
+                ' The whole converted message is written in a single call before waiting for the
+                ' reply.
+                .GetStream.Write(myMessageAsArray, 0, myMessageAsArray.Length)
 
-            ''Attende la risposta dal server
-            K = 0
-            ' The reply wait is bounded at 600 polls of 100 ms, about 60 seconds; on timeout the
-            ' connection is closed, False is returned and isOffline stays False.
-            While Not .GetStream.DataAvailable
-                Application.DoEvents()
-                K += 1
-                Threading.Thread.Sleep(100)
-                If K = 600 Then
-                    .Close()
+                ''Attende la risposta dal server
+                K = 0
+                ' The reply wait is bounded at 600 polls of 100 ms, about 60 seconds; on timeout the
+                ' connection is closed, False is returned and isOffline stays False.
+                While Not .GetStream.DataAvailable
+                    Application.DoEvents()
+                    K += 1
+                    Threading.Thread.Sleep(100)
+                    If K = 600 Then
+                        .Close()
+                        Return False
+                    End If
+                End While
+
+                receivedString = ""
+                ' The reply is read while bytes are buffered, and also while what came is still the
+                ' start of "OK", in chunks of up to 4096 bytes decoded with the system default code
+                ' page and concatenated.
+                Do While .GetStream.DataAvailable OrElse (receivedString.Length < "OK".Length AndAlso "OK".StartsWith(receivedString))
+                    nret = .GetStream.Read(receiverBuff, 0, receiverBuff.Length)
+                    If nret = 0 Then Exit Do
+                    receivedString &= Text.Encoding.Default.GetString(receiverBuff, 0, nret)
+                Loop
+                .Close()
+
+                ' The reply must be exactly "OK"; any extra bytes, whitespace or different case count
+                ' as a sending error.
+                If receivedString <> "OK" Then
+                    Trace.WriteLine("[" & Now.ToString & "] SendMessage / Client: " & endPoint.ToString & " / Sending Error: " & receivedString)
                     Return False
-                End If
-            End While
-
-            receivedString = ""
-            ' The reply is read only while bytes are already buffered, in chunks of up to 4096
-            ' bytes decoded with the system default code page and concatenated.
-            Do While .GetStream.DataAvailable
-                nret = .GetStream.Read(receiverBuff, 0, receiverBuff.Length)
-                receivedString &= Text.Encoding.Default.GetString(receiverBuff, 0, nret)
-            Loop
-            .Close()
-
-            ' The reply must be exactly "OK"; any extra bytes, whitespace or different case count
-            ' as a sending error.
-            If receivedString <> "OK" Then
-                Trace.WriteLine("[" & Now.ToString & "] SendMessage / Client: " & endPoint.ToString & " / Sending Error: " & receivedString)
-                Return False
-            Else
-                ' For Table messages myMessage must be a DataTable, as it is cast here to log its
-                ' name.
-                If msgType = CustomDataTypes.MessageType.msgDataTable Then
-                    Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message sent, client: " & endPoint.ToString & " data table " & CType(myMessage, System.Data.DataTable).TableName)
                 Else
-                    Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message sent, client: " & endPoint.ToString & " type " & msgType.ToString)
+                    ' For Table messages myMessage must be a DataTable, as it is cast here to log its
+                    ' name.
+                    If msgType = CustomDataTypes.MessageType.msgDataTable Then
+                        Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message sent, client: " & endPoint.ToString & " data table " & CType(myMessage, System.Data.DataTable).TableName)
+                    Else
+                        Trace.WriteLine("[" & Now.ToString & "] SendMessage / Message sent, client: " & endPoint.ToString & " type " & msgType.ToString)
+                    End If
+                    Return True
                 End If
-                Return True
-            End If
+            Finally
+                .Close()
+            End Try
 
         End With
 
