@@ -181,7 +181,7 @@ Public Class SenderCMS
             Trace.WriteLine("@AskDeleteClocking / Failed to get Listener Port. Probably it is not running.")
             Trace.WriteLine("@AskDeleteClocking / Sending request to Terminals is aborted.")
             res = "Enable to send clocking request to Terminal(s)."
-            Return False
+            Return res
 
         End If
         sResult = "Sending Clocking Request for " & (checkedTerminals.GetUpperBound(0) + 1).ToString & " terminal(s)."
@@ -350,6 +350,7 @@ Public Class SenderCMS
                 End If
 
             Next
+            ReDim Preserve terminals(i - 1)
             Return terminals
 
         Catch ex As Exception
@@ -386,7 +387,8 @@ Public Class SenderCMS
                         tablename = CByte(System.Enum.Parse(GetType(CustomDataTypes.TableNames), CStr(row.Item("TableName"))))
 
                     Catch ex As Exception
-
+                        Trace.WriteLine("@LoadQueryList / Unknown table name: " & CStr(row.Item("TableName")))
+                        Continue For
                     End Try
 
                     queryArray(i).TableName = tablename
@@ -432,6 +434,7 @@ Public Class SenderCMS
 
                 Next
 
+                ReDim Preserve queryArray(i - 1)
                 Return queryArray
 
             Else
@@ -584,7 +587,7 @@ Public Class SenderCMS
         OutputForUser("Sending " & (tables.GetUpperBound(0) + 1).ToString & " table(s) to " & (terminals.GetUpperBound(0) + 1).ToString & " terminal(s).")
         For table As Integer = 0 To tables.GetUpperBound(0)
             OutputForUser((table + 1).ToString & ": Sending table '" & (tables(table).TableName).ToString & "' ... ")
-            If DataFromPOKtoTerminal(tables(table), terminals, CMSclient.m_settings) Then
+            If Not False.Equals(DataFromPOKtoTerminal(tables(table), terminals, CMSclient.m_settings)) Then
                 Trace.WriteLine("@SendTables / Table " & (tables(table).TableName).ToString & " send  successfully to all terminals.")
             Else
                 res = False
