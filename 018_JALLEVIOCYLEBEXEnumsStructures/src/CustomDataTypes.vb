@@ -290,28 +290,29 @@ Public Class CustomDataTypes
             End Get
         End Property
         ''' <summary>
-        ''' FileMode.Open throws FileNotFoundException for a missing file before the File.Exists
-        ''' check runs. Any failure is rethrown to the caller.
+        ''' A missing file gives an empty SyncData. Any failure is rethrown to the caller.
         ''' </summary>
         Public Shared Function Deserialize(ByVal FileName As String) As SyncData
             Dim t As SyncData
             Dim tempObj As New SyncData
 
-            Using stream As New FileStream(FileName, FileMode.Open)
-                Try
-                    If File.Exists(FileName) Then
-                        Dim x As New XmlSerializer(GetType(SyncData))
+            If File.Exists(FileName) Then
+                Using stream As New FileStream(FileName, FileMode.Open)
+                    Try
+                        If File.Exists(FileName) Then
+                            Dim x As New XmlSerializer(GetType(SyncData))
 
-                        t = x.Deserialize(stream)
-                    End If
-                    tempObj = t
+                            t = x.Deserialize(stream)
+                        End If
+                        tempObj = t
 
-                Catch ex As Exception
-                    Throw ex
-                Finally
-                    stream.Close()
-                End Try
-            End Using
+                    Catch ex As Exception
+                        Throw ex
+                    Finally
+                        stream.Close()
+                    End Try
+                End Using
+            End If
             Return tempObj
         End Function
         ''' <summary>
