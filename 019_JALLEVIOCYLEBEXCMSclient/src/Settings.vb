@@ -6,8 +6,7 @@ Friend Class Settings
 
     Public Shared Function LoadConfigs(ByVal xmlFileName As String, ByVal nameOfSettings() As String) As Object()
 
-        ' A missing file leaves every entry Nothing, but a read error returns Nothing instead of
-        ' the array.
+        ' A missing file or a read error leaves every entry Nothing.
         Dim settings(nameOfSettings.Length - 1) As Object
 
         Try
@@ -29,7 +28,7 @@ Friend Class Settings
             End If
         Catch ex As Exception
         Trace.WriteLine("LoadConfigs/ERROR: " & ex.Message)
-            Return Nothing
+            Return New Object(nameOfSettings.Length - 1) {}
 
         End Try
 
