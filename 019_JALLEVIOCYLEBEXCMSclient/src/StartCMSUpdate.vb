@@ -151,6 +151,7 @@ Public Class StartCMSUpdate
             m_CMSUpdateFrm.CloseLogFile()
             m_CMSUpdateFrm = Nothing
         Catch ex As Exception
+            StopProgressBar()
             Return ex.Message
         End Try
         Return ""
