@@ -31,12 +31,13 @@ Partial Public Class CustomConverter
         'Begining of File = 
         ' | [Info] | [MD5Hash] [Datafile] |
         If CurrentSocket.Available > 0 Then  'There are bytes to read.
+            Dim MD5WriteStream As FileStream = Nothing
             Try
                 If System.IO.File.Exists(resultInfo.Name) Then
                     System.IO.File.Delete(resultInfo.Name)
                 End If
                 Trace.WriteLine("@ReceiveFileWithInfo / File size: " & ConvertSizeToString(CurrentSocket.Available - (iInfoLength + 32)))
-                Dim MD5WriteStream As FileStream = New FileStream(resultInfo.Name, FileMode.CreateNew, FileAccess.Write)
+                MD5WriteStream = New FileStream(resultInfo.Name, FileMode.CreateNew, FileAccess.Write)
                 Dim oBinWriter As BinaryWriter = New BinaryWriter(MD5WriteStream)
                 Dim iter As Integer
                 Dim bFirstTime As Boolean = True
@@ -83,6 +84,7 @@ Partial Public Class CustomConverter
                     Return Nothing
                 End If
             Catch ex As Exception
+                If MD5WriteStream IsNot Nothing Then MD5WriteStream.Close()
                 Trace.WriteLine("@ReceiveFile / File receiving failed.")
                 Trace.WriteLine("@ERROR: " & ex.Message)
                 Return Nothing
@@ -156,6 +158,7 @@ Partial Public Class CustomConverter
         Loop
         If residue >= 995 Then
             size = size + 1
+            residue = 0
             If size = 1024 Then
                 size = 1
                 iterator = iterator + 1
@@ -176,19 +179,19 @@ Partial Public Class CustomConverter
                 If residue = 0 Then
                     convertedSize = convertedSize & " KB"
                 Else
-                    convertedSize = convertedSize & "," & residue.ToString & " KB"
+                    convertedSize = convertedSize & "," & residue.ToString("00") & " KB"
                 End If
             Case 2
                 If residue = 0 Then
                     convertedSize = convertedSize & " MB"
                 Else
-                    convertedSize = convertedSize & "," & residue.ToString & " MB"
+                    convertedSize = convertedSize & "," & residue.ToString("00") & " MB"
                 End If
             Case 3
                 If residue = 0 Then
                     convertedSize = convertedSize & " GB"
                 Else
-                    convertedSize = convertedSize & "," & residue.ToString & " GB"
+                    convertedSize = convertedSize & "," & residue.ToString("00") & " GB"
                 End If
         End Select
         Return convertedSize
