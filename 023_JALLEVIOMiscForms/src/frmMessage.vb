@@ -71,8 +71,12 @@ Public Class frmMessage
     txtErrorText.Visible = Status
   End Sub
 
+  Private Declare Function DestroyIcon Lib "User32.dll" (ByVal hIcon As IntPtr) As Boolean
+
   Private Function ImageToIcon(ByVal Img As Image) As Drawing.Icon
-    Dim Ico As Drawing.Icon = Drawing.Icon.FromHandle(CType(Img, Bitmap).GetHicon)
+    Dim hIcon As IntPtr = CType(Img, Bitmap).GetHicon
+    Dim Ico As Drawing.Icon = CType(Drawing.Icon.FromHandle(hIcon).Clone, Drawing.Icon)
+    DestroyIcon(hIcon)
 
     Return Ico
   End Function
