@@ -76,6 +76,7 @@ Public Class frmFinishThreads
         'Sure, it *CAN* be doubtful - but it gives the right touch
         Dim dc As Graphics = Me.CreateGraphics
         dc.DrawIcon(SystemIcons.Exclamation, 20, 20)
+        dc.Dispose()
     End Sub
 
     Private Sub DrawBorder()
@@ -89,7 +90,9 @@ Public Class frmFinishThreads
                                               Me.Height - iWidth)
         With Me.CreateGraphics
             .DrawRectangle(pen, rect)
+            .Dispose()
         End With
+        pen.Dispose()
     End Sub
 
     Private Sub InitTimers()
