@@ -469,6 +469,10 @@ Public Class clsDataControl
         Dim sSQL As String = String.Empty
         Dim b As Integer
 
+        If Type = TableTypes.EmployeesByGroups AndAlso Action = DBAction.Delete AndAlso (QueryArguments.IDArray Is Nothing OrElse QueryArguments.IDArray.Length = 0) Then
+            Return 0
+        End If
+
         Try
 
             Select Case Type
@@ -1092,7 +1096,7 @@ Public Class clsDataControl
         Return RefreshTable(Common.TableTypes.AllDepartments)
     End Function
     Public Function ASP_GetEmployees() As DataTable
-        Dim result As DataTable = RefreshTable(TableTypes.EmployeesByDeps)
+        Dim result As DataTable = RefreshTable(TableTypes.EmployeesByDeps).Copy
         result.Columns.Remove("CHECKED")
         Return result
     End Function
@@ -1188,6 +1192,9 @@ Public Class clsDataControl
         Dim ReceiverArray() As Integer
 
         ReceiverArray = GetIDArray(SMSReceivers, "EMPLOYEE_ID")
+        If ReceiverArray Is Nothing Then
+            Return New List(Of ScheduleTemplate)
+        End If
         Array.Sort(ReceiverArray)
 
         AllTables = GetSchedules(SchBegin, SchEnd, ReceiverArray)
