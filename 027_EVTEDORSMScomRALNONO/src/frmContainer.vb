@@ -158,8 +158,9 @@ Public Class frmContainer
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
-        Dim frmAbout As New frmAbout
-        frmAbout.ShowDialog()
+        Using frmAbout As New frmAbout
+            frmAbout.ShowDialog()
+        End Using
     End Sub
 
     Private Sub SettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsToolStripMenuItem.Click
@@ -205,11 +206,8 @@ Public Class frmContainer
         Dim Found As Boolean = False
         Dim entry As DictionaryEntry
         For Each entry In UICultureTable
-            If entry.Key.ToString = sCulture Then
-                DirectCast(entry.Value, ToolStripMenuItem).Checked = entry.Key.ToString = sCulture
-                Found = True
-                Exit For
-            End If
+            DirectCast(entry.Value, ToolStripMenuItem).Checked = entry.Key.ToString = sCulture
+            If entry.Key.ToString = sCulture Then Found = True
         Next
         If Not Found Then mniLangDefault.Checked = True
     End Sub
@@ -234,6 +232,8 @@ Public Class frmContainer
             End If
         Catch ex As Exception
             ' some error ?!
+            MarkCultureItem(Thread.CurrentThread.CurrentUICulture.Name)
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
