@@ -283,14 +283,14 @@ Partial Class frmManageVG
         '
         'clmEMP_ID
         '
-        Me.clmEMP_ID.DataPropertyName = "DEP_ID"
+        Me.clmEMP_ID.DataPropertyName = "EMPLOYEE_ID"
         resources.ApplyResources(Me.clmEMP_ID, "clmEMP_ID")
         Me.clmEMP_ID.Name = "clmEMP_ID"
         Me.clmEMP_ID.ReadOnly = True
         '
         'clmDEP_ID
         '
-        Me.clmDEP_ID.DataPropertyName = "EMPLOYEE_ID"
+        Me.clmDEP_ID.DataPropertyName = "DEP_ID"
         resources.ApplyResources(Me.clmDEP_ID, "clmDEP_ID")
         Me.clmDEP_ID.Name = "clmDEP_ID"
         Me.clmDEP_ID.ReadOnly = True
