@@ -304,13 +304,14 @@ Public Class frmManageVG
     Private Function GetName() As String
         ' An empty string means the dialog was cancelled or nothing was typed. Callers treat
         ' length 0 as no action.
-        Dim fNew As New frmAddName
-        fNew.ShowDialog(Me)
-        If fNew.DialogResult = DialogResult.OK Then
-            Return fNew.txtName.Text
-        Else
-            Return String.Empty
-        End If
+        Using fNew As New frmAddName
+            fNew.ShowDialog(Me)
+            If fNew.DialogResult = DialogResult.OK Then
+                Return fNew.txtName.Text
+            Else
+                Return String.Empty
+            End If
+        End Using
     End Function
     ''' <summary>
     ''' RenameGroup selected group in ListBox
