@@ -124,8 +124,9 @@ Public Class frmUpdateCMS
     End Sub
 
     Private Sub mniAbout_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mniAbout.Click
-        Dim frmdlg As New frmAbout
-        frmdlg.ShowDialog()
+        Using frmdlg As New frmAbout
+            frmdlg.ShowDialog()
+        End Using
 
     End Sub
 
@@ -549,13 +550,16 @@ Public Class frmUpdateCMS
                     miMenuItem.Name = "mniLang" & cCustom.ToString.Replace("-", "")
                     AddHandler miMenuItem.Click, AddressOf SetFormUICulture
                     Me.mniChgLang.DropDownItems.Add(miMenuItem)
-                    ' Hashtable.Add throws when the culture name is already present. The empty
-                    ' Catch then stops adding the remaining languages and skips MarkCultureItem.
+                    ' Hashtable.Add throws when the culture name is already present. The Catch
+                    ' then stops adding the remaining languages, marks the current one and tells
+                    ' the user.
                     Me.UICultureTable.Add(cCustom.Name, miMenuItem)
                 Next
                 Me.MarkCultureItem(currLangPack)
             End If
         Catch ex As Exception
+            Me.MarkCultureItem(Thread.CurrentThread.CurrentUICulture.Name)
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
     End Sub
