@@ -8,8 +8,8 @@ Public Class Settings
 
         Try
 
-            ' A missing file still returns the array with every slot Nothing. Any exception, such
-            ' as bad XML or no rows, returns Nothing instead.
+            ' A missing file, or any exception such as bad XML or no rows, returns the array with
+            ' every slot Nothing.
             If (File.Exists(xmlFileName) = True) Then
                 Dim dsSettings As New DataSet()
                 dsSettings.ReadXml(xmlFileName)
@@ -26,7 +26,7 @@ Public Class Settings
 
         Catch ex As Exception
             Trace.WriteLine("LoadConfigs/ERROR" & ": " & ex.Message)
-            Return Nothing
+            Return New Object(nameOfSettings.Length - 1) {}
         End Try
 
         Return loadedSettings
