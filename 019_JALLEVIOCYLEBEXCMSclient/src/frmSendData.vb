@@ -959,6 +959,7 @@ Public Class frmSendData
         Catch ex As Exception
             WriteLine("@Er@" & Now.ToString & "|" & My.Resources.Messages.txtConnectionFailed & ex.Message & "|" & My.Resources.Messages.captConnectionFailed & "|16")
             CMessageBox.Show(My.Resources.Messages.txtConnectionFailed & ex.Message, My.Resources.Messages.captConnectionFailed, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            m_SocketToCM.Close()
             Return "[no signal]"
         End Try
 
