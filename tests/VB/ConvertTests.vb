@@ -13,6 +13,9 @@ Public Class ConvertTests
     <Fact>
     Public Sub TimeToDecimalAndBack()
         Assert.Equal(8.5D, TimeAndDecimal.HHMMToDec(8, 30))
+        ' A negative text keeps its minutes on the negative side, as DecToHHMM writes it.
+        Assert.Equal("-0130", TimeAndDecimal.DecToHHMM(-1.5D, "0000"))
+        Assert.Equal(-1.5D, TimeAndDecimal.HHMMToDec("-0130", "0000"))
         Assert.Equal(New TimeSpan(8, 30, 0), TimeAndDecimal.DecToTimeSpan(8.5D))
         Assert.Equal(510, TimeAndDecimal.DecToMinutes(8.5D))
     End Sub
