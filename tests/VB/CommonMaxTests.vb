@@ -17,12 +17,26 @@ Public Class CommonMaxTests
         Assert.Equal(New Date(2025, 1, 6), Dates.GetFirstDayOfWeek(2025, 2, FirstDayOfWeek.Monday, FirstWeekOfYear.Jan1))
         ' Under FirstFullWeek week 1 starts on the first Monday, 6 January.
         Assert.Equal(New Date(2025, 1, 12), Dates.GetLastDayOfWeek(2025, 1, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFullWeek))
+        ' Under FirstFourDays 1 January's week is week 1, so week 2 starts on 6 January.
+        Assert.Equal(New Date(2025, 1, 6), Dates.GetFirstDayOfWeek(2025, 2, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays))
+        ' 1 January 2027 is a Friday, so 2 January still lies in the previous year's last week.
+        Dates.SetWeekBorders(New Date(2027, 1, 2), New Date(2027, 1, 5), StartDate, EndDate, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFourDays)
+        Assert.Equal(New Date(2027, 1, 1), StartDate)
+        Assert.Equal(New Date(2027, 1, 10), EndDate)
     End Sub
 
     <Fact>
     Public Sub StrictEqualityFilterJoinsPairsAndRejectsAnOddCount()
         Assert.Equal("[NAME] = 'x' AND [ID] = 5", TableFilters.CreateFilterStrictEquality("NAME", "x", "ID", 5))
         Assert.Equal(String.Empty, TableFilters.CreateFilterStrictEquality("NAME", "x", "ID"))
+        ' Norwegian writes times with dots; the filter's date keeps its colons.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("nb-NO")
+        Try
+            Assert.Equal("[FROM] = '2025-01-02 10:05:00'", TableFilters.CreateFilterStrictEquality("FROM", #1/2/2025 10:05:00 AM#))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
@@ -35,6 +49,9 @@ Public Class CommonMaxTests
         Assert.Equal("7", Args("user"))
         Assert.Equal("cmd", Args("mode"))
         Assert.False(File.Exists(sFile))
+        ' An empty argument file gives no arguments of its own.
+        File.WriteAllText(sFile, "")
+        Assert.Equal("cmd", clsParams.AnalizeArgs(New String() {"mode=cmd"}, sFile)("mode"))
     End Sub
 
     <Fact>
