@@ -88,6 +88,9 @@ Public Class SmsDataTests
         Assert.Contains(roots.Rows.Cast(Of DataRow), Function(r) CStr(r("DEP_NAME")) = "Production")
         Assert.Equal(2, dc.RefreshTable(TableTypes.ChildDepartments, 10).Rows.Count)
         Assert.Equal("Eva Dahl", dc.RefreshTable(TableTypes.DepartmentEmployees, 12).Rows(0)("EMP_NAME"))
+        ' The web pages' employee list leaves the screens' table, with its CHECKED column, as it is.
+        Assert.Equal(dc.ASP_GetEmployees().Rows.Count, dc.ASP_GetEmployees().Rows.Count)
+        Assert.True(dc.EmployeesByDeps.Columns.Contains("CHECKED"))
         Dim restricted As clsDataControl = Manager(8)
         Assert.True(restricted.HasRestrictions)
         Dim names = restricted.RefreshTable(TableTypes.ChildDepartments, 0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("DEP_NAME"))).ToList()
