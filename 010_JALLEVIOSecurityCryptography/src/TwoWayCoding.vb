@@ -251,10 +251,6 @@ Public Class TwoWayCoding
                 Using encodedTextWriter As New System.IO.StreamWriter(encodedTextFile)
 
                     encodedTextWriter.Write(Encode(text, passwd))
-
-
-                    encodedTextWriter.Close()
-                    encodedTextFile.Close()
                 End Using
             End Using
         Catch ex As Exception

@@ -306,7 +306,6 @@ Public Class Dates
         If iEndWeek = iLastWeek Then
             OutEndDate = LastDay
         Else
-            Dim DayOfWeekLast As FirstDayOfWeek = GetLastDayOfWeek(DayOfWeekFirst)
             Dim iEndDayOfWeek As Integer = 7
             OutEndDate = GetDateFromWeek(iYear, iEndWeek, iEndDayOfWeek, DayOfWeekFirst, WeekOfYearFirst)
         End If

@@ -11,7 +11,6 @@ Public Class clsParams
 
             ' Each call appends one quoted line, so the file grows until it is read and deleted.
             swAppend.WriteLine(QuoteArgs(ArgString, True))
-            swAppend.Close()
         End Using
 
     End Sub

@@ -257,8 +257,6 @@ Public Class POKdb
                     End If
                 Next
             End If
-        Catch ex As Exception
-            Throw
         Finally
             'releases resources
             If Not IsNothing(rdr) AndAlso Not rdr.IsClosed Then

@@ -380,10 +380,8 @@ Public Class clsMsg
                         Return 5
                     End If
                 End If
-                Connection.Close()
                 Return 0
             Else
-                Connection.Close()
                 Return Return1
             End If
         Finally

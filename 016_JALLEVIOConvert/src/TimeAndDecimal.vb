@@ -469,12 +469,9 @@ LetsCalculateTheTime:
 				firstdayOfWeek = CultureInfo.CurrentCulture.DateTimeFormat.FirstDayOfWeek
 			End If
 
-			' DayOfWeek runs from Sunday = 0 to Saturday = 6. With Monday as first day, Sunday
-			' becomes 7 so it closes the week that began the Monday before, six days back.
+			' DayOfWeek runs from Sunday = 0 to Saturday = 6; the days back wrap at seven, so with
+			' Monday as first day Sunday closes the week that began six days before.
 			Dim dayIndex As Byte = CByte(datDay.DayOfWeek)
-			If dayIndex = 0 And firstdayOfWeek = DayOfWeek.Monday Then
-				dayIndex = 7
-			End If
 			' For example, Wednesday (3) with Sunday (0) as first day moves back three days.
 			Dim startOfWeek As Date = datDay.AddDays(-((dayIndex - firstdayOfWeek + 7) Mod 7))
 			Return startOfWeek

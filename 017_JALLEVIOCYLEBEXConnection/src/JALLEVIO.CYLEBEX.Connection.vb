@@ -279,7 +279,6 @@ Public Class Sender
                     K += 1
                     Threading.Thread.Sleep(100)
                     If K = 600 Then
-                        .Close()
                         Return False
                     End If
                 End While
@@ -293,7 +292,6 @@ Public Class Sender
                     If nret = 0 Then Exit Do
                     receivedString &= Text.Encoding.Default.GetString(receiverBuff, 0, nret)
                 Loop
-                .Close()
 
                 ' The reply must be exactly "OK"; any extra bytes, whitespace or different case count
                 ' as a sending error.

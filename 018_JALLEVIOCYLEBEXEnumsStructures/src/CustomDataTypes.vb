@@ -299,11 +299,9 @@ Public Class CustomDataTypes
             If File.Exists(FileName) Then
                 Using stream As New FileStream(FileName, FileMode.Open)
                     Try
-                        If File.Exists(FileName) Then
-                            Dim x As New XmlSerializer(GetType(SyncData))
+                        Dim x As New XmlSerializer(GetType(SyncData))
 
-                            t = x.Deserialize(stream)
-                        End If
+                        t = x.Deserialize(stream)
                         tempObj = t
 
                     Catch ex As Exception
