@@ -206,7 +206,7 @@ namespace JALLEVIO.BRARALIX.BusinessFacade
 			Hashtable changedRows, deletedRows, addedRows;
 			DataHelper.GetChangedRowTables(depRoles, "ROLE_ID", out changedRows, out deletedRows, out addedRows);
 
-			roleData.UpdateDepRoles(depRoles);
+			roleData.UpdateDepRoles(depRoles, transaction);
 
 			// Translations are re-keyed after the save, so they follow new role IDs.
 			translations.UpdateValueIDs(TranslationTypes.DEP_ROLE, changedRows, "ROLE_ID");

@@ -174,6 +174,17 @@ public class OrgDataTests
         defs.AddNewRow(20, roleID);
         system.UpdateDepRoleDefs(defs);
         Assert.Equal(new[] { roleID }, Ids(system.GetDepRoleDefs(20), "ROLE_ID"));
+
+        // Saved inside the caller's transaction, a role goes when the caller rolls back.
+        roles.Rows.Add(null, "Deputy");
+        using (SqlConnection connection = new SqlConnection(ConnStr))
+        {
+            connection.Open();
+            SqlTransaction transaction = connection.BeginTransaction();
+            system.UpdateDepRoles(roles, ref translations, transaction);
+            transaction.Rollback();
+        }
+        Assert.Equal(0L, Convert.ToInt64(Exec("SELECT COUNT(*) FROM DEP_ROLES WHERE NAME = 'Deputy'")));
     }
 
     [Fact]
