@@ -239,6 +239,48 @@ namespace JALLEVIO.Tests
         }
 
         [Fact]
+        public void ShiftRoleKeepsItsSkillAndPositionThroughXmlAfterADeletion()
+        {
+            TestDb.OnNorwegianDesktop();
+            Skills skills = new Skills();
+            skills.Rows.Add(null, "Till", null);
+            skills.Rows.Add(null, "Forklift", null);
+            Positions positions = new Positions();
+            positions.Rows.Add(null, "Cook", null, null);
+            positions.Rows.Add(null, "Driver", null, null);
+            skills.Rows[0].Delete();
+            positions.Rows[0].Delete();
+            ShiftRoles roles = new ShiftRoles();
+            roles.Rows.Add(null, "Yard", null, 0, null);
+            ShiftRoleSkills roleSkills = new ShiftRoleSkills();
+            roleSkills.Rows.Add(roles.Rows[0][ShiftRoles.ROLE_ID_FIELD], 2, (byte)1);
+            ShiftRolePositions rolePositions = new ShiftRolePositions();
+            rolePositions.Rows.Add(roles.Rows[0][ShiftRoles.ROLE_ID_FIELD], 2);
+            Translations translations = new Translations();
+
+            StringWriter text = new StringWriter();
+            XmlWriter writer = XmlWriter.Create(text);
+            writer.WriteStartElement("DATA");
+            skills.EncodeAsXml(translations, ref writer);
+            positions.EncodeAsXml(translations, ref writer);
+            ShiftRoles.EncodeAsXml(roles.Rows[0], rolePositions, roleSkills, ref writer);
+            writer.WriteEndElement();
+            writer.Flush();
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(text.ToString());
+
+            Skills loadedSkills = new Skills();
+            Positions loadedPositions = new Positions();
+            ShiftRolePositions loadedRolePositions = new ShiftRolePositions();
+            ShiftRoleSkills loadedRoleSkills = new ShiftRoleSkills();
+            loadedSkills.LoadFromXml(doc.DocumentElement.ChildNodes[0], ref translations);
+            loadedPositions.LoadFromXml(doc.DocumentElement.ChildNodes[1], ref translations);
+            new ShiftRoles().LoadFromXml(doc.DocumentElement.ChildNodes[2], loadedPositions, loadedSkills, ref loadedRolePositions, ref loadedRoleSkills);
+            Assert.Equal("Forklift", loadedSkills.Rows.Find(loadedRoleSkills.Rows[0][ShiftRoleSkills.SKILL_ID_FIELD])[Skills.NAME_FIELD]);
+            Assert.Equal("Driver", loadedPositions.Rows.Find(loadedRolePositions.Rows[0][ShiftRolePositions.POSITION_ID_FIELD])[Positions.NAME_FIELD]);
+        }
+
+        [Fact]
         public void SelectFormRequiresAtLeastOneItem()
         {
             ImportExportSelectForm select = new ImportExportSelectForm();

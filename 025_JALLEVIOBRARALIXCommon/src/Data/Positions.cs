@@ -84,6 +84,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			xmlWriter.WriteStartElement(DataHelper.GetItemName(TABLE_NAME));
 			DataHelper.WriteXmlString(row, NAME_FIELD, ref xmlWriter);
+			DataHelper.WriteXmlInt(row, ID_FIELD, ref xmlWriter);
 
 			int id = (int)row[ID_FIELD];   // ID_FIELD (=> POSITIONS.ID) is defined to be AutoIncrement
 			DataRow[] translationRows = 
@@ -99,9 +100,10 @@ namespace JALLEVIO.BRARALIX.Common.Data
 		{
 			DataRow row = this.NewRow();
 			DataHelper.ReadXmlString(node, NAME_FIELD, ref row);
+			DataHelper.ReadXmlInt(node, ID_FIELD, ref row);
 
-			// NewRow has already assigned the auto-increment ID, so it can key the translations
-			// before the row is added.
+			// The saved ID, which shift role positions refer to, or else the auto-increment ID from
+			// NewRow, keys the translations before the row is added.
 			string id = ((int)row[ID_FIELD]).ToString(); // NOTE: ID_FIELD (=> POSITIONS.ID) is defined to be AutoIncrement
 			this.Rows.Add(row);
 

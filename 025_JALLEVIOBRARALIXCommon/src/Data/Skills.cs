@@ -28,8 +28,8 @@ namespace JALLEVIO.BRARALIX.Common.Data
 
             DataColumn columnID = this.Columns.Add(ID_FIELD, typeof (Int32));
             columnID.AllowDBNull = false;
-            // With seed 1 the first row added gets ID 1; IDs are never read from XML, so they are
-            // reassigned on every load.
+            // With seed 1 the first row added gets ID 1; a row loaded from XML keeps the ID it was
+            // saved with, which shift role skills refer to.
             columnID.AutoIncrement = true;
             columnID.AutoIncrementSeed = 1;
             this.PrimaryKey = new DataColumn[] { columnID };
@@ -75,6 +75,7 @@ namespace JALLEVIO.BRARALIX.Common.Data
             xmlWriter.WriteStartElement(DataHelper.GetItemName(TABLE_NAME));
 
             DataHelper.WriteXmlString(row, NAME_FIELD, ref xmlWriter);
+            DataHelper.WriteXmlInt(row, ID_FIELD, ref xmlWriter);
 
 			// Write the translation information
             int skillID = (int)row[Skills.ID_FIELD];
@@ -95,9 +96,10 @@ namespace JALLEVIO.BRARALIX.Common.Data
             DataRow newRow = this.NewRow();
 
             DataHelper.ReadXmlString(node, NAME_FIELD, ref newRow);
+            DataHelper.ReadXmlInt(node, ID_FIELD, ref newRow);
 
-            // The ID is taken before the row is added because NewRow already assigns the next
-            // auto-increment value; this is the same key the translations are stored under.
+            // The ID is the saved one, or the next auto-increment value NewRow assigned when the
+            // XML has none; this is the same key the translations are stored under.
             string skillID = ((int)newRow[ID_FIELD]).ToString();
             
             this.Rows.Add(newRow);
