@@ -57,7 +57,7 @@ Public Class frmEmployeesPool
         connectionStr = connectionToPOKDB
         InitStyles()
         FormInit()
-        tbcMain.TabPages.Remove(tbcMain.TabPages(1))
+        If tbcMain.TabPages.Count > 1 Then tbcMain.TabPages.Remove(tbcMain.TabPages(1))
     End Sub
 
     ''' <summary>
@@ -76,6 +76,9 @@ Public Class frmEmployeesPool
     Public WriteOnly Property SetManagerID() As Integer
         Set(ByVal value As Integer)
             managerID = value
+            ' The form has loaded its data already, so it is loaded again for this manager.
+            DataControl.ManagerID = managerID
+            RefreshData()
         End Set
     End Property
 

@@ -153,6 +153,15 @@ Public Class SmsScreensTests
         Assert.Contains("06.01.15-1200:2000", texts("2002"))
     End Sub
 
+    <Fact>
+    Public Sub OpenedOnTheDatabaseShowsTheGroupsOfTheManagerSetAfterwards()
+        GroupWith(Manager(Fx.Url), "Own team", 2001)
+        Using f As New frmEmployeesPool(SmsSenderFixture.ConnStr)
+            f.SetManagerID = 7
+            Assert.Contains("Own team", Ctl(Of TreeView)(f, "tvGroups").Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        End Using
+    End Sub
+
     ''' <summary>The picker opens on an unreachable sender; the address changed in Settings is checked and used.</summary>
     <Fact>
     Public Sub SendsToTheSenderAddressChangedInSettings()
