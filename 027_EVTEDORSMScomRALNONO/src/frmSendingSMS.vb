@@ -175,6 +175,10 @@ Public Class frmSendingSMS
             Next
             UpdatePrgBarMaxValue(TotalSMSlength)
             'begin to sending
+            'reset errors and exceptions info - as they are not ment to change within single sending (for each recipient most probably error/exception will be similar) 
+            'inside for each cycle of recipients
+            pErrorString = String.Empty
+            pExceptionString = String.Empty
             UpdateSendingStatus(My.Resources.sendingPrg.startSending)
 
             For Each SMS As Common.clsSMSwithReceivers In SMSes.SMSes
@@ -189,13 +193,6 @@ Public Class frmSendingSMS
                 Dim ErrorNr As String
                 Dim ErrorStr As String
 
-                ' The status is cleared for each message, so the values checked at the end are
-                ' those left after the last message.
-                pErrorString = String.Empty
-                pExceptionString = String.Empty
-                'reset errors and exceptions info - as they are not ment to change within single sending (for each recipient most probably error/exception will be similar) 
-                'inside for each cycle of recipients
-
                 For Each eReceiver In Receivers
                     Receiver = eReceiver
                     ' A cancelled run also ends in RunWorkerCompleted with DialogResult OK. The
@@ -204,8 +201,8 @@ Public Class frmSendingSMS
                     Employee = Receiver.Value
                     SMSsender.SendSMSAtOnce(EmpID, 0, PhoneNumber, Text, SMS.Length, Employee, pExceptionString, BRARALIXLicense)
 
-                    ' A limit or exception is only recorded when this message has no error yet, so
-                    ' the first one found for the message is kept.
+                    ' A limit or exception is only recorded when the batch has no error yet, so
+                    ' the first one found is kept.
                     If pErrorString = String.Empty And pExceptionString <> String.Empty Then
                         'analyze exception - if error on sending because of server SMS length limit then record the limit
                         If pExceptionString.Contains("serverSMSlegthLimit") Then

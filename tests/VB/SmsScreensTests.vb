@@ -151,6 +151,15 @@ Public Class SmsScreensTests
         Assert.Contains("05.01.15-0800:1600", texts("2001"))
         Assert.Contains("06.01.15-free", texts("2001"))
         Assert.Contains("06.01.15-1200:2000", texts("2002"))
+
+        ' An employee with no phone fails in the first message; the batch is not reported as sent.
+        SmsSenderFixture.Exec("INSERT INTO EMPLOYEES (EMPLOYEE_ID, DEP_ID, LAST_NAME, FIRST_NAME, FULL_NAME) VALUES (2000, 11, 'Aas', 'Kari', 'Kari Aas')")
+        GroupWith(dc, "Gap team", 2000, 2001)
+        result = Send(SMSFormMode.SCHEDULE, dc, "Gap team", Sub(f)
+                                                              Ctl(Of DateTimePicker)(f, "dtPckFrom").Value = New Date(2015, 1, 5)
+                                                              Ctl(Of DateTimePicker)(f, "dtPckTo").Value = New Date(2015, 1, 6)
+                                                          End Sub)
+        Assert.Equal(Msgs.GetString("msg_ErrorCaption"), result)
     End Sub
 
     <Fact>
