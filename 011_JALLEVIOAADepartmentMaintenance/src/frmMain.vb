@@ -676,6 +676,7 @@ Public Class frmMain
         Dim SelectedRowIndex As Integer
         If tdbgActive.SelectedRows.Count = 0 Then Exit Sub
         SelectedRowIndex = tdbgActive.Row
+        If tdbgActive.Splits(0).Rows(SelectedRowIndex).RowType <> RowTypeEnum.DataRow Then Exit Sub
         ' Values are read before the refresh, because FullRefreshDeps rebuilds the rows and the
         ' index would no longer point at this department.
         DepAVD_NR = Data.DBResultToInt((GetSelectedRowValue(tdbgActive.Row, "AVD_NR", tdbgActive)))
@@ -690,7 +691,8 @@ Public Class frmMain
         Dim SelectedRowIndex As Integer
         If tdbgInactive.SelectedRows.Count = 0 Then Exit Sub
         SelectedRowIndex = tdbgInactive.SelectedRows.Item(0)
-        DepAVD_NR = Data.DBResultToInt(tdbgInactive.Columns("AVD_NR").CellValue(SelectedRowIndex))
+        If tdbgInactive.Splits(0).Rows(SelectedRowIndex).RowType <> RowTypeEnum.DataRow Then Exit Sub
+        DepAVD_NR = Data.DBResultToInt(GetSelectedRowValue(SelectedRowIndex, "AVD_NR", tdbgInactive))
         DataControl.RestoreDepartment(DepAVD_NR)
         FullRefreshDeps()
     End Sub

@@ -188,6 +188,12 @@ Public Class DepartmentMaintenanceTests
         Dim inactive As C1TrueDBGrid = Find(Of C1TrueDBGrid)(form, "tdbgInactive")
         Assert.Contains(9502, Ids(inactive))
         SelectRow(inactive, 9502)
+        ' Grouped by parent, the selection moves to the parent's group row, which restores nothing.
+        Click(form, "tsInactive", "tsbtnGroupInactive")
+        Click(form, "tsInactive", "tsbtnRestoreInactive")
+        Assert.Equal(Date.Today, EndDate(9502))
+        Click(form, "tsInactive", "tsbtnUnGroupInactive")
+        SelectRow(inactive, 9502)
         Click(form, "tsInactive", "tsbtnRestoreInactive")
         Assert.Equal(DBNull.Value, EndDate(9502))
         Assert.Contains(9502, Ids(active))
