@@ -2527,6 +2527,8 @@ Public Class frmSendData
                 tmrCloseForm.Enabled = True
                 Exit Sub
             End If
+            ' The creg part has nothing to send and ends through the close timer; the web clocks go on.
+            tmrCloseForm.Enabled = True
         End If
         ' BRARALIX_terminals is reused for the SysX terminal table, so SendingResult and
         ' StartSysXSendingCreg can mark those rows off line.
@@ -2543,7 +2545,7 @@ Public Class frmSendData
         If AbortSending() Then Exit Sub
 
         dsCreg_send_result = Nothing
-        If TerminalsExist Then dsCreg_send_result = CreateSysXRequestDataSet(dtCMSsystemCreg, dtCMSsystemWeb)
+        If Not bCregTerminalsAreEmpty Then dsCreg_send_result = CreateSysXRequestDataSet(dtCMSsystemCreg, dtCMSsystemWeb)
         dsWeb_send_result = Nothing
 
         lblWaitNotification.Text = My.Resources.SysXsendData.prepareInfoCapt
@@ -2559,7 +2561,7 @@ Public Class frmSendData
         ModifyFormForDataExchange()
         ' Cancel stays disabled during the exchange. HandleDisplayFinishedTasks enables it again.
         btnCancel.Enabled = False
-        If TerminalsExist Then
+        If Not bCregTerminalsAreEmpty Then
             If IsNothing(CMSendPoint) Then
                 SetCMSAsOffLine(dtCMSsystemWeb, grdReport)
                 prgUpdateCreg.Value = prgUpdateCreg.Maximum
@@ -2648,14 +2650,14 @@ Public Class frmSendData
         dsCreg_request = Nothing
         dsRequestWeb = Nothing
 
-        If TerminalsExist Then dsCreg_request = CreateSysXRequestDataSet(dtCMSsystemCreg, dtCregTerminals)
+        If Not bCregTerminalsAreEmpty Then dsCreg_request = CreateSysXRequestDataSet(dtCMSsystemCreg, dtCregTerminals)
         lblProgressCreg.Text = My.Resources.Messages.prgText_getClock2
         If AbortSending() Then Exit Sub
 
         Dim CMSendPoint As System.Net.EndPoint = AnalyzeCMSaddress(sCMSendPoint)
         prgUpdateCreg.Value = prgUpdateCreg.Maximum
         ModifyFormForDataExchange()
-        If TerminalsExist Then StartNetWorkRequestSysX(CMSendPoint, dsCreg_request)
+        If Not bCregTerminalsAreEmpty Then StartNetWorkRequestSysX(CMSendPoint, dsCreg_request)
 
         If TerminalsWebExist Then
             dsRequestWeb = New clsRemoteClockingParams

@@ -216,6 +216,14 @@ Public Class CMSclientSysXTests
             Assert.Equal({"1001"}, Ids(folder, "Employees"))
             Assert.Equal({"1001"}, Ids(folder, "ContactDetails", "EMPLOYEE_ID"))
         Next
+
+        ' A terminal no longer in the database leaves the creg part with nothing to send; the web clock is still served.
+        Using f As New frmSendData("127.0.0.1:22380", CMSclientTests.RemoteUri, CMSclientTests.ConnStr, {TableNames.Departments}, {99}, {4901}, 1, 60, 1, Date.Today, Date.Today)
+            f.Show()
+            Dim close As Button = CMSclientTests.Find(Of Button)(f, "btnCancel")
+            Assert.True(CMSclientTests.WaitFor(Function() close.Text = "Close", 30))
+            f.Close()
+        End Using
     End Sub
 
     <Fact>
